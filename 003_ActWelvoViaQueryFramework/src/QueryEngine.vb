@@ -301,7 +301,7 @@ Public Class QueryEngine
             Dim BaseQueryTR As StringWriter = New StringWriter(BaseQueryBuilder)
             Serializer.Serialize(BaseQueryTR, QueryItems.BaseQuery)
             BaseQueryBuilder.Replace("<?xml version=""1.0"" encoding=""utf-16""?>", "")
-            BaseQueryBuilder.Remove(0, 2)
+            BaseQueryBuilder.Remove(0, BaseQueryBuilder.ToString.IndexOf("<"))
 
             Dim QueryItemSerializer As XmlSerializer = _
                 New XmlSerializer(GetType(QueryItemsList), _
@@ -313,7 +313,7 @@ Public Class QueryEngine
             Dim QueryItemBuilder As StringBuilder = New StringBuilder
             Dim QueryItemTR As StringWriter = New StringWriter(QueryItemBuilder)
             QueryItemSerializer.Serialize(QueryItemTR, QueryItems)
-            QueryItemBuilder.Remove(0, QueryItemBuilder.ToString.IndexOf(">") + 3)
+            QueryItemBuilder.Remove(0, QueryItemBuilder.ToString.IndexOf("<", 1))
 
             Return BaseQueryBuilder.ToString & vbCrLf & QueryItemBuilder.ToString
         Else
