@@ -1,0 +1,92 @@
+' Stand-in for the ACT! host program. Usage (run from out/):
+'   mono ActHost.exe [db=<file>] [user=<name>] [password=<pw>] [Key=Value ...] [<command id>]
+' Logs the user on to the demo database, creates the main window, loads every public non-abstract Act.UI.IPlugin class
+' found in the *.dll files of its own folder, calls OnLoad, raises AfterLogon, shows the window and, when an argument
+' names a registered command, runs it once. Closing the window raises BeforeLogoff, then OnUnLoad.
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Act.Framework
+Imports Act.UI
+
+Namespace ActHost
+    Public Module Program
+        ''' <summary>The first user of the demo database (stubs/Act/Framework/ActDemo.sql), used when no user= is given.</summary>
+        Private Const DemoUser As String = "Chris Huffman"
+
+        <STAThread>
+        Public Function Main(args As String()) As Integer
+            Dim folder = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
+            Dim db = Path.Combine(folder, "ActDemo.db"), user As String = Nothing, password = "", command As String = Nothing
+            For Each a In args
+                Dim eq = a.IndexOf("="c)
+                Dim name = If(eq > 0, a.Substring(0, eq).ToLowerInvariant(), "")
+                Select Case name
+                    Case "db" : db = Path.GetFullPath(a.Substring(eq + 1))
+                    Case "user" : user = a.Substring(eq + 1)
+                    Case "password" : password = a.Substring(eq + 1)
+                    Case "" : command = a
+                End Select
+            Next
+
+            Application.EnableVisualStyles()
+            Dim framework As New ActFramework()
+            Try
+                framework.LogOn(db, If(user, DemoUser), password)
+            Catch ex As Exception
+                Console.Error.WriteLine("ActHost: logon failed: " & ex.Message)
+                Return 1
+            End Try
+
+            Dim app As New ActApplication(framework)
+            Dim plugins As New List(Of IPlugin)
+            For Each file In Directory.GetFiles(folder, "*.dll").OrderBy(Function(f) f)
+                For Each t In PluginTypes(file)
+                    Try
+                        Dim plugin = CType(Activator.CreateInstance(t), IPlugin)
+                        plugin.OnLoad(app)
+                        plugins.Add(plugin)
+                        Console.WriteLine("ActHost: loaded add-in " & t.FullName)
+                    Catch ex As Exception
+                        Console.Error.WriteLine("ActHost: add-in " & t.FullName & " failed to load: " & ex.ToString())
+                    End Try
+                Next
+            Next
+            app.OnAfterLogon()
+
+            If command IsNot Nothing Then
+                AddHandler app.Shown, Sub(s, e)
+                                          If Not app.ExecuteCommand(command) Then Console.Error.WriteLine("ActHost: no registered command " & command)
+                                      End Sub
+            End If
+            Application.Run(app)
+
+            For Each p In plugins
+                Try
+                    p.OnUnLoad()
+                Catch ex As Exception
+                    Console.Error.WriteLine("ActHost: add-in unload failed: " & ex.Message)
+                End Try
+            Next
+            If framework.IsLoggedOn Then framework.LogOff()
+            Return 0
+        End Function
+
+        ''' <summary>The public non-abstract classes of the file that implement IPlugin (none if it is no .NET assembly).</summary>
+        Private Function PluginTypes(file As String) As IEnumerable(Of Type)
+            Try
+                Dim asm = Assembly.LoadFrom(file)
+                Dim types As Type()
+                Try
+                    types = asm.GetTypes()
+                Catch ex As ReflectionTypeLoadException
+                    types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+                End Try
+                Return types.Where(Function(t) t.IsClass AndAlso t.IsPublic AndAlso Not t.IsAbstract AndAlso GetType(IPlugin).IsAssignableFrom(t)).ToList()
+            Catch ex As Exception
+                Return New Type() {}
+            End Try
+        End Function
+
+    End Module
+End Namespace
