@@ -29,6 +29,8 @@ Namespace ReportService
         
         '''<remarks/>
         Unknown = 5
+        [Error] = 6
+        SerialNumberError = 7
     End Enum
     
     '''<remarks/>

@@ -1,0 +1,373 @@
+Imports System.Drawing
+Imports System.Net
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+Imports System.Xml
+
+' The "i1" upload: ReportServicesOptions' account/user provisioning and HTMLPrintProvider's upload, through the real
+' ReportUploader proxy against the report-service stand-in (out/ReportService.StandIn.exe) on a free loopback port.
+' Each test has its own server with an empty store; the serial number is the one Globals holds (unregistered here).
+<Collection("WelvoVia.Globals")>
+Public Class ReportServiceTests
+    Implements IDisposable
+
+    Private ReadOnly Server As New StandInServer()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub Provisioning_CreatesAccountAndUserOnce_AndLoadsCategories()
+        Dim First = Provision("Chris Huffman")
+        Assert.False(String.IsNullOrEmpty(First.AccountId))
+        Assert.False(String.IsNullOrEmpty(First.UserId))
+        Assert.Contains("General", First.Categories)
+        Assert.Equal("Status: Complete", First.Status)
+
+        Dim Again = Provision("Chris Huffman")
+        Assert.Equal(First.AccountId, Again.AccountId)
+        Assert.Equal(First.UserId, Again.UserId)
+        Assert.Equal(1, Server.StoredCount("Account"))
+        Assert.Equal(1, Server.StoredCount("User"))
+    End Sub
+
+    <Fact>
+    Public Sub Provisioning_RefusesANewUserWhenTheLicencesAreTaken()
+        Dim First = Provision("Chris Huffman")      ' the stand-in gives a new account one licence
+        Dim Second = Provision("Allison Mikola")
+        Assert.Equal(First.AccountId, Second.AccountId)
+        Assert.True(String.IsNullOrEmpty(Second.UserId))
+        Assert.Contains("You do not have enough licenses", Second.Status)
+        Assert.Equal(1, Server.StoredCount("User", First.AccountId))
+    End Sub
+
+    <Fact>
+    Public Sub Upload_PageHoldsTheDashboardsPanelsAndImages()
+        Dim Grid = DemoDashboard()
+        Dim Login = Provision("Chris Huffman", Grid)
+        Dim p = Login.Provider
+        For Each Panel In Grid.GetAllPanels
+            p.AddPrintItem(Panel)
+        Next
+        Dim Statuses As New List(Of String)
+        AddHandler p.StatusUpdate, Sub(s, e) Statuses.Add(e.Message)
+        ' What ReportServicesOptions.btnUpload_Click hands the provider before Print.
+        p.AccountId = Login.AccountId
+        p.UserId = Login.UserId
+        p.PrintOptions.ReportTitle = "Regional Sales"
+        p.Category = "Quarterly"
+        p.Print()
+
+        Assert.False(String.IsNullOrEmpty(p.Id))
+        Assert.Contains("Upload Complete", Statuses)
+        Dim Html = New WebClient().DownloadString(Server.BaseUrl & "page/" & p.Id)
+        Assert.Contains("Regional Sales", Html)
+        For Each Panel In Grid.GetAllPanels
+            Assert.Contains("<div id=""id" & Panel.ID & """ class=""panel"">", Html)
+            Assert.Contains(Panel.Title, Html)
+        Next
+        Assert.Contains("North", Html)                              ' a row of the list panel
+        Assert.Contains("Total Number of Records: 3", Html)
+        Dim Src = "ShowPicture.aspx?WebPageId=" & p.Id & "&amp;PictureID=1"
+        Assert.Contains(Src, Html)                                  ' the chart panel's image
+        Dim ImageUrl = New Uri(New Uri(Server.BaseUrl & "page/" & p.Id), WebUtility.HtmlDecode(Src))
+        Using Chart = Image.FromStream(New IO.MemoryStream(New WebClient().DownloadData(ImageUrl)))
+            Assert.Equal(800, Chart.Width)
+        End Using
+        Assert.Contains("Quarterly", Provision("Chris Huffman").Categories)  ' the new category comes back
+    End Sub
+
+    <Fact>
+    Public Sub Upload_WithoutTitleOrCategory_IsRefusedBeforeSending()
+        Dim Grid = DemoDashboard()
+        Dim Login = Provision("Chris Huffman", Grid)
+        Dim p = Login.Provider
+        p.AddPrintItem(Grid.GetAllPanels(0))
+        p.AccountId = Login.AccountId
+        p.UserId = Login.UserId
+        Dim PagesBefore = Server.PageCount
+        Dim LogBefore = If(IO.File.Exists(Logging.LogFile), IO.File.ReadAllText(Logging.LogFile).Length, 0)
+
+        p.PrintOptions.ReportTitle = "Regional Sales"
+        p.Category = ""
+        Assert.False(p.Print())
+        p.PrintOptions.ReportTitle = ""
+        p.Category = "Quarterly"
+        Assert.False(p.Print())
+
+        Assert.Null(p.Id)
+        Assert.Equal(PagesBefore, Server.PageCount)
+        Dim Logged = IO.File.ReadAllText(Logging.LogFile).Substring(LogBefore)
+        Assert.Contains("Category cannot be blank", Logged)
+        Assert.Contains("Report Title cannot be blank", Logged)
+    End Sub
+
+    ' ---- helpers -----------------------------------------------------------------------------------------------
+
+    Private Class Provisioned
+        Public AccountId, UserId, Status As String
+        Public Categories As New List(Of String)
+        Public Provider As HTMLPrintProvider
+    End Class
+
+    ''' <summary>Opens ReportServicesOptions as Dashboard.btnI1_Click does and waits for its category load.</summary>
+    Private Function Provision(ByVal UserName As String, Optional ByVal Grid As DashboardGrid = Nothing) As Provisioned
+        Dim Result As New Provisioned With {.Provider = New HTMLPrintProvider(If(Grid, New DashboardGrid()))}
+        Result.Provider.DatabaseName = "ActDemo"
+        Result.Provider.UserName = UserName
+        Result.Provider.Company = "Demo Company"
+        Dim OldContext = SynchronizationContext.Current
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Using Dialog As New ReportServicesOptions()
+                Dialog.PrintProvider = Result.Provider
+                Dialog.Show()                                       ' runs its Load: the provisioning
+                Dim Status = Function() CType(GetType(ReportServicesOptions).GetProperty("lblStatus", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Dialog), Label).Text
+                Dim Until = DateTime.Now.AddSeconds(15)
+                Do While Not String.IsNullOrEmpty(Dialog.UserId) AndAlso Status() <> "Status: Complete" AndAlso DateTime.Now < Until
+                    Application.DoEvents()
+                    Thread.Sleep(20)
+                Loop
+                Result.AccountId = Dialog.AccountId
+                Result.UserId = Dialog.UserId
+                Result.Status = Status()
+                Dim Combo = CType(GetType(ReportServicesOptions).GetProperty("cboCategory", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Dialog), ComboBox)
+                For Each Item In Combo.Items
+                    Result.Categories.Add(CStr(Item))
+                Next
+                Dialog.Close()
+            End Using
+        Finally
+            SynchronizationContext.SetSynchronizationContext(OldContext)
+        End Try
+        Return Result
+    End Function
+
+    ''' <summary>A dashboard of two panels over three sales records: a list and a graph.</summary>
+    Private Shared Function DemoDashboard() As DashboardGrid
+        Dim Grid As New DashboardGrid()
+        Dim Strip = Grid.AddStrip()
+        Dim ListPanel As New BasePanel(Guid.NewGuid.ToString) With {.Title = "Sales by Region"}
+        ListPanel.DisplayStyle = New UltraList()
+        ListPanel.Component = New SalesComponent()
+        Strip.Panel(0) = ListPanel
+        Dim GraphPanel As New BasePanel(Guid.NewGuid.ToString) With {.Title = "Sales Chart"}
+        GraphPanel.DisplayStyle = New GraphControl()
+        GraphPanel.Component = New SalesComponent()
+        Strip.Panel(1) = GraphPanel
+        For Each Panel In Grid.GetAllPanels
+            Panel.BeginRefreshData()
+        Next
+        Return Grid
+    End Function
+
+    ''' <summary>Starts out/ReportService.StandIn.exe on a free loopback port with an empty data folder and points
+    ''' the proxy's URL setting at it.</summary>
+    Public Class StandInServer
+        Implements IDisposable
+        Public ReadOnly BaseUrl As String
+        Public ReadOnly DataFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "rs-tests-" & Guid.NewGuid.ToString("N"))
+        Private ReadOnly Process As Diagnostics.Process
+
+        Public Sub New()
+            Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+            Probe.Start()
+            Dim Port = CType(Probe.LocalEndpoint, IPEndPoint).Port
+            Probe.Stop()
+            BaseUrl = "http://127.0.0.1:" & Port & "/"
+            Dim Exe = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(StandInServer).Assembly.Location), "ReportService.StandIn.exe")
+            Dim Args = Port & " """ & DataFolder & """"
+            Dim OnMono = Type.GetType("Mono.Runtime") IsNot Nothing
+            Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(If(OnMono, "mono", Exe), If(OnMono, """" & Exe & """ ", "") & Args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Process.BeginOutputReadLine()                           ' its request log is not wanted here
+            Dim Until = DateTime.Now.AddSeconds(20)
+            Do
+                Try
+                    Using c As New Sockets.TcpClient("127.0.0.1", Port)
+                    End Using
+                    Exit Do
+                Catch ex As Sockets.SocketException When DateTime.Now < Until
+                    Thread.Sleep(100)
+                End Try
+            Loop
+            ' The application-scoped setting ReportUploader reads; set in memory only.
+            Dim Settings As Object = GetType(Dashboard).Assembly.GetType("WelvoVia.My.MySettings").GetProperty("Default", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(Nothing)
+            Settings("Dashboard_ReportService_ReportUploader") = BaseUrl & "ReportService.asmx"
+        End Sub
+
+        ''' <summary>Accounts or users the server keeps (of one account when AccountId is given).</summary>
+        Public Function StoredCount(ByVal Kind As String, Optional ByVal AccountId As String = Nothing) As Integer
+            Dim Store As New XmlDocument()
+            Store.Load(IO.Path.Combine(DataFolder, "store.xml"))
+            Return Store.SelectNodes("/ReportService/" & Kind & If(AccountId Is Nothing, "", "[@AccountId='" & AccountId & "']")).Count
+        End Function
+
+        Public ReadOnly Property PageCount As Integer
+            Get
+                Dim Pages = IO.Path.Combine(DataFolder, "pages")
+                Return If(IO.Directory.Exists(Pages), IO.Directory.GetDirectories(Pages).Length, 0)
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Try
+                Process.Kill()
+                Process.WaitForExit(5000)
+            Catch
+            End Try
+            Try
+                IO.Directory.Delete(DataFolder, True)
+            Catch
+            End Try
+        End Sub
+    End Class
+
+    ' ---- a small data component for the demo dashboard: three sales records ------------------------------------
+
+    Public Class Sale
+        Public Property Region As String
+        Public Property Rep As String
+        Public Property Amount As Decimal
+    End Class
+
+    Public Class SaleField
+        Implements IField
+        Private ReadOnly _Name As String, _Type As IField.DataTypes
+        Public Sub New(ByVal Name As String, ByVal Type As IField.DataTypes)
+            _Name = Name : _Type = Type
+        End Sub
+        Public ReadOnly Property Name As String Implements IField.Name
+            Get
+                Return _Name
+            End Get
+        End Property
+        Public ReadOnly Property DisplayName As String Implements IField.DisplayName
+            Get
+                Return _Name
+            End Get
+        End Property
+        Public ReadOnly Property Table As String Implements IField.Table
+            Get
+                Return "Sales"
+            End Get
+        End Property
+        Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType
+            Get
+                Return _Type
+            End Get
+        End Property
+        Public ReadOnly Property IsDate As Boolean Implements IField.IsDate
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property IsNumeric As Boolean Implements IField.IsNumeric
+            Get
+                Return _Type = IField.DataTypes.Currency
+            End Get
+        End Property
+        Public ReadOnly Property Value(ByVal Obj As Object) As Object Implements IField.Value
+            Get
+                Return GetType(Sale).GetProperty(_Name).GetValue(Obj)
+            End Get
+        End Property
+        Public ReadOnly Property PropertyType As Type Implements IField.PropertyType
+            Get
+                Return GetType(Sale).GetProperty(_Name).PropertyType
+            End Get
+        End Property
+        Public ReadOnly Property PrecisionLeft As Integer Implements IField.PrecisionLeft
+            Get
+                Return 10
+            End Get
+        End Property
+        Public ReadOnly Property PrecisionRight As Integer Implements IField.PrecisionRight
+            Get
+                Return If(IsNumeric, 2, 0)
+            End Get
+        End Property
+        Public Property DisplayCategory As String = "" Implements IField.DisplayCategory
+        Public Property Tag As Object Implements IField.Tag
+        Public Function Compare(ByVal Component As IDataComponent, ByVal First As Object, ByVal Second As Object) As Integer Implements IField.Compare
+            Return -2
+        End Function
+        Public Sub SetCompareDelegate(ByVal CompareMethod As IField.dCompare) Implements IField.SetCompareDelegate
+        End Sub
+        Public Sub Serialize(ByVal xw As XmlWriter) Implements IField.Serialize
+            xw.WriteElementString("Field", _Name)
+        End Sub
+        Public Function Deserialize(ByVal reader As XmlReader) As IField Implements IField.Deserialize
+            Return Me
+        End Function
+    End Class
+
+    Public Class SalesComponent
+        Implements IDataComponent
+        Private ReadOnly Region As New SaleField("Region", IField.DataTypes.String)
+        Private ReadOnly Rep As New SaleField("Rep", IField.DataTypes.String)
+        Private ReadOnly Amount As New SaleField("Amount", IField.DataTypes.Currency)
+        Public Property Components As ICollection = New ArrayList From {
+            New Sale With {.Region = "North", .Rep = "Chris", .Amount = 1200D},
+            New Sale With {.Region = "South", .Rep = "Allison", .Amount = 800D},
+            New Sale With {.Region = "North", .Rep = "Allison", .Amount = 450D}} Implements IDataComponent.Components
+        Public Property ParentPanel As BasePanel Implements IDataComponent.ParentPanel
+        Public ReadOnly Property Name As String = "Sales" Implements IDataComponent.Name
+        Public ReadOnly Property Description As String = "Sales records" Implements IDataComponent.Description
+        Public ReadOnly Property DisplayGroup As String = "Sales" Implements IDataComponent.DisplayGroup
+        Public ReadOnly Property PanelType As String = "Test Panel" Implements IDataComponent.PanelType
+        Public ReadOnly Property IsAllowed As Boolean = True Implements IDataComponent.IsAllowed
+        Public ReadOnly Property PropertiesForm As Form Implements IDataComponent.PropertiesForm
+        Public ReadOnly Property Fields As ICollection Implements IDataComponent.Fields
+            Get
+                Return New ArrayList From {Region, Rep, Amount}
+            End Get
+        End Property
+        Public ReadOnly Property DefaultFields As ICollection Implements IDataComponent.DefaultFields
+            Get
+                Return New ArrayList From {New ListColumn(Region), New ListColumn(Rep), New ListColumn(Amount)}
+            End Get
+        End Property
+        Public ReadOnly Property GraphShortFieldList As ICollection Implements IDataComponent.GraphShortFieldList
+            Get
+                Return Fields
+            End Get
+        End Property
+        Public ReadOnly Property DefaultGraphCategoryField As IField Implements IDataComponent.DefaultGraphCategoryField
+            Get
+                Return Region
+            End Get
+        End Property
+        Public ReadOnly Property DefaultGraphGroupField As IField Implements IDataComponent.DefaultGraphGroupField
+            Get
+                Return Rep
+            End Get
+        End Property
+        Public ReadOnly Property DefaultGraphValueField As IField Implements IDataComponent.DefaultGraphValueField
+            Get
+                Return Amount
+            End Get
+        End Property
+        Public ReadOnly Property DefaultListControl As Type = GetType(UltraList) Implements IDataComponent.DefaultListControl
+        Public ReadOnly Property KPIs As New List(Of KPI) Implements IDataComponent.KPIs
+        Default Public ReadOnly Property RightClickActions(ByVal SampleData As ICollection) As List(Of RightClickAction) Implements IDataComponent.RightClickActions
+            Get
+                Return New List(Of RightClickAction)
+            End Get
+        End Property
+        Public Sub DoubleClickAction(ByVal Component As Object) Implements IDataComponent.DoubleClickAction
+        End Sub
+        Public Function DeserializeField(ByVal reader As XmlReader) As IField Implements IDataComponent.DeserializeField
+            Return Nothing
+        End Function
+        Public Function Clone() As IDataComponent Implements IDataComponent.Clone
+            Return New SalesComponent()
+        End Function
+        Public Sub Serialize(ByRef xw As XmlWriter) Implements IDataComponent.Serialize
+        End Sub
+        Public Sub Deserialize(ByVal reader As XmlReader) Implements IDataComponent.Deserialize
+        End Sub
+    End Class
+
+End Class
