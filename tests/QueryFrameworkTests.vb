@@ -41,7 +41,7 @@ Public Class QueryFrameworkTests
     Private Function Item(view As String, field As String, op As String, value As String, Optional nextOp As String = "AND",
                           Optional lp As String = "", Optional rp As String = "", Optional negate As Boolean = False) As QueryItem
         Dim t As Table = qe.TableController.GetTable(view)
-        Dim f As Field = t.GetField(field)
+        Dim f = t.GetField(field)
         Return New QueryItem With {.Table = New QueryTable With {.Table = t, .TableAlias = t.ProviderViewName}, .Field = f,
             .Operator = CType(qe.GetOperator(f, op), QueryOperator), .Value = value, .NextOperation = nextOp,
             .LParenthesis = lp, .RParenthesis = rp, .Not = negate}

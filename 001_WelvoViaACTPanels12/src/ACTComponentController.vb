@@ -362,12 +362,12 @@ Public Class ACTComponentController
                                 Component = Nothing
                             End If
                         Case Globals.ComponentTypes.Contact
-                            Dim Opps As Opportunities.OpportunityList = DirectCast(Component, Act.Framework.CustomEntities.CustomSubEntity).GetOpportunities(Nothing)
+                            Dim Opps As Opportunities.OpportunityList = DirectCast(Component, Opportunities.OpportunityProduct).GetOpportunities(Nothing)
                             Dim Opp As Opportunities.Opportunity = Nothing
                             If Opps.Count > 0 Then
                                 Opp = Opps(0)
                                 Dim Contact As Contacts.Contact = GetSubComponent(ACTField, Opp, Globals.ComponentTypes.Opportunity, Globals.ComponentTypes.Contact, TableName, FieldDescriptor)
-                                If Contact IsNot Nothing Then Component = Contact Else Contact = Nothing
+                                If Contact IsNot Nothing Then Component = Contact Else Component = Nothing
                             Else
                                 Opp = Nothing
                                 Component = Nothing
@@ -590,16 +590,16 @@ Public Class ACTComponentController
 
         Next
 
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "DayOfWeek", "Day", AddressOf dfActivityDayOfWeek, False, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.String))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "DayOfWeek", "Day", AddressOf dfActivityDayOfWeek, False, False, WelvoVia.IField.DataTypes.String))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "Details", "Details", AddressOf dfDetails))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "OccurDate", "Date", AddressOf dfOccurDate, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "OccurDate", "Date", AddressOf dfOccurDate, True, False, WelvoVia.IField.DataTypes.DateTime))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "RegardingDetails", "Regarding & Details", AddressOf dfRegardingDetails))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "ScheduledContacts", "Scheduled Contacts", AddressOf dfScheduledContacts))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "DurationHours", "Duration (Hours)", AddressOf dfActivityDuration, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Currency))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "DurationHours", "Duration (Hours)", AddressOf dfActivityDuration, False, True, WelvoVia.IField.DataTypes.Currency))
 
         ' StartDate reuses dfOccurDate but is typed as Date.
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "StartDate", "Start Date", AddressOf dfOccurDate, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Date))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "StartTime", "Start Time", AddressOf dfActivityStartTime, False, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Time))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "StartDate", "Start Date", AddressOf dfOccurDate, True, False, WelvoVia.IField.DataTypes.Date))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Activity, "StartTime", "Start Time", AddressOf dfActivityStartTime, False, False, WelvoVia.IField.DataTypes.Time))
 
         Return FieldList
     End Function
@@ -833,7 +833,7 @@ Public Class ACTComponentController
             If HistoryField.DisplayName <> "Details" Then FieldList.Add(New ACTField(HistoryField, Globals.ComponentTypes.History))
         Next
 
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.History, "HistoryDurationHours", "Duration (Hours)", AddressOf dfHistoryDuration, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Currency))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.History, "HistoryDurationHours", "Duration (Hours)", AddressOf dfHistoryDuration, False, True, WelvoVia.IField.DataTypes.Currency))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.History, "Details", "Details", AddressOf dfHistoryDetails))
         Return FieldList
     End Function
@@ -955,7 +955,7 @@ Public Class ACTComponentController
                     If OpportunityField.DisplayName <> "Status" Then
                         Dim ACTField As New ACTField(OpportunityField, Globals.ComponentTypes.Opportunity)
                         If UCase(ACTField.Name) = "ESTIMATEDCLOSEDATE" Then
-                            ACTField.SetDataType(Act.WelvoVia.AdvancedQuery.IField.DataTypes.Date)
+                            ACTField.SetDataType(WelvoVia.IField.DataTypes.Date)
                         End If
                         FieldList.Add(ACTField)
                     End If
@@ -976,10 +976,10 @@ Public Class ACTComponentController
                 If Globals.ACTApp.PickLists.GetPickList("SalesPeople") IsNot Nothing Then
 
                     For Each PickListItem As Act.Framework.PickLists.PickListItem In Globals.ACTApp.PickLists.GetPickList("SalesPeople").Items
-                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "SplitOut", PickListItem.Value & " Split Out", AddressOf dfQuamenixUsersSplitPct, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Currency))
-                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "BidOut", PickListItem.Value & " Bid Out", AddressOf dfQuamenixUsersBidOut, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Mixed))
-                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "DollarEstClose", PickListItem.Value & " $ Est Close", AddressOf dfQuamenixUsersEstClose, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Mixed))
-                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "DollarClosed", PickListItem.Value & " $ Closed", AddressOf dfQuamenixUsersClosed, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Mixed))
+                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "SplitOut", PickListItem.Value & " Split Out", AddressOf dfQuamenixUsersSplitPct, False, True, WelvoVia.IField.DataTypes.Currency))
+                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "BidOut", PickListItem.Value & " Bid Out", AddressOf dfQuamenixUsersBidOut, False, True, WelvoVia.IField.DataTypes.Mixed))
+                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "DollarEstClose", PickListItem.Value & " $ Est Close", AddressOf dfQuamenixUsersEstClose, False, True, WelvoVia.IField.DataTypes.Mixed))
+                        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, PickListItem.Value & "DollarClosed", PickListItem.Value & " $ Closed", AddressOf dfQuamenixUsersClosed, False, True, WelvoVia.IField.DataTypes.Mixed))
                     Next
 
                 End If
@@ -1215,7 +1215,7 @@ Public Class ACTComponentController
         For Each Descriptor As DBFieldDescriptor In DescriptorCol
 
             Field = New ACTField(Descriptor, Globals.ComponentTypes.Product)
-            If Field.DisplayName = "Quantity" Then Field.SetDataType(Act.WelvoVia.AdvancedQuery.IField.DataTypes.Number)
+            If Field.DisplayName = "Quantity" Then Field.SetDataType(WelvoVia.IField.DataTypes.Number)
             FieldList.Add(Field)
         Next
 
@@ -1227,8 +1227,8 @@ Public Class ACTComponentController
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "DisplayName", "Display Name", AddressOf dfDisplayName))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "Status", "Status", AddressOf dfStatus))
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "Role", "Role", AddressOf dfRole))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "LastLogonDate", "Last Logon Date", AddressOf dfLastLogonDate, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Date))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "DaysSinceLastLogon", "# Days Since Last Logon", AddressOf dfDaysSinceLastLogon, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Number))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "LastLogonDate", "Last Logon Date", AddressOf dfLastLogonDate, True, False, WelvoVia.IField.DataTypes.Date))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.User, "DaysSinceLastLogon", "# Days Since Last Logon", AddressOf dfDaysSinceLastLogon, False, True, WelvoVia.IField.DataTypes.Number))
         Return FieldList
     End Function
 
@@ -1276,19 +1276,19 @@ Public Class ACTComponentController
         Dim FieldList As New ArrayList
 
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "RemoteName", "Remote Name", AddressOf dfRemoteName))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "DaysLeft", "# Days Left", AddressOf dfDaysLeftTillExpires, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Number))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "SyncsCompleted", "# Syncs Completed", AddressOf dfNumSyncsCompleted, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Number))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "DaysLeft", "# Days Left", AddressOf dfDaysLeftTillExpires, False, True, WelvoVia.IField.DataTypes.Number))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "SyncsCompleted", "# Syncs Completed", AddressOf dfNumSyncsCompleted, False, True, WelvoVia.IField.DataTypes.Number))
 
         FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "Status", "Status", AddressOf dfSyncStatus))
 
         ' All these fields share dfSyncRemoteInfo. The field name passed in selects the value.
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "CreateDate", "Create Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastSuccessDate", "Last Success Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastAttemptDate", "Last Attempt Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastCompleteDate", "Last Complete Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "RecvSuccessDate", "Receive Success Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "RecvAttemptDate", "Receive Attempt Date", AddressOf dfSyncRemoteInfo, True, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.DateTime))
-        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "SyncDur", "Last Sync Duration", AddressOf dfSyncRemoteInfo, False, True, Act.WelvoVia.AdvancedQuery.IField.DataTypes.Number))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "CreateDate", "Create Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastSuccessDate", "Last Success Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastAttemptDate", "Last Attempt Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "LastCompleteDate", "Last Complete Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "RecvSuccessDate", "Receive Success Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "RecvAttemptDate", "Receive Attempt Date", AddressOf dfSyncRemoteInfo, True, False, WelvoVia.IField.DataTypes.DateTime))
+        FieldList.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Sync, "SyncDur", "Last Sync Duration", AddressOf dfSyncRemoteInfo, False, True, WelvoVia.IField.DataTypes.Number))
 
 
         Return FieldList
@@ -1872,9 +1872,9 @@ Public Class ACTComponentController
 
         Dim OField As ArrayList = New ArrayList()
 
-        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "ProductMargin", "Product Margin", AddressOf dfProductMargin, False, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.String))
-        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "ServiceMargin", "Service Margin", AddressOf dfServiceMargin, False, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.String))
-        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "Total Margin", "Total Margin", AddressOf dfTotalMargin, False, False, Act.WelvoVia.AdvancedQuery.IField.DataTypes.String))
+        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "ProductMargin", "Product Margin", AddressOf dfProductMargin, False, False, WelvoVia.IField.DataTypes.String))
+        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "ServiceMargin", "Service Margin", AddressOf dfServiceMargin, False, False, WelvoVia.IField.DataTypes.String))
+        OField.Add(New DynamicACTField(Nothing, Globals.ComponentTypes.Opportunity, "Total Margin", "Total Margin", AddressOf dfTotalMargin, False, False, WelvoVia.IField.DataTypes.String))
 
         Return OField
     End Function

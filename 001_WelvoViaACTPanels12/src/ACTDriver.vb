@@ -198,9 +198,9 @@ Public Class ACTDriver
             Try
                 ' All three settings share one Try, so the first failure skips the rest and is
                 ' only logged.
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("DatabaseName", Globals.ACTApp.CurrentDatabase)
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("UserName", Globals.ACTApp.CurrentUser.UserLogOn)
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("Company", Globals.ACTApp.CurrentUser.Contact.Company)
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("DatabaseName") = Globals.ACTApp.CurrentDatabase
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("UserName") = Globals.ACTApp.CurrentUser.UserLogOn
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("Company") = Globals.ACTApp.CurrentUser.Contact.Company
             Catch ex As Exception
                 Logging.WriteToLog("There was a problem setting the custom settings.", Logging.DiagnosticLevel.Shortform, ex, False)
             End Try
@@ -256,10 +256,11 @@ Public Class ACTDriver
 
                 _fldInit.SetValue(_uiManager, True)
 
-                LeftPanel.RefreshTip()
+                If LeftPanel IsNot Nothing Then LeftPanel.RefreshTip()
             End If
 
             DashForm.Dashboard1.MakeDashboardGridVisible()
+            IsFirstRun = False
 
             ' The wizard is modal, so this method does not return until it is closed.
             If DashForm.Dashboard1.IsInitialStartup AndAlso DashForm.Dashboard1.ShowGettingStartedWizard Then
@@ -396,6 +397,7 @@ Public Class ACTDriver
             ' A new container is created on every tick, including ticks that find no "Contacts"
             ' control.
             CC = New UltraExplorerBarContainerControl
+            If barGroup Is Nothing Then barGroup = New UltraExplorerBarGroup
 
 
             Dim uExpBar As UltraExplorerBar = DirectCast(Globals.ACTUI.Controls.Find("ultraExplorerBar1", True)(0), Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)

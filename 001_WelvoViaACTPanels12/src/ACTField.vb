@@ -121,7 +121,7 @@ Public Class ACTField
     End Property
 
 
-    Public Property DisplayCategory() As String
+    Public Property DisplayCategory() As String Implements IField.DisplayCategory
         Get
             Return _DisplayCategory
         End Get
@@ -131,7 +131,7 @@ Public Class ACTField
     End Property
 
     'this is a holder for whatever data a controller might need
-    Public Property Tag() As Object
+    Public Property Tag() As Object Implements IField.Tag
         Get
             Return _Tag
         End Get
@@ -209,7 +209,7 @@ Public Class ACTField
     End Property
 
     'gets the number of whole number digits allowed in a decimal field
-    Public ReadOnly Property PrecisionLeft() As Integer
+    Public ReadOnly Property PrecisionLeft() As Integer Implements IField.PrecisionLeft
         Get
             If FieldDescriptor IsNot Nothing Then
                 ' Returns 0 when the field has no precision attribute.
@@ -223,7 +223,7 @@ Public Class ACTField
     End Property
 
     'gets the number of decimal places allowed in a decimal field
-    Public ReadOnly Property PrecisionRight() As Integer
+    Public ReadOnly Property PrecisionRight() As Integer Implements IField.PrecisionRight
         Get
             If FieldDescriptor IsNot Nothing Then
                 Dim ImplAttrib As Attribute = FieldDescriptor.Attributes(GetType(Act.Framework.MutableEntities.DecimalPrecisionAttribute))
@@ -262,7 +262,7 @@ Public Class ACTField
         End Select
     End Function
 
-    Public Overridable Sub Serialize(ByVal xw As System.Xml.XmlWriter)
+    Public Overridable Sub Serialize(ByVal xw As System.Xml.XmlWriter) Implements IField.Serialize
         xw.WriteStartElement("ACTFieldDescriptor")
         xw.WriteAttributeString("ComponentType", TableID)
         ' If Name holds no "$", IndexOf gives -1, so the whole name is written.
@@ -283,12 +283,12 @@ Public Class ACTField
     ''' </summary>
     Private Shared mmeExceptionShown As Boolean
 
-    Public Overridable Function Deserialize(ByVal reader As System.Xml.XmlReader) As Act.WelvoVia.QueryFramework.IField Implements Act.WelvoVia.QueryFramework.IField.Deserialize
+    Public Overridable Function Deserialize(ByVal reader As System.Xml.XmlReader) As WelvoVia.IField Implements WelvoVia.IField.Deserialize
         ' -1 means no component type was given.
         Return Deserialize(reader, -1, Nothing)
     End Function
 
-    Public Shared Function Deserialize(ByVal reader As System.Xml.XmlReader, ByVal ComponentType As Globals.ComponentTypes, ByVal DataComponent As IDataComponent) As Act.WelvoVia.QueryFramework.IField
+    Public Shared Function Deserialize(ByVal reader As System.Xml.XmlReader, ByVal ComponentType As Globals.ComponentTypes, ByVal DataComponent As IDataComponent) As WelvoVia.IField
         Dim ftype As ACTField.Type
 
         ' Moves forward until the reader is on the field element or on an end element.
@@ -327,9 +327,9 @@ Public Class ACTField
                     DataC = New CompanyInfo
                 Case Globals.ComponentTypes.CompanySelection
                     DataC = New CompanyQueryInfo
-                Case Globals.ComponentTypes.ContactSelection
+                Case Globals.ComponentTypes.ContactSelection, Globals.ComponentTypes.Contact
                     DataC = New ContactQueryInfo
-                Case Globals.ComponentTypes.GroupSelection
+                Case Globals.ComponentTypes.GroupSelection, Globals.ComponentTypes.Group
                     DataC = New GroupQueryInfo
                 Case Globals.ComponentTypes.History
                     DataC = New HistoryInfo
@@ -377,8 +377,6 @@ Public Class ACTField
                     name = "TBL_OPPORTUNITY.ESTIMATEDCLOSEDATE"
                 ElseIf name = "Stage" Then
                     name = "VWT_OPPORTUNITY_STAGE_PROCESS.STAGE"
-                ElseIf name = "Manager" Then
-                    name = "TBL_OPPORTUNITY.MANAGERUSERNAME"
                 ElseIf name = "ProductTotal" Then
                     name = "TBL_OPPORTUNITY.TOTALEXTENDEDAMT"
                 ElseIf name = "Company" Then
@@ -564,13 +562,13 @@ Public Class ACTField
     ''' <summary>
     ''' Passing Nothing brings back the built-in comparison by data type.
     ''' </summary>
-    Public Sub SetCompareDelegate(ByVal CompareMethod As IField.dCompare)
+    Public Sub SetCompareDelegate(ByVal CompareMethod As IField.dCompare) Implements IField.SetCompareDelegate
         _CompareMethod = CompareMethod
     End Sub
 
 #Region " Property based "
 
-    Public ReadOnly Property PropertyType() As System.Type
+    Public ReadOnly Property PropertyType() As System.Type Implements IField.PropertyType
         Get
             If FieldDescriptor IsNot Nothing Then
                 Return FieldDescriptor.PropertyType

@@ -1,4 +1,4 @@
-Imports WelvoVia.Dashboard
+Imports WelvoVia
 Imports System.Windows.Forms
 Imports System.Xml
 Imports Act.Framework.Opportunities

@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ACTKPIControl
-    Inherits WelvoVia.ACTPanels12.KPIControl
+    Inherits WelvoVia.KPIControl
 
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -140,13 +140,13 @@ Public Class ActivityAdvancedQueryInfo
     End Get
   End Property
 
-  Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.WelvoVia.QueryFramework.IField
+  Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
     Get
       Return GetField("ACT USER", "Name")
     End Get
   End Property
 
-  Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.WelvoVia.QueryFramework.IField
+  Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
     Get
       Return Nothing
     End Get
@@ -169,7 +169,7 @@ Public Class ActivityAdvancedQueryInfo
 
   End Sub
 
-  Default Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of Act.WelvoVia.QueryFramework.RightClickAction)
+  Default Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.RightClickAction)
     Get
       Dim list As New List(Of RightClickAction)
       ' GoToContact depends on Globals.ACTUI, so the action is offered only when a UI is

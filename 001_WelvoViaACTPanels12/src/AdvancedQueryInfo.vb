@@ -268,7 +268,7 @@ Public Class AdvancedQueryInfo
         End If
     End Sub
 
-    Public Overrides ReadOnly Property fdRecordManager() As Act.Dashboard.IField
+    Public Overrides ReadOnly Property fdRecordManager() As WelvoVia.IField
         Get
             ' Every item in Fields must be an OLEDBField or the loop throws. The first name
             ' containing RECORD_MANAGER wins, and Nothing comes back if none does.
@@ -284,7 +284,7 @@ Public Class AdvancedQueryInfo
     Public Overrides ReadOnly Property Fields() As System.Collections.ICollection
         Get
             ' GetAdvancedQueryColumns is called on every read of Fields.
-            Return GetAdvancedQueryColumns(QueryItems.BaseQuery)
+            Return ACTComponentController.GetAdvancedQueryColumns(QueryItems.BaseQuery)
         End Get
     End Property
 
@@ -529,6 +529,7 @@ Public Class AdvancedQueryInfo
                             For Each row As DataRow In dt.Rows
                                 oal.Add(row)
                             Next
+                            onRetrieveDataComplete(Me, New EventArgs())
                             Return (oal)
                         End If
                     End If
@@ -549,7 +550,7 @@ Public Class AdvancedQueryInfo
     ''' The copy goes through Serialize and Deserialize, so only SelectedMultiName and QueryItems
     ''' carry over. The runtime type needs a parameterless constructor for Activator.CreateInstance.
     ''' </summary>
-    Public Overrides Function Clone() As Act.Dashboard.IDataComponent
+    Public Overrides Function Clone() As WelvoVia.IDataComponent
         'Serialize the current component
         Dim wr_settings As New System.Xml.XmlWriterSettings
         wr_settings.NewLineChars = vbCrLf
@@ -561,7 +562,7 @@ Public Class AdvancedQueryInfo
         writer.Flush()
 
         'Deserialize to a second component
-        Dim NewComponent As Act.Dashboard.IDataComponent = Activator.CreateInstance(Me.[GetType]())
+        Dim NewComponent As WelvoVia.IDataComponent = Activator.CreateInstance(Me.[GetType]())
         Dim reader_settings As New System.Xml.XmlReaderSettings
         Dim reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(New System.IO.StringReader(sb.ToString), reader_settings)
         NewComponent.Deserialize(reader)

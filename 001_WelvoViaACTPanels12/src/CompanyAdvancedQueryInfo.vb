@@ -10,7 +10,6 @@ Imports Act.Shared.Collections
 Imports Act.WelvoVia.AdvancedQuery
 Imports Act.WelvoVia.QueryFramework
 Imports Infragistics.Win.UltraWinExplorerBar
-Imports Globals = WelvoVia.Globals
 Imports System.Collections.Generic
 
 Public Class CompanyAdvancedQueryInfo
@@ -107,14 +106,14 @@ Public Class CompanyAdvancedQueryInfo
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaultGraphCategoryField() As Interfaces.IField
+    Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
         Get
             ' Charts are categorised by record manager by default, with no group field.
             Return GetField(Me.BaseTable, "Record Manager")
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaultGraphGroupField() As Interfaces.IField
+    Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
         Get
             Return Nothing
         End Get
@@ -124,7 +123,7 @@ Public Class CompanyAdvancedQueryInfo
         ' do nothing
     End Sub
 
-    Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of Act.Shared.Windows.Forms.RightClickAction)
+    Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.RightClickAction)
         Get
             Dim actions As New List(Of RightClickAction)
 
@@ -137,7 +136,7 @@ Public Class CompanyAdvancedQueryInfo
         End Get
     End Property
 
-    Private Sub GoToCompany(ByVal sender As Object, ByVal e As Act.Shared.Windows.Forms.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToCompany(ByVal sender As Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDList As New ArrayList
         Dim selectedIds As List(Of System.Guid) = GetSelectedRecordIDs(e.SelectedObjects)
 
@@ -302,7 +301,7 @@ Public Class ContactAdvancedQuery
          ' QueryItems and its BaseQuery must be set before this property is read. A base query
          ' with this exact name gets columns from the aliased CONTACT1, CONTACT2 and RELATIONSHIP
          ' tables. Any other base query gets the plain CONTACT columns.
-         If QueryItems.BaseQuery.Name = "Contact Relationships" Then
+         If QueryItems.BaseQuery.Name = "Contacts with Relationships" Then
             lc.Add(New ListColumn(GetField("RELATIONSHIP", "Relationship From"), 100))
             lc.Add(New ListColumn(GetField("CONTACT1", "Company"), 100))
             lc.Add(New ListColumn(GetField("CONTACT1", "Contact"), 100))
@@ -328,13 +327,13 @@ Public Class ContactAdvancedQuery
       End Get
    End Property
 
-   Public Overrides ReadOnly Property DefaultGraphCategoryField() As Interfaces.IField
+   Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
       Get
          Return GetField(Me.BaseTable, "Record Manager")
       End Get
    End Property
 
-   Public Overrides ReadOnly Property DefaultGraphGroupField() As Interfaces.IField
+   Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
       Get
          Return Nothing
       End Get
@@ -356,7 +355,7 @@ Public Class ContactAdvancedQuery
       End If
    End Function
 
-   Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of Act.Shared.Windows.Forms.RightClickAction)
+   Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.RightClickAction)
       Get
          Dim actions As New List(Of RightClickAction)
 
@@ -374,7 +373,7 @@ Public Class ContactAdvancedQuery
       End Get
    End Property
 
-    Private Sub GoToContact(ByVal sender As Object, ByVal e As Act.Shared.Windows.Forms.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToContact(ByVal sender As Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDList As New ArrayList
         Dim contacts As ContactList
         Dim selectedIds As List(Of System.Guid) = GetSelectedRecordIDs(e.SelectedObjects)
@@ -398,7 +397,7 @@ Public Class ContactAdvancedQuery
         End If
     End Sub
 
-   Private Sub GoToOpportunity(ByVal sender As Object, ByVal e As Act.Shared.Windows.Forms.RightClickAction.RightClickActionEventArgs)
+   Private Sub GoToOpportunity(ByVal sender As Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
       Dim IDList As New ArrayList
       Dim selectedIds As List(Of System.Guid) = GetSelectedRecordIDs(e.SelectedObjects)
 
@@ -422,7 +421,7 @@ Public Class ContactAdvancedQuery
       End If
    End Sub
 
-   Private Sub GoToCompany(ByVal sender As Object, ByVal e As Act.Shared.Windows.Forms.RightClickAction.RightClickActionEventArgs)
+   Private Sub GoToCompany(ByVal sender As Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
       Try
          Dim IDList As New ArrayList
          Dim selectedIds As List(Of System.Guid) = GetSelectedRecordIDs(e.SelectedObjects)
@@ -453,7 +452,7 @@ Public Class ContactAdvancedQuery
       End Try
    End Sub
 
-    Private Sub GoToGroup(ByVal sender As Object, ByVal e As Act.Shared.Windows.Forms.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToGroup(ByVal sender As Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Try
             Dim IDList As New ArrayList
             Dim selectedIds As List(Of System.Guid) = GetSelectedRecordIDs(e.SelectedObjects)

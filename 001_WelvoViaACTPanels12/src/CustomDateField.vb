@@ -1,4 +1,4 @@
-Imports WelvoVia.Dashboard
+Imports WelvoVia
 Imports Act.WelvoVia.QueryFramework
 ''' <summary>
 ''' A date or time column in a custom query result, read from a DataRow by column name.
@@ -68,7 +68,7 @@ Public Class CustomDateField
 
     End Function
 
-    ReadOnly Property FieldType() As IField.DataTypes Implements IField.FieldType
+    ReadOnly Property FieldType() As IField.DataTypes
         Get
             Return _FieldType
         End Get

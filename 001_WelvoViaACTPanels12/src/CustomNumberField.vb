@@ -1,4 +1,4 @@
-Imports WelvoVia.Dashboard
+Imports WelvoVia
 Imports Act.WelvoVia.QueryFramework
 ''' <summary>
 ''' A numeric column in a custom query result, read from a DataRow by column name.

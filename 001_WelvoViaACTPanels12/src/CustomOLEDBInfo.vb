@@ -57,7 +57,7 @@ Public Class CustomOLEDBInfo
         End Get
     End Property
 
-    Public Overrides ReadOnly Property fdRecordManager() As Act.Data.IField
+    Public Overrides ReadOnly Property fdRecordManager() As WelvoVia.IField
         Get
             For Each field As OLEDBField In CType(Fields, ArrayList)
                 ' Matches by substring, so the first field whose name merely contains

@@ -340,7 +340,7 @@ Public Class CustomSubEntityAdvancedQueryInfo
 
 #Region "Graphable"
 
-	Public Overrides ReadOnly Property fdRecordManager() As Act.WelvoVia.QueryFramework.IField
+	Public Overrides ReadOnly Property fdRecordManager() As WelvoVia.IField
 		Get
 			For Each objField As OLEDBField In CType(Me.Fields, ArrayList)
 				' Returns the first field whose name contains RECORD_MANAGER, or Nothing when
@@ -359,14 +359,14 @@ Public Class CustomSubEntityAdvancedQueryInfo
 
 			' The record manager column, when present, always comes first at width 100. It is
 			' excluded again in the loop below so it is not listed twice.
-			If objRecordManagerField Is Nothing = False Then objDefaultFields.Add(New Act.WelvoVia.AdvancedQuery.ListColumn(fdRecordManager, 100))
+			If objRecordManagerField Is Nothing = False Then objDefaultFields.Add(New WelvoVia.ListColumn(fdRecordManager, 100))
 
 			Dim intCount As Integer = 0
 			For Each objField As OLEDBField In CType(Me.Fields, ArrayList)
 				' Audit and private fields are skipped. "Manager" is matched exactly, while the
 				' other names match anywhere in the display name.
 				If objField.DisplayName.Contains("Create Date") = False AndAlso objField.DisplayName.Contains("Record Creator") = False AndAlso objField.DisplayName.Contains("Edit Date") = False AndAlso objField.DisplayName.Contains("Last Edited By") = False AndAlso objField.DisplayName.Contains("Record Manager") = False AndAlso objField.DisplayName = "Manager" = False AndAlso objField.DisplayName.Contains("Private") = False Then
-					objDefaultFields.Add(New Act.WelvoVia.AdvancedQuery.ListColumn(objField, 100))
+					objDefaultFields.Add(New WelvoVia.ListColumn(objField, 100))
 					intCount += 1
 					' At most five further columns are added, so the grid starts with no more than
 					' six columns.
@@ -378,13 +378,13 @@ Public Class CustomSubEntityAdvancedQueryInfo
 		End Get
 	End Property
 
-	Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.WelvoVia.QueryFramework.IField
+	Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
 		Get
 			Return Nothing
 		End Get
 	End Property
 
-	Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.WelvoVia.QueryFramework.IField
+	Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
 		Get
 			Return Nothing
 		End Get
@@ -416,7 +416,7 @@ Public Class CustomSubEntityAdvancedQueryInfo
 
 #Region "Right-Click Actions"
 
-	Default Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.ACTPanels12.Queryables.RightClickAction)
+	Default Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.RightClickAction)
 		Get
 			Dim actions As New List(Of RightClickAction)
 
@@ -627,7 +627,7 @@ Public Class CustomSubEntityAdvancedQueryInfo
 	''' Makes a deep copy by writing this component to XML and reading it into a new instance of the
 	''' same type. Only state handled by Serialize and Deserialize carries over.
 	''' </summary>
-	Public Overrides Function Clone() As Act.WelvoVia.QueryFramework.IDataComponent
+	Public Overrides Function Clone() As WelvoVia.IDataComponent
 		'** Serialize the item
 		Dim xs As XmlWriterSettings = New XmlWriterSettings
 		xs.NewLineChars = vbCrLf

@@ -101,7 +101,7 @@ Public Class CustomSubEntityInfo
         End Get
     End Property
 
-    Public Overrides ReadOnly Property fdRecordManager() As Act.Framework.IField
+    Public Overrides ReadOnly Property fdRecordManager() As WelvoVia.IField
         Get
             For Each Field As ACTField In ACTComponentController.GetCustomSubEntityFields(Me.SubEntityManager)
                 ' The first field whose name contains MANAGERUSERNAME is used. Nothing is returned
@@ -197,19 +197,19 @@ Public Class CustomSubEntityInfo
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
         Get
             Return Me.fdRecordManager
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaultGraphValueField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphValueField() As WelvoVia.IField
         Get
             Return Nothing
         End Get
@@ -332,7 +332,7 @@ Public Class CustomSubEntityInfo
         Get
             If _DateField Is Nothing Then
                 ' With no saved date field, the field is found by its display name "Create Date".
-                Return ACTComponentController.GetField(Globals.ComponentTypes.CustomSubEntity, ACTComponentController.FieldNameType.DisplayName, "Create Date")
+                Return ACTComponentController.GetCustomSubEntityFields(Me.SubEntityManager).Cast(Of ACTField)().FirstOrDefault(Function(f) f.FieldDescriptor.DisplayName = "Create Date")
             Else
                 Return _DateField
             End If

@@ -142,13 +142,13 @@ Public Class HistoryAdvancedQuery
     End Get
   End Property
 
-  Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.Shared.Collections.IField
+  Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
     Get
       Return GetField(BaseTable, "Record Manager")
     End Get
   End Property
 
-  Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.Shared.Collections.IField
+  Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
     Get
       ' Nothing means graphs have no default grouping field.
       Return Nothing

@@ -70,7 +70,7 @@ Public Class JalbeDorAdvancedQueryInfo
 	Protected Sub LoadQueries()
 		' Clearing first leaves this query as the only entry, which aq_Closing and Deserialize
 		' rely on when they read index 0.
-		ACT_WelvoviaDesigner.Globals.QueryEngine.BaseQueries.Clear()
+		Globals.QueryEngine.BaseQueries.Clear()
 
 		' Lists active contacts whose Join Date falls in JoinDateMonth, excluding Gold and
 		' Platinum badges and anyone with a renewal, application, Membership Dues or Company
@@ -80,7 +80,7 @@ Public Class JalbeDorAdvancedQueryInfo
 		' culture.
 		Dim sqlCreateYear As String = String.Format("SELECT CONTACT.CONTACTID, CONTACT.* FROM CONTACT WHERE CONTACT.UEStatus = 'Active' AND DATEPART(m, CONTACT.[Join Date]) = {0} AND NOT CONTACT.[Badge Color] = 'Gold' AND NOT CONTACT.[Badge Color] = 'Platinum' AND NOT CONTACT.CONTACTID IN (SELECT CONTACT.CONTACTID FROM CONTACT INNER JOIN CONTACT_TRANSACTIONS ON CONTACT.CONTACTID = CONTACT_TRANSACTIONS.CONTACTID INNER JOIN Transactions ON CONTACT_TRANSACTIONS.TransactionsID = Transactions.TransactionsID WHERE Transactions.[Date Paid] > '{1}' AND Transactions.[Date Paid] < '{2}' AND (Transactions.Type LIKE '%renewal%' OR Transactions.Type = 'Membership Dues' OR Transactions.Type = 'Company Replacement' OR Transactions.Type LIKE '%application%'))", JoinDateMonth, StartDate.ToString, EndDate.ToString, Date.Now.Year)
 
-		ACT_WelvoviaDesigner.Globals.QueryEngine.BaseQueries.Add(New ACT.WelvoVia.QueryFramework.BaseQuery With {.Name = "Membership Renewals", .Description = "", .ReturnEntity = Me.BaseTable, .ReturnSQL = "", .QuerySQL = sqlCreateYear})
+		Globals.QueryEngine.BaseQueries.Add(New ACT.WelvoVia.QueryFramework.BaseQuery With {.Name = "Membership Renewals", .Description = "", .ReturnEntity = Me.BaseTable, .ReturnSQL = "", .QuerySQL = sqlCreateYear})
 	End Sub
 
 	Public Overrides ReadOnly Property PropertiesForm() As System.Windows.Forms.Form
@@ -103,7 +103,7 @@ Public Class JalbeDorAdvancedQueryInfo
 		' Only OK rebuilds the query. Closing any other way keeps the previous one.
 		If DirectCast(preferences, System.Windows.Forms.Form).DialogResult = Windows.Forms.DialogResult.OK Then
 			LoadQueries()
-			Me.QueryItems.BaseQuery = ACT_WelvoviaDesigner.Globals.QueryEngine.BaseQueries(0)
+			Me.QueryItems.BaseQuery = Globals.QueryEngine.BaseQueries(0)
 		End If
 	End Sub
 
@@ -146,7 +146,7 @@ Public Class JalbeDorAdvancedQueryInfo
 
 		LoadQueries()
 
-		Me.QueryItems.BaseQuery = ACT_WelvoviaDesigner.Globals.QueryEngine.BaseQueries(0)
+		Me.QueryItems.BaseQuery = Globals.QueryEngine.BaseQueries(0)
 	End Sub
 
 	Public Overrides ReadOnly Property GraphShortFieldList() As System.Collections.ICollection
@@ -183,7 +183,7 @@ Public Class JalbeDorAdvancedQueryInfo
 		End Get
 	End Property
 
-	Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.WelvoVia.QueryFramework.IField
+	Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
 		Get
 			Return Nothing
 		End Get

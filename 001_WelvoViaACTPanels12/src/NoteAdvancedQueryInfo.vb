@@ -122,9 +122,9 @@ Public Class NoteAdvancedQueryInfo
             Dim DefaultFieldList As New System.Collections.ArrayList
 
             ' Default columns, in display order: Note Date, Note, Record Manager.
-            DefaultFieldList.Add(New ACTPanels12.ListColumn(Me.GetField(Me.BaseTable, "Note Date"), 100))
-            DefaultFieldList.Add(New ACTPanels12.ListColumn(Me.GetField(Me.BaseTable, "Note"), 100))
-            DefaultFieldList.Add(New ACTPanels12.ListColumn(Me.GetField(Me.BaseTable, "Record Manager"), 100))
+            DefaultFieldList.Add(New WelvoVia.ListColumn(Me.GetField(Me.BaseTable, "Note Date"), 100))
+            DefaultFieldList.Add(New WelvoVia.ListColumn(Me.GetField(Me.BaseTable, "Note"), 100))
+            DefaultFieldList.Add(New WelvoVia.ListColumn(Me.GetField(Me.BaseTable, "Record Manager"), 100))
 
             Return DefaultFieldList
         End Get
@@ -226,7 +226,7 @@ Public Class NoteAdvancedQueryInfo
 
                 ActionList.Add(New RightClickAction("Go To Opportunity", My.Resources.ACTOpportunity, AddressOf Me.GoToOpportunity))
 
-                ActionList.Add(New RightClickAction("Go To Group", Nothing, Nothing))
+                ActionList.Add(New RightClickAction("-", Nothing))
 
                 ActionList.Add(New RightClickAction("Delete Note", My.Resources.Delete, AddressOf mnuDeleteNote_Click))
 
@@ -254,7 +254,7 @@ Public Class NoteAdvancedQueryInfo
         Return IDs
     End Function
 
-    Private Sub mnuDeleteNote_Click(ByVal sender As System.Object, ByVal e As Act.WelvoVia.AdvancedQuery.RightClickAction.RightClickActionEventArgs)
+    Private Sub mnuDeleteNote_Click(ByVal sender As System.Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
 
         ' Nothing is loaded or deleted unless the user answers Yes.
         If MsgBox("Are you sure you want to delete these notes?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Confirm") = MsgBoxResult.Yes Then
@@ -269,7 +269,7 @@ Public Class NoteAdvancedQueryInfo
 
     End Sub
 
-    Private Sub GoToContact(ByVal sender As System.Object, ByVal e As Act.WelvoVia.AdvancedQuery.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToContact(ByVal sender As System.Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDs As List(Of Guid) = Me.GetIDs(e.SelectedObjects)
         Dim ContactIDs As New List(Of Guid)
         Dim ds As Act.Shared.Collections.IData() = Me.GetNote(IDs.ToArray())
@@ -303,7 +303,7 @@ Public Class NoteAdvancedQueryInfo
 
     End Sub
 
-    Private Sub GoToCompany(ByVal sender As System.Object, ByVal e As Act.WelvoVia.AdvancedQuery.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToCompany(ByVal sender As System.Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDs As List(Of Guid) = Me.GetIDs(e.SelectedObjects)
         Dim ContactIDs As New List(Of Guid)
         Dim ds As Act.Shared.Collections.IData() = Me.GetNote(IDs.ToArray())
@@ -334,7 +334,7 @@ Public Class NoteAdvancedQueryInfo
 
     End Sub
 
-    Private Sub GoToGroup(ByVal sender As System.Object, ByVal e As Act.WelvoVia.AdvancedQuery.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToGroup(ByVal sender As System.Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDs As List(Of Guid) = Me.GetIDs(e.SelectedObjects)
         Dim ContactIDs As New List(Of Guid)
         Dim ds As Act.Shared.Collections.IData() = Me.GetNote(IDs.ToArray())
@@ -364,7 +364,7 @@ Public Class NoteAdvancedQueryInfo
 
     End Sub
 
-    Private Sub GoToOpportunity(ByVal sender As System.Object, ByVal e As Act.WelvoVia.AdvancedQuery.RightClickAction.RightClickActionEventArgs)
+    Private Sub GoToOpportunity(ByVal sender As System.Object, ByVal e As WelvoVia.RightClickAction.RightClickActionEventArgs)
         Dim IDs As List(Of Guid) = Me.GetIDs(e.SelectedObjects)
         Dim ContactIDs As New List(Of Guid)
         Dim ds As Act.Shared.Collections.IData() = Me.GetNote(IDs.ToArray())

@@ -1,5 +1,5 @@
 Imports WelvoVia.ACTPanels12.ACTComponentController
-Imports WelvoVia.Dashboard.Fields
+Imports WelvoVia
 
 Public Class NoteInfo
     Inherits ACTEntityComponent

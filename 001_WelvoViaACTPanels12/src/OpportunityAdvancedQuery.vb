@@ -161,12 +161,12 @@ Public Class OpportunityAdvancedQuery
             Return fieldList
         End Get
     End Property
-    Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
         Get
             Return GetField(BaseTable, "Record Manager")
         End Get
     End Property
-    Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
         Get
             ' Returning Nothing means charts have no default grouping field.
             Return Nothing

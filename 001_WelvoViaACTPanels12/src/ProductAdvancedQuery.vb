@@ -139,12 +139,12 @@ Public Class ProductAdvancedQuery
             Return sf
         End Get
     End Property
-    Public Overrides ReadOnly Property DefaultGraphCategoryField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphCategoryField() As WelvoVia.IField
         Get
             Return Me.GetField(Me.BaseTable, "Record Manager")
         End Get
     End Property
-    Public Overrides ReadOnly Property DefaultGraphGroupField() As Act.Framework.IField
+    Public Overrides ReadOnly Property DefaultGraphGroupField() As WelvoVia.IField
         Get
             ' No default group field, so graphs are grouped only by the category field unless
             ' the user picks one.
@@ -207,7 +207,7 @@ Public Class ProductAdvancedQuery
     Public Overrides Sub DoubleClickAction(ByVal Component As Object)
     End Sub
 
-    Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of Act.WelvoVia.AdvancedQuery.RightClickAction)
+    Public Overrides ReadOnly Property RightClickActions(ByVal SampleData As System.Collections.ICollection) As System.Collections.Generic.List(Of WelvoVia.RightClickAction)
         Get
             Dim miActions As New List(Of RightClickAction)
             ' Navigation actions need the application UI. Without it the menu is returned

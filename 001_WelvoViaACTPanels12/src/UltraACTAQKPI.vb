@@ -494,7 +494,7 @@ Public Class UltraACTAQKPI
         Dim Title As String = "KPI Results - "
 
         If Not GroupByFields(0).QueryField Is Nothing Then
-            Table1Alias = GroupByFields(0).QueryField.QueryTable.Table.DisplayName
+            Table1Alias = GroupByFields(0).QueryField.QueryTable.Table.ProviderViewName
         Else
             Table1Alias = GroupByFields(0).Table
         End If
@@ -518,7 +518,7 @@ Public Class UltraACTAQKPI
 
         If DoFilter Then
             If Not GroupByFields(1).QueryField Is Nothing Then
-                Table2Alias = GroupByFields(1).QueryField.QueryTable.Table.DisplayName
+                Table2Alias = GroupByFields(1).QueryField.QueryTable.Table.ProviderViewName
             Else
                 Table2Alias = GroupByFields(1).Table
             End If

@@ -38,7 +38,7 @@ Public Class BlankField
         End Get
     End Property
 
-    Public Overridable ReadOnly Property Value(Obj As Object) As Object
+    Public Overridable ReadOnly Property Value(Obj As Object) As Object Implements IField.Value
         Get
             Return Nothing
         End Get

@@ -30,7 +30,7 @@ Public Class CSVPrintProvider
         If Me.PrintItems.Count > 0 Then
             Logging.WriteToLog("BeginPrint()", Logging.DiagnosticLevel.InfoLog)
             Try
-
+                If Filename <> "" AndAlso System.IO.File.Exists(Filename) Then System.IO.File.Delete(Filename)
                 For Each item As Object In Me.CurrentPrintList
                     Try
                         ' Strings in the print list are skipped. The members of item below are
@@ -102,9 +102,8 @@ Public Class CSVPrintProvider
                         If Filename <> "" Then
                             Logging.WriteToLog("Saving: " & Filename, Logging.DiagnosticLevel.InfoLog)
                             Try
-                                ' False overwrites the file. Every exported panel writes to the
-                                ' same Filename, so only the last one's data remains.
-                                Dim file As New System.IO.StreamWriter(Filename, False)
+                                ' Each exported panel is appended; the file was emptied before the first one.
+                                Dim file As New System.IO.StreamWriter(Filename, True)
                                 file.Write(builder.ToString)
                                 file.Close()
                             Catch ex As Exception

@@ -759,6 +759,7 @@ Public Class Dashboard
             ' The grid is cleared first so panels from the previous dashboard do not remain when
             ' the new file has fewer.
             Me.DashboardGrid.Reset()
+            Me.PrintOptions = New PrintOptions
             Do
                 Reader.Read()
                 If (Reader.NodeType = XmlNodeType.Element) Then
@@ -1001,7 +1002,7 @@ Public Class Dashboard
     Private Sub btnAlerts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAlerts.Click
 
         If Globals.IsAlertsInstalled Then
-            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\DalviVel\\WelvoViaAlerts\\", True)
+            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\DalviVel\WelvoViaAlerts\", True)
             If RegistryKey IsNot Nothing Then
                 Dim Path As String = RegistryKey.GetValue("InstallPath")
                 If IO.Directory.Exists(Path) Then
@@ -1101,6 +1102,7 @@ Public Class Dashboard
         End If
 
         ' Read-only files can be viewed, but Save stays disabled for them.
+        If Filename = "" Then Return
         _FileName = Filename
         HighlightOpenDash(Path.GetFileNameWithoutExtension(Filename))
         If FileIsReadonly(Filename) Then
@@ -1165,6 +1167,7 @@ Public Class Dashboard
         End If
         ' LoadSaveList highlights the previous FileName, so the highlight is redone after
         ' _FileName is updated. Setting LastOpenedDash also rewrites the global settings file.
+        If Filename = "" Then Return
         LoadSaveList() 'Refresh list because we might have saved a file to the current folder
         _FileName = Filename
         LastOpenedDash = Filename
@@ -1241,7 +1244,7 @@ Public Class Dashboard
                 Else
                     If Globals.Args("OutputToExcel") Then
                         Try
-                            Logging.WriteToLog("Printing to Excel: " & Globals.Args.ContainsKey("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
+                            Logging.WriteToLog("Printing to Excel: " & Globals.Args("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
                             System.Windows.Forms.Application.DoEvents()
 
                             Me.PrintProvider = New ExcelPrintProvider(Me.DashboardGrid)
@@ -1290,7 +1293,7 @@ Public Class Dashboard
 
     Private Sub btnListNew_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnListNew.MouseDown
 
-        If e.Button = Windows.Forms.MouseButtons.Right Then
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
             'Context menu for folders
         End If
 

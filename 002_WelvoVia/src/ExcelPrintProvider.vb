@@ -79,7 +79,7 @@ Public Class ExcelPrintProvider : Inherits WelvoVia.PrintProvider
 										Excel.ExportListViewToExcel(CType(Item.DisplayStyle, UltraList).List, Item.Title, Not Me.ShowTotalsAtBottom, _Filename = "")
 
 									ElseIf Item.displaystyle.GetType.BaseType Is GetType(UltraKPIControl) OrElse Item.DisplayStyle.GetType Is GetType(UltraKPIControl) Then
-										Excel.ExportListViewToExcel(CType(Item.DisplayStyle, UltraKPIControl).List, Item.Title, Not Me.ShowTotalsAtBottom, _Filename = "")
+										Excel.ExportListViewToExcel(CType(Item.DisplayStyle, UltraKPIControl).grdList, Item.Title, Not Me.ShowTotalsAtBottom, _Filename = "")
 
 									ElseIf Item.DisplayStyle.GetType.BaseType Is GetType(KPIControl) OrElse Item.DisplayStyle.GetType Is GetType(KPIControl) Then
 										Excel.ExportListViewToExcel(CType(Item.DisplayStyle, KPIControl).lstList, Item.Title, Not Me.ShowTotalsAtBottom, _Filename = "")

@@ -664,7 +664,7 @@ Ugly:
     Private Function GetValue(ByVal Item As Object, ByVal Field As IField) As String
         Dim Result As String = ""
         If Field IsNot Nothing Then
-            Dim Value As Object = Field.Item(Item)
+            Dim Value As Object = Field.Value(Item)
             If Value IsNot Nothing Then
                 Result = Value.ToString
             End If
@@ -1114,7 +1114,7 @@ Ugly:
     ''' Overridable so derived classes can order the category keys; the list holds string keys.
     ''' </summary>
     Protected Overridable Sub CategorySort(ByVal list As ArrayList)
-        list.Sort(New GraphSort(Me.Component, Me.GroupField, SortOrder.Ascending))
+        list.Sort(New GraphSort(Me.Component, Me.CategoryField, SortOrder.Ascending))
     End Sub
 
 End Class

@@ -38,9 +38,9 @@ Public Class GraphPreferencesControl
         End Get
     End Property
     Private Sub GraphPreferences_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        cboCategory.DisplayMember = "DiplayName"
-        cboGroup.DisplayMember = "DiplayName"
-        cboValue.DisplayMember = "DiplayName"
+        cboCategory.DisplayMember = "DisplayName"
+        cboGroup.DisplayMember = "DisplayName"
+        cboValue.DisplayMember = "DisplayName"
 
         ' With the parameterless constructor Component stays Nothing, and the panel loads no
         ' settings.
@@ -70,7 +70,7 @@ Public Class GraphPreferencesControl
             ElseIf ParentGraphControl.GraphType = GraphControl.GraphTypes.Pie Then
                 optPieGraph.Checked = True
             ElseIf ParentGraphControl.GraphType = GraphControl.GraphTypes.Donut Then
-                ' Donut has no button of its own and is shown as Pie.
+                ' Donut has no button of its own and is shown as Pie; the Pie handler keeps it a Donut.
                 optPieGraph.Checked = True
             ElseIf ParentGraphControl.GraphType = GraphControl.GraphTypes.Funnel Then
                 optFunnelGraph.Checked = True
@@ -344,7 +344,7 @@ Public Class GraphPreferencesControl
             picPreview.Image = My.Resources.SingleBars
             grpTarget.Enabled = True
         ElseIf optPieGraph.Checked Then
-            ParentGraphControl.GraphType = GraphControl.GraphTypes.Pie
+            If ParentGraphControl.GraphType <> GraphControl.GraphTypes.Donut Then ParentGraphControl.GraphType = GraphControl.GraphTypes.Pie
             cboGroup.Enabled = True
             picPreview.Image = My.Resources.SinglePie
             grpTarget.Enabled = False
@@ -413,7 +413,7 @@ Public Class GraphPreferencesControl
         ' The four palettes (indices 0 to 3) live in Globals, not on this chart. The selector
         ' edits copies, and they are written back only on OK.
         For i As Integer = 0 To 3
-            ColorSelector.ColorPallet(i) = Globals.ColorPallets(i)
+            ColorSelector.Colors(i) = Globals.ColorPallets(i)
         Next
 
         If ColorSelector.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -422,7 +422,7 @@ Public Class GraphPreferencesControl
             If ColorSelector.IsDirty OrElse ParentGraphControl.ColorPalletIndex <> ColorSelector.SelectedIndex Then
                 'Update the color pallet array
                 For i As Integer = 0 To 3
-                    Globals.ColorPallets(i) = ColorSelector.ColorPallet(i)
+                    Globals.ColorPallets(i) = ColorSelector.Colors(i)
                 Next
 
                 'Update the graph for the new color pallet

@@ -229,7 +229,7 @@ Public Class HTMLPrintProvider
                     If PrintItem.displaystyle.GetType.BaseType Is GetType(UltraList) OrElse PrintItem.DisplayStyle.GetType Is GetType(UltraList) Then
                         List = CType(PrintItem.DisplayStyle, UltraList).List
                     ElseIf PrintItem.displaystyle.GetType.BaseType Is GetType(UltraKPIControl) OrElse PrintItem.DisplayStyle.GetType Is GetType(UltraKPIControl) Then
-                        List = CType(PrintItem.DisplayStyle, UltraKPIControl).List
+                        List = CType(PrintItem.DisplayStyle, UltraKPIControl).grdList
                     ElseIf PrintItem.displaystyle.GetType.BaseType Is GetType(GraphControl) OrElse PrintItem.displaystyle.GetType Is GetType(GraphControl) Then
                         ' Charts are always rendered at 800 by 500.
                         Chart = (CType(PrintItem.DisplayStyle, GraphControl)).GetChartImage(800, 500, PrintOptions)

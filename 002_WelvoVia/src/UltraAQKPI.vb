@@ -140,22 +140,22 @@ Public Class UltraAQKPI
             column.Header.Appearance.TextHAlign = Infragistics.Win.HAlign.Left
 
             Select Case columnField.DataType
-                Case Field.DataTypes.Date
+                Case IField.DataTypes.Date
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.Date
-                Case Field.DataTypes.DateTime
+                Case IField.DataTypes.DateTime
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.DateTime
-                Case Field.DataTypes.Link 'HyperLink
+                Case IField.DataTypes.Link 'HyperLink
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.URL
-                Case Field.DataTypes.Number
+                Case IField.DataTypes.Number
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.Integer
                     column.Header.Appearance.TextHAlign = Infragistics.Win.HAlign.Right
                     column.Format = "#,##0"
                     column.CellAppearance.TextHAlign = Infragistics.Win.HAlign.Right
-                Case Field.DataTypes.DecimalNumber
+                Case IField.DataTypes.DecimalNumber
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.Double
                     column.CellAppearance.TextHAlign = Infragistics.Win.HAlign.Right
                     column.Header.Appearance.TextHAlign = Infragistics.Win.HAlign.Right
-                Case Field.DataTypes.Currency
+                Case IField.DataTypes.Currency
                     Dim numberFormat As Globalization.NumberFormatInfo = _
                     Globalization.NumberFormatInfo.CurrentInfo
                     ' Only currency patterns 0 to 3 are handled (symbol before or after, with or
@@ -176,9 +176,9 @@ Public Class UltraAQKPI
                     column.Header.Appearance.TextHAlign = Infragistics.Win.HAlign.Right
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.Currency
 
-                Case Field.DataTypes.Text
+                Case IField.DataTypes.Text
                     column.CellMultiLine = Infragistics.Win.DefaultableBoolean.True
-                Case Field.DataTypes.Bool
+                Case IField.DataTypes.Bool
                     column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.CheckBox
                 End Select
 

@@ -590,7 +590,7 @@ Public Class UltraList
                 ' The menu is rebuilt on every right-click, from the actions the component returns
                 ' for the current selection.
                 ContextMenu1.Items.Clear()
-                Dim rcal As List(Of RightClickAction) = ParentPanel.Component.Item(SelectedItems)
+                Dim rcal As List(Of RightClickAction) = ParentPanel.Component.RightClickActions(SelectedItems)
                 If ParentPanel.Component IsNot Nothing AndAlso rcal IsNot Nothing Then
                     ' Create menu items for each matching right-click action
                     For Each rc In rcal

@@ -1,0 +1,325 @@
+Imports System.Reflection
+Imports System.Xml
+Imports System.Windows.Forms
+Imports WelvoVia.ACTPanels12
+Imports Act.WelvoVia.QueryFramework
+
+''' <summary>
+''' Logs on to a fresh copy of the ACT! demo database and loads the panels plug-in the way the
+''' dashboard does: PluginController reads out/Plugins, ACTDriver.Init takes the framework from
+''' Globals.Args.
+''' </summary>
+Public Class PanelsFixture
+    Implements IDisposable
+
+    Public Shared ReadOnly PluginsDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plugins")
+    Public ReadOnly Framework As Act.Framework.ActFramework
+    Public ReadOnly Controller As WelvoVia.PluginController
+    Private ReadOnly DbFile As String
+
+    Shared Sub New()
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolvePlugin
+    End Sub
+
+    ' The plug-in lives in out/Plugins; the test assembly binds to the copy PluginController loaded.
+    Private Shared Function ResolvePlugin(ByVal sender As Object, ByVal e As ResolveEventArgs) As Assembly
+        Dim file As String = Path.Combine(PluginsDir, New AssemblyName(e.Name).Name & ".dll")
+        If IO.File.Exists(file) Then Return Assembly.LoadFrom(file)
+        Return Nothing
+    End Function
+
+    Public Sub New()
+        DbFile = Path.Combine(Path.GetTempPath(), "panels-" & Guid.NewGuid.ToString("N") & ".db")
+        Framework = New Act.Framework.ActFramework()
+        Framework.LogOn(DbFile, "Chris Huffman", "")
+        WelvoVia.Globals.Args.Clear()
+        WelvoVia.Globals.Args("ActFramework") = Framework
+        Controller = WelvoVia.Globals.Plugins
+        If Controller.GetComponentTypes().Count = 0 Then
+            Controller.LoadPanelTypes()
+        Else
+            UseFramework()
+        End If
+    End Sub
+
+    ' The plug-in was loaded by an earlier fixture: hand it this framework as ACTDriver.Init does.
+    ' (A method of its own, so the plug-in assembly is bound only after AssemblyResolve is hooked.)
+    Private Sub UseFramework()
+        ACTPanels12.Globals.SetACTApp(Framework)
+    End Sub
+
+    ''' <summary>A new instance of the component type PluginController registered under that class name.</summary>
+    Public Function NewComponent(Of T)() As T
+        For Each type As Type In Controller.GetComponentTypes()
+            If type.Name = GetType(T).Name Then Return CType(Activator.CreateInstance(type), T)
+        Next
+        Throw New InvalidOperationException(GetType(T).Name & " was not registered by PluginController")
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ACTPanels12.Globals.DisposeQueryEngine()
+        Framework.LogOff()
+        Try
+            File.Delete(DbFile)
+        Catch
+        End Try
+    End Sub
+End Class
+
+Public Class PanelsTests
+    Implements IClassFixture(Of PanelsFixture)
+
+    Private ReadOnly Fx As PanelsFixture
+
+    Public Sub New(ByVal fixture As PanelsFixture)
+        Fx = fixture
+    End Sub
+
+    Private Shared Function Ids(ByVal records As ICollection, ByVal getId As Func(Of Object, Object)) As List(Of String)
+        Dim list As New List(Of String)
+        If records IsNot Nothing Then
+            For Each r As Object In records
+                list.Add(getId(r).ToString.ToLowerInvariant)
+            Next
+        End If
+        list.Sort()
+        Return list
+    End Function
+
+    Private Shared Function Serialize(ByVal c As WelvoVia.IDataComponent) As String
+        Dim sb As New Text.StringBuilder
+        Using xw As XmlWriter = XmlWriter.Create(sb, New XmlWriterSettings With {.OmitXmlDeclaration = True})
+            c.Serialize(xw)
+        End Using
+        Return sb.ToString
+    End Function
+
+    <Fact>
+    Public Sub PluginControllerRegistersTheDriverComponentsAndStyles()
+        Dim names As New List(Of String)
+        For Each t As Type In Fx.Controller.GetComponentTypes()
+            names.Add(t.Name)
+        Next
+        Assert.Contains("OpportunityInfo", names)
+        Assert.Contains("ContactAdvancedQuery", names)
+        Assert.Contains("SyncInfo", names)
+        Assert.Same(Fx.Framework, ACTPanels12.Globals.ACTApp)
+        Assert.Equal("ACT Panel", Fx.Controller.GetPanelName(Fx.Controller.GetPanelType("ACT Panel")))
+    End Sub
+
+    ' Each row: component, base query, table, field, operator, value -> the demo rows it selects.
+    <Theory>
+    <InlineData("CompanyAdvancedQueryInfo", "Companies", "COMPANY", "City", "Equals", "Seattle", "20000000-0000-0000-0000-000000000001")>
+    <InlineData("ContactAdvancedQuery", "Contacts", "CONTACT", "State", "Equals", "CO", "30000000-0000-0000-0000-000000000007,30000000-0000-0000-0000-000000000008,30000000-0000-0000-0000-000000000009")>
+    <InlineData("GroupAdvancedQueryInfo", "Groups", "GROUP", "Group Name", "Equals", "Newsletter", "40000000-0000-0000-0000-000000000002")>
+    <InlineData("OpportunityAdvancedQuery", "Opportunities", "OPPORTUNITY", "Competitor", "Equals", "Globex", "50000000-0000-0000-0000-000000000003,50000000-0000-0000-0000-000000000004")>
+    <InlineData("ActivityAdvancedQueryInfo", "Activities", "ACTIVITY", "Activity Type", "Equals", "Meeting", "60000000-0000-0000-0000-000000000002,60000000-0000-0000-0000-000000000005,60000000-0000-0000-0000-000000000008")>
+    <InlineData("HistoryAdvancedQuery", "Histories", "HISTORY", "Result", "Equals", "Left Message", "70000000-0000-0000-0000-000000000007")>
+    <InlineData("NoteAdvancedQueryInfo", "Notes", "NOTE", "Note", "Contains", "budget", "80000000-0000-0000-0000-000000000003,80000000-0000-0000-0000-000000000007")>
+    Public Sub AdvancedQueryOfEachBaseTableReturnsTheRowsItsCriteriaSelect(ByVal component As String, ByVal baseQuery As String, ByVal table As String, ByVal field As String, ByVal op As String, ByVal value As String, ByVal expected As String)
+        Dim type As Type = Nothing
+        For Each t As Type In Fx.Controller.GetComponentTypes()
+            If t.Name = component Then type = t
+        Next
+        Dim aq As AdvancedQueryInfo = CType(Activator.CreateInstance(type), AdvancedQueryInfo)
+        Using frm As Form = aq.PropertiesForm   ' loads the component's base queries
+        End Using
+        Dim engine As QueryEngine = ACTPanels12.Globals.QueryEngine
+        aq.QueryItems.BaseQuery = engine.BaseQueries.Find(Function(q) q.Name = baseQuery)
+        Dim tbl As Table = engine.TableController.GetTable(table)
+        aq.QueryItems.Add(New QueryItem With {.Index = 0, .Table = New QueryTable With {.Table = tbl, .TableAlias = table}, .Field = tbl.GetField(field), .Operator = engine.Operators.Find(Function(o) o.Name = op), .Value = value})
+
+        Dim rows As ICollection = aq.Components
+        Assert.Equal(expected.ToLowerInvariant.Split(","c).OrderBy(Function(s) s).ToList, Ids(rows, Function(r) CType(r, DataRow)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ContactQueryGoToCompanyMakesTheRowsCompanyCurrentInAct()
+        Dim app As New Act.UI.ActApplication(Fx.Framework)
+        ACTPanels12.Globals.SetACTUI(app)
+        Try
+            Dim aq As ContactAdvancedQuery = Fx.NewComponent(Of ContactAdvancedQuery)()
+            Using frm As Form = aq.PropertiesForm
+            End Using
+            Dim engine As QueryEngine = ACTPanels12.Globals.QueryEngine
+            aq.QueryItems.BaseQuery = engine.BaseQueries.Find(Function(q) q.Name = "Contacts")
+            Dim tbl As Table = engine.TableController.GetTable("CONTACT")
+            aq.QueryItems.Add(New QueryItem With {.Index = 0, .Table = New QueryTable With {.Table = tbl, .TableAlias = "CONTACT"}, .Field = tbl.GetField("Last Name"), .Operator = engine.Operators.Find(Function(o) o.Name = "Equals"), .Value = "Davolio"})
+            Dim items As New List(Of ListViewItem)
+            For Each row As DataRow In aq.Components
+                items.Add(New ListViewItem With {.Tag = row})
+            Next
+            Dim action As WelvoVia.RightClickAction = aq.RightClickActions(items).Find(Function(a) a.Name = "Go To Company")
+            action.Handler.Invoke(Nothing, New WelvoVia.RightClickAction.RightClickActionEventArgs(action.Name, items))
+            Dim current As Act.Framework.Companies.CompanyList = app.ApplicationState.CurrentCompanyList
+            Assert.Equal(1, current.Count)
+            Assert.Equal(New Guid("20000000-0000-0000-0000-000000000001"), CType(current(0), Act.Framework.Companies.Company).ID)
+        Finally
+            ACTPanels12.Globals.SetACTUI(Nothing)
+            app.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RelationshipQueryListsRelationshipColumns()
+        Dim aq As ContactAdvancedQuery = Fx.NewComponent(Of ContactAdvancedQuery)()
+        Using frm As Form = aq.PropertiesForm
+        End Using
+        aq.QueryItems.BaseQuery = ACTPanels12.Globals.QueryEngine.BaseQueries.Find(Function(q) q.Name = "Contacts with Relationships")
+        Dim first As WelvoVia.ListColumn = aq.DefaultFields.Cast(Of WelvoVia.ListColumn)().First()
+        Assert.Equal("Relationship From", first.Field.DisplayName)
+    End Sub
+
+    <Fact>
+    Public Sub ProductFieldsReachTheContactOfTheirOpportunity()
+        Dim products As ICollection = Fx.NewComponent(Of ProductInfo)().Components
+        Dim product As Object = products.Cast(Of Object)().First()
+        Dim contact As Object = ACTComponentController.GetSubComponent(Nothing, product, ACTPanels12.Globals.ComponentTypes.Contact, "", Nothing)
+        Dim opp As Act.Framework.Opportunities.Opportunity = CType(product, Act.Framework.Opportunities.OpportunityProduct).GetOpportunities(Nothing)(0)
+        Assert.IsType(Of Act.Framework.Contacts.Contact)(contact)
+        Assert.Equal(CType(opp.GetContacts(Nothing)(0), Act.Framework.Contacts.Contact).ID, CType(contact, Act.Framework.Contacts.Contact).ID)
+    End Sub
+
+    <Fact>
+    Public Sub ManualQueryListsTheRowsOfItsSql()
+        Dim c As CustomOLEDBInfo = Fx.NewComponent(Of CustomOLEDBInfo)()
+        c.SQL = "SELECT COMPANYID, COMPANY FROM COMPANY WHERE STATE = 'CO'"
+        Dim rows As ICollection = c.Components
+        Assert.Equal(1, rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub OpportunityFiltersSelectByStatusStageUserAndDate()
+        Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
+        c.DateFromText = ""
+        c.ShowOpen = True
+        c.Process = "Standard Sales"
+        c.Stages = New String() {"Proposal", "Qualify"}
+        ' Open opportunities of Standard Sales at Proposal or Qualify: 1, 3 and 8.
+        Assert.Equal(New List(Of String) From {"50000000-0000-0000-0000-000000000001", "50000000-0000-0000-0000-000000000003", "50000000-0000-0000-0000-000000000008"},
+                     Ids(c.Components, Function(o) CType(o, Act.Framework.Opportunities.Opportunity).ID))
+        c.UserNames = New String() {"Allison Mikola"}
+        c.DateToText = Date.Today.AddDays(30).ToString("yyyy-MM-dd")
+        ' Of those, Allison's closing within 30 days: 8 (5 days) but not 3 (45 days).
+        Assert.Equal(New List(Of String) From {"50000000-0000-0000-0000-000000000008"},
+                     Ids(c.Components, Function(o) CType(o, Act.Framework.Opportunities.Opportunity).ID))
+    End Sub
+
+    <Fact>
+    Public Sub OpportunityKpisArePerManager()
+        Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
+        c.DateFromText = ""
+        c.ShowOpen = True : c.ShowWon = True : c.ShowLost = True
+        Dim byName As New Dictionary(Of String, KPI)
+        For Each k As KPI In c.KPIs
+            byName(k.Name) = k
+        Next
+        Dim count As KPI.KPIReturnSet = byName("# Won Opps").GetValues(c)
+        Assert.Equal(1.0, count.Values("Chris Huffman"))
+        Assert.Equal(1.0, count.Values("Jordan Reyes"))
+        Assert.Equal(0.0, count.Values("Allison Mikola"))
+        ' Allison won none of her three; Jordan won one of his two.
+        Dim ratio As KPI.KPIReturnSet = byName("Winning Ratio").GetValues(c)
+        Assert.Equal(0.0, ratio.Values("Allison Mikola"))
+        Assert.True(ratio.Values("Jordan Reyes") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub NoteListsTheNotesOfItsDateRange()
+        Dim c As NoteInfo = Fx.NewComponent(Of NoteInfo)()
+        c.DateFromText = Date.Today.AddDays(-13).ToString("yyyy-MM-dd")
+        ' Notes of the last 13 days: 2 (12 days), 3 (8 days), 5 (5 days).
+        Assert.Equal(New List(Of String) From {"80000000-0000-0000-0000-000000000002", "80000000-0000-0000-0000-000000000003", "80000000-0000-0000-0000-000000000005"},
+                     Ids(c.Components, Function(n) CType(n, Act.Framework.Notes.Note).ID))
+    End Sub
+
+    <Fact>
+    Public Sub InfoComponentsListTheirRecords()
+        Assert.Equal(9, Fx.NewComponent(Of ActivityInfo)().Components.Count)
+        Assert.Equal(4, Fx.NewComponent(Of CompanyInfo)().Components.Count)
+        Assert.Equal(9, Fx.NewComponent(Of ContactQueryInfo)().Components.Count)
+        Assert.Equal(3, Fx.NewComponent(Of GroupQueryInfo)().Components.Count)
+        Assert.Equal(9, Fx.NewComponent(Of HistoryInfo)().Components.Count)
+        Assert.Equal(12, Fx.NewComponent(Of ProductInfo)().Components.Count)
+        Assert.Equal(4, Fx.NewComponent(Of UserInfo)().Components.Count)
+        Dim users As UserInfo = Fx.NewComponent(Of UserInfo)()
+        users.UserNames = New String() {"Sam Patel"}
+        Dim sam As Object = users.Components(0)
+        Dim status As WelvoVia.IField = ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.User, ACTComponentController.FieldNameType.DisplayName, "User Name")
+        Assert.Equal("Sam Patel", status.Value(sam))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFieldsMovesTheDatesOfTheRecordsItIsGiven()
+        Dim ids As Guid() = {New Guid("50000000-0000-0000-0000-000000000006"), New Guid("50000000-0000-0000-0000-000000000007")}
+        Dim before As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
+        Dim oldDates As New List(Of Date)
+        For Each o As Act.Framework.Opportunities.Opportunity In before
+            oldDates.Add(o.EstimatedCloseDate)
+        Next
+        Using uf As New UpdateFields
+            uf.Objects = New ArrayList(CType(before, ICollection))
+            uf.Show()
+            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+            Dim ctl = Function(n As String) CType(GetType(UpdateFields).GetProperty(n, flags).GetValue(uf, Nothing), Control)
+            Dim fields As ListBox = CType(ctl("lstFields"), ListBox)
+            For Each fd As Act.Framework.ComponentModel.DBFieldDescriptor In fields.Items
+                If fd.DisplayName = "Estimated Close Date" Then fields.SelectedItem = fd
+            Next
+            CType(ctl("optRelative"), RadioButton).Checked = True
+            CType(ctl("optDay"), RadioButton).Checked = True
+            ctl("txtAmount").Text = "5"
+            GetType(UpdateFields).GetMethod("btnOK_Click", flags).Invoke(uf, New Object() {Nothing, EventArgs.Empty})
+        End Using
+        Dim after As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
+        For i As Integer = 0 To 1
+            Assert.Equal(oldDates(i).AddDays(5), CType(after(i), Act.Framework.Opportunities.Opportunity).EstimatedCloseDate)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PanelWithItsListColumnsComesBackFromTheDashboardLayout()
+        Dim grid As New WelvoVia.DashboardGrid
+        Dim panel As New ACTPanel
+        grid.AddStrip().Panel(0) = panel
+        Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
+        c.DateFromText = ""
+        c.ShowOpen = True
+        panel.Component = c
+        Dim list As New ACTUltraListControl
+        panel.DisplayStyle = list
+        list.Columns.Add(New WelvoVia.ListColumn(ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.Contact, ACTComponentController.FieldNameType.DisplayName, "City"), 80))
+        panel.BeginRefreshData()
+        Dim names = Function(l As WelvoVia.UltraList) l.Columns.Cast(Of WelvoVia.ListColumn)().Select(Function(col) col.Field.Name).ToList()
+        Dim saved As List(Of String) = names(list)
+
+        Dim sb As New Text.StringBuilder
+        Using xw As XmlWriter = XmlWriter.Create(sb, New XmlWriterSettings With {.OmitXmlDeclaration = True})
+            grid.Serialize(xw)
+        End Using
+        Dim loaded As New WelvoVia.DashboardGrid
+        Using reader As XmlReader = XmlReader.Create(New StringReader(sb.ToString))
+            reader.MoveToContent()
+            loaded.Deserialize(reader)
+        End Using
+        Dim back As WelvoVia.BasePanel = loaded.GetStrip(0).Panel(0)
+        Assert.IsType(Of ACTPanel)(back)
+        Assert.Equal(Serialize(c), Serialize(back.Component))
+        Assert.Equal(saved, names(CType(back.DisplayStyle, WelvoVia.UltraList)))
+    End Sub
+
+    <Fact>
+    Public Sub OpportunityFiltersComeBackTheSameFromTheirXml()
+        Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
+        c.ShowWon = True
+        c.Process = "Standard Sales"
+        c.Stages = New String() {"Close"}
+        c.UserNames = New String() {"Jordan Reyes"}
+        c.GroupID = "40000000-0000-0000-0000-000000000001"
+        c.DateToText = "Today"
+        Dim saved As String = Serialize(c)
+        Dim copy As OpportunityInfo = CType(c.Clone(), OpportunityInfo)
+        Assert.Equal(saved, Serialize(copy))
+        Assert.Equal(New String() {"Close"}, copy.Stages)
+    End Sub
+End Class
