@@ -96,8 +96,23 @@ Public Module Globals
         _ACTUI = CType(o, Act.UI.ActApplication)
     End Sub
 
-    ''' <summary>The custom-tables product (WelvoVia Designer); Nothing while it is not installed.</summary>
+    Private _Designer As Object
+
+    ''' <summary>The custom-tables product (WelvoVia Designer), found among the host's add-ins in the
+    ''' arguments; Nothing while it is not installed.</summary>
     Public Property Designer() As Object
+        Get
+            If _Designer Is Nothing Then
+                For Each o As Object In WelvoVia.Globals.Args.Values
+                    If o IsNot Nothing AndAlso o.GetType.FullName = "WelvoVia.Designer.DesignerAddIn" Then _Designer = o.Designer
+                Next
+            End If
+            Return _Designer
+        End Get
+        Set(ByVal Value As Object)
+            _Designer = Value
+        End Set
+    End Property
 
     ''' <summary>True when the loaded ACT! framework is the 12.x this plug-in is built for.</summary>
     Public ReadOnly Property IsVersionAllowed() As Boolean

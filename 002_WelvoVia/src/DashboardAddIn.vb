@@ -13,7 +13,12 @@ Public Class DashboardAddIn
             If i > 0 Then Globals.Args(Arg.Substring(0, i)) = Arg.Substring(i + 1)
         Next
         Globals.Args("ActApplication") = application
-        If application IsNot Nothing Then Globals.Args("ActFramework") = application.ActFramework
+        If application IsNot Nothing Then
+            Globals.Args("ActFramework") = application.ActFramework
+            For Each AddIn As Act.UI.IPlugin In application.PlugIns
+                If AddIn IsNot Me Then Globals.Args(AddIn.GetType.FullName) = AddIn
+            Next
+        End If
         Globals.Plugins.LoadPanelTypes()
     End Sub
 

@@ -116,6 +116,7 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             If list Is Nothing Then
                 bands.Clear()
+                bands.Add(New UltraGridBand(DisplayLayout, ""))
                 _selected.Rows.List.Clear()
                 _activeRow = Nothing
                 InvalidateRows()

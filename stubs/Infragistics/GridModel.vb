@@ -140,6 +140,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend Sub New(grid As UltraGridBase)
             _grid = grid
             _override.Layout = Me
+            Bands.List.Add(New UltraGridBand(Me, ""))   ' like the library, band 0 exists before any binding
         End Sub
         Public ReadOnly Property Grid As UltraGridBase
         Public ReadOnly Property Bands As New BandsCollection

@@ -39,18 +39,24 @@ Namespace ActHost
             End Try
 
             Dim app As New ActApplication(framework)
-            Dim plugins As New List(Of IPlugin)
+            Dim plugins = app.PlugIns
             For Each file In Directory.GetFiles(folder, "*.dll").OrderBy(Function(f) f)
                 For Each t In PluginTypes(file)
                     Try
-                        Dim plugin = CType(Activator.CreateInstance(t), IPlugin)
-                        plugin.OnLoad(app)
-                        plugins.Add(plugin)
-                        Console.WriteLine("ActHost: loaded add-in " & t.FullName)
+                        plugins.Add(CType(Activator.CreateInstance(t), IPlugin))
                     Catch ex As Exception
                         Console.Error.WriteLine("ActHost: add-in " & t.FullName & " failed to load: " & ex.ToString())
                     End Try
                 Next
+            Next
+            For Each plugin In plugins.ToArray()
+                Try
+                    plugin.OnLoad(app)
+                    Console.WriteLine("ActHost: loaded add-in " & plugin.GetType().FullName)
+                Catch ex As Exception
+                    plugins.Remove(plugin)
+                    Console.Error.WriteLine("ActHost: add-in " & plugin.GetType().FullName & " failed to load: " & ex.ToString())
+                End Try
             Next
             app.OnAfterLogon()
 

@@ -124,6 +124,9 @@ Namespace Act.UI
         End Sub
 
 #Region "Public surface"
+        ''' <summary>The add-ins the host program has loaded into this window.</summary>
+        Public ReadOnly Property PlugIns As New List(Of IPlugin)
+
         Public ReadOnly Property ActFramework As ActFramework
             Get
                 Return _framework
