@@ -413,14 +413,15 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
     End Class
 
-    Public Class ColumnEnumerator
+    ''' <summary>An enumerator over a snapshot of the items, typed for the callers' For Each.</summary>
+    Public MustInherit Class TypedEnumerator(Of T)
         Implements IEnumerator
-        Private ReadOnly _items As List(Of UltraGridColumn)
+        Private ReadOnly _items As List(Of T)
         Private _pos As Integer = -1
-        Friend Sub New(items As IEnumerable(Of UltraGridColumn))
+        Friend Sub New(items As IEnumerable(Of T))
             _items = items.ToList()
         End Sub
-        Public ReadOnly Property Current As UltraGridColumn
+        Public ReadOnly Property Current As T
             Get
                 Return _items(_pos)
             End Get
@@ -436,6 +437,13 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
         Public Sub Reset() Implements IEnumerator.Reset
             _pos = -1
+        End Sub
+    End Class
+
+    Public Class ColumnEnumerator
+        Inherits TypedEnumerator(Of UltraGridColumn)
+        Friend Sub New(items As IEnumerable(Of UltraGridColumn))
+            MyBase.New(items)
         End Sub
     End Class
 
@@ -1005,28 +1013,9 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
     Public Class RowEnumerator
-        Implements IEnumerator
-        Private ReadOnly _items As List(Of UltraGridRow)
-        Private _pos As Integer = -1
+        Inherits TypedEnumerator(Of UltraGridRow)
         Friend Sub New(items As IEnumerable(Of UltraGridRow))
-            _items = items.ToList()
-        End Sub
-        Public ReadOnly Property Current As UltraGridRow
-            Get
-                Return _items(_pos)
-            End Get
-        End Property
-        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
-            Get
-                Return Current
-            End Get
-        End Property
-        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-            _pos += 1
-            Return _pos < _items.Count
-        End Function
-        Public Sub Reset() Implements IEnumerator.Reset
-            _pos = -1
+            MyBase.New(items)
         End Sub
     End Class
 
