@@ -166,6 +166,7 @@ Public Class ACTDriver
             ' from the bar.
             barGroup.Container = Nothing
             uExpBar.Controls.Remove(CC)
+            uExpBar.Groups.Remove(barGroup)
             barGroup = Nothing
             CC = Nothing
         Catch

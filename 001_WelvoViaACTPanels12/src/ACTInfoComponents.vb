@@ -109,8 +109,13 @@ Public MustInherit Class ACTRecordListInfo
         Dim ids As New List(Of Guid)
         For Each itm As ListViewItem In e.SelectedObjects
             If itm.Tag Is Nothing Then Continue For
-            Dim contact As Object = GetSubComponent(Nothing, itm.Tag, Globals.ComponentTypes.Contact, "", Nothing)
-            If TypeOf contact Is Act.Framework.Contacts.Contact AndAlso Not ids.Contains(CType(contact, Act.Framework.Contacts.Contact).ID) Then ids.Add(CType(contact, Act.Framework.Contacts.Contact).ID)
+            ' A group goes to its members, a company to the contacts working for it.
+            Dim contacts As IEnumerable = {GetSubComponent(Nothing, itm.Tag, Globals.ComponentTypes.Contact, "", Nothing)}
+            If TypeOf itm.Tag Is Act.Framework.Groups.Group Then contacts = CType(itm.Tag, Act.Framework.Groups.Group).GetContacts(Nothing)
+            If TypeOf itm.Tag Is Act.Framework.Companies.Company Then contacts = Globals.ACTApp.Contacts.GetContactsByID(Nothing, GetIDs("SELECT CONTACTID FROM CONTACT")).Where(Function(c) c.CompanyID = CType(itm.Tag, Act.Framework.Companies.Company).ID)
+            For Each contact As Object In contacts
+                If TypeOf contact Is Act.Framework.Contacts.Contact AndAlso Not ids.Contains(CType(contact, Act.Framework.Contacts.Contact).ID) Then ids.Add(CType(contact, Act.Framework.Contacts.Contact).ID)
+            Next
         Next
         If ids.Count = 0 OrElse Globals.ACTUI Is Nothing Then Exit Sub
         Dim list As Act.Framework.Contacts.ContactList = Globals.ACTApp.Contacts.GetContactsByID(Nothing, ids.ToArray)

@@ -54,10 +54,10 @@ Partial Public Class ACTUltraListControl
                         ' If no component matches, the details panel keeps its current
                         ' contact.
                         If Not ptrCurrent Is Nothing Then
-                            cDetailsPanel.SetContact(CType(ACTComponentController.GetSubComponent(Nothing, ptrCurrent, Globals.ComponentTypes.Contact, "Contact", Nothing), Act.Framework.Contacts.Contact))
+                            cDetailsPanel.SetContact(TryCast(ACTComponentController.GetSubComponent(Nothing, ptrCurrent, Globals.ComponentTypes.Contact, "Contact", Nothing), Act.Framework.Contacts.Contact))
                         End If
                     Else
-                        cDetailsPanel.SetContact(CType(ACTComponentController.GetSubComponent(Nothing, CType(grdData.Selected.Rows(0).ListObject, Object), Globals.ComponentTypes.Contact, "Contact", Nothing), Act.Framework.Contacts.Contact))
+                        cDetailsPanel.SetContact(TryCast(ACTComponentController.GetSubComponent(Nothing, CType(grdData.Selected.Rows(0).ListObject, Object), Globals.ComponentTypes.Contact, "Contact", Nothing), Act.Framework.Contacts.Contact))
                     End If
                 End If
             End If

@@ -24,7 +24,7 @@ Public Class LeftNavControl
         Try
             If Globals.HasDashboardForm Then
                 Dim dash As WelvoVia.Dashboard = Globals.DashboardForm.Dashboard1
-                If dash IsNot Nothing AndAlso Not String.IsNullOrEmpty(dash.StartupDash) Then text = "Dashboard: " & dash.StartupDash
+                If dash IsNot Nothing AndAlso Not String.IsNullOrEmpty(dash.Title) Then text = "Dashboard: " & dash.Title
             End If
         Catch ex As Exception
             Logging.WriteToLog("Could not read the dashboard name.", Logging.DiagnosticLevel.WarningLog, ex)

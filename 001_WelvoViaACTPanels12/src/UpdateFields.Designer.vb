@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class UpdateFields
-    Inherits WelvoVia.ACTPanels12.BaseDialog
+    Inherits WelvoVia.BaseDialog
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

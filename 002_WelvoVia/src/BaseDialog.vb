@@ -4,11 +4,11 @@ Public Class BaseDialog
 
     Private pnlTitle As Panel
     Private lblTitle As Label
-    Friend WithEvents Panel2 As Panel
-    Friend WithEvents pnlMain As Panel
-    Friend WithEvents btnOK As Button
-    Friend WithEvents btnCancel As Button
-    Friend WithEvents GroupBox1 As GroupBox
+    Protected Friend WithEvents Panel2 As Panel
+    Protected Friend WithEvents pnlMain As Panel
+    Protected Friend WithEvents btnOK As Button
+    Protected Friend WithEvents btnCancel As Button
+    Protected Friend WithEvents GroupBox1 As GroupBox
 
     Public Sub New()
         Me.SuspendLayout()

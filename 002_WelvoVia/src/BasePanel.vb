@@ -222,6 +222,7 @@ Public Class BasePanel
     ''' <summary>Reads the component's records and hands them to the display style.</summary>
     Public Sub BeginRefreshData(Optional ByVal UseCurrentData As Boolean = False)
         RaiseEvent BeginningRefresh(Me, EventArgs.Empty)
+        RightHeaderText = "    " ' four spaces: the display styles' mark for "no header text of its own"
         Try
             If _Component IsNot Nothing AndAlso _DisplayStyle IsNot Nothing Then
                 _DisplayStyle.RefreshDisplay(_Component.Components)

@@ -41,6 +41,8 @@ Public Class Preferences
     End Property
     Public Property RefreshInterval() As Integer
         Get
+            Dim Typed As Decimal ' a typed number is not in Value yet under Mono until the box parses it
+            If Decimal.TryParse(nudRefresh.Text, Typed) Then RefreshInterval = CInt(Typed)
             Return CInt(nudRefresh.Value)
         End Get
         Set(ByVal value As Integer)
@@ -360,7 +362,14 @@ Public Class PanelSetup
         For Each t As Type In Globals.Plugins.GetComponentTypes()
             Try
                 Dim c As IDataComponent = CType(Activator.CreateInstance(t), IDataComponent)
-                If c.IsAllowed Then cboComponent.Items.Add(New Item With {.Text = If(c.DisplayGroup <> "", c.DisplayGroup & " - ", "") & c.Name, .Value = c})
+                Dim Names As IEnumerable = If(Not c.IsAllowed OrElse t.GetProperty("MultiNames") Is Nothing, Nothing, TryCast(t.GetProperty("MultiNames").GetValue(c, Nothing), IEnumerable))
+                If c.IsAllowed AndAlso Names Is Nothing Then cboComponent.Items.Add(New Item With {.Text = If(c.DisplayGroup <> "", c.DisplayGroup & " - ", "") & c.Name, .Value = c})
+                ' A component over one of several tables is offered once per table, with that table chosen.
+                For Each n As NameDescriptionPair In If(Names, New NameDescriptionPair() {})
+                    Dim m As IDataComponent = CType(Activator.CreateInstance(t), IDataComponent)
+                    t.GetProperty("SelectedMultiName").SetValue(m, n, Nothing)
+                    cboComponent.Items.Add(New Item With {.Text = If(c.DisplayGroup <> "", c.DisplayGroup & " - ", "") & c.Name & " - " & n.Name, .Value = m})
+                Next
             Catch ex As Exception
                 Logging.WriteToLog("Could not list component " & t.FullName, Logging.DiagnosticLevel.WarningLog, ex)
             End Try

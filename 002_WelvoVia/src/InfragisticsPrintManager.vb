@@ -44,8 +44,13 @@ Public Class InfragisticsPrintManager
         AddHandler _pd.QueryPageSettings, New QueryPageSettingsEventHandler(AddressOf QueryPageSettings)
         AddHandler _pd.PrintPage, New PrintPageEventHandler(AddressOf PrintPage)
         ' The paper list comes from whatever printer the document holds at this moment. Callers
-        ' must set PrinterSettings before this call for the list to match their printer.
-        _paperSizes = _pd.PrinterSettings.PaperSizes
+        ' must set PrinterSettings before this call for the list to match their printer. With no
+        ' printer installed the list is empty, so no paper is matched.
+        Try
+            _paperSizes = _pd.PrinterSettings.PaperSizes
+        Catch ex As InvalidPrinterException
+            _paperSizes = New PrinterSettings.PaperSizeCollection(New PaperSize() {})
+        End Try
 
     End Sub
 
@@ -138,17 +143,20 @@ Public Class InfragisticsPrintManager
     Private Sub PrintPage(ByVal sender As Object, ByVal ev As PrintPageEventArgs)
         Dim projectionPage As Infragistics.Documents.Report.Projection.IProjectionPage = _pages(_index)
         Dim g As New Infragistics.Documents.Graphics.Graphics(ev.Graphics)
+        ' Mono leaves PrintableArea empty; the paper (also in portrait terms) stands in for it there.
+        Dim printableArea As RectangleF = ev.PageSettings.PrintableArea
+        If printableArea.IsEmpty Then printableArea = New RectangleF(0, 0, ev.PageSettings.PaperSize.Width, ev.PageSettings.PaperSize.Height)
         If _report.Preferences.Printing.FitToMargins Then
             If ev.PageSettings.Landscape Then
                 ' PrintableArea is in hundredths of an inch, and * 72 / 100 turns it into points,
                 ' e.g. 1100 -> 792. In landscape its height is paired with the page width and its
                 ' width with the page height.
-                Dim scalex As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = printableArea.Height * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = printableArea.Width * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             Else
-                Dim scalex As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = printableArea.Width * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = printableArea.Height * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             End If
         Else
@@ -286,12 +294,12 @@ Public Class InfragisticsPrintManager
                     _excelExporter.AutoSize = AutoSize.All
 
                     Try
-                        ' Uses the default printer's paper, in hundredths of an inch.
-                        ' InvalidPrinterException means there is no usable printer, so Letter, 8.5
-                        ' x 11 in, is assumed.
-                        _excelExporter.TargetPaperSize = New PageSize(PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Width, PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Height)
+                        ' Uses the default printer's paper, turned from hundredths of an inch into
+                        ' the report's points. InvalidPrinterException means there is no usable
+                        ' printer, so Letter, 8.5 x 11 in, is assumed.
+                        _excelExporter.TargetPaperSize = New PageSize(PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Width * 72 / 100, PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Height * 72 / 100)
                     Catch ex As System.Drawing.Printing.InvalidPrinterException
-                        _excelExporter.TargetPaperSize = New PageSize(850, 1100)
+                        _excelExporter.TargetPaperSize = New PageSize(850 * 72 / 100, 1100 * 72 / 100)
                     End Try
 
                     _excelExporter.TargetPaperOrientation = IIf(PrintOptions.IsLandscape, Infragistics.Documents.Report.PageOrientation.Landscape, Infragistics.Documents.Report.PageOrientation.Portrait)

@@ -62,6 +62,12 @@ Namespace Ascend.Windows.Forms
             _hover = False : Invalidate() : MyBase.OnMouseLeave(e)
         End Sub
 
+        ''' <summary>A Button raises MouseClick for the left button only; this button raises it for the right one too.</summary>
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            If e.Button = MouseButtons.Right AndAlso ClientRectangle.Contains(e.Location) Then OnMouseClick(e)
+        End Sub
+
         Protected Overrides Sub OnClick(e As EventArgs)
             _active = StayActiveAfterClick : Invalidate() : MyBase.OnClick(e)
         End Sub

@@ -69,6 +69,7 @@ Namespace Infragistics.Win.UltraWinGrid
                                             OnMouseDown(e)
                                         End Sub
             AddHandler _view.KeyDown, Sub(s, e) _userAction = True
+            AddHandler _view.BindingContextChanged, Sub(s, e) _userAction = False
             AddHandler _view.LostFocus, Sub(s, e) OnLostFocus(e)
             AddHandler _view.GotFocus, Sub(s, e) OnGotFocus(e)
         End Sub

@@ -261,9 +261,12 @@ Namespace Infragistics.Documents.Rendering
         ''' <summary>Paints the page in points on the wrapped System.Drawing surface (after the caller's scale/translate).</summary>
         Public Sub Draw(graphics As Infragistics.Documents.Graphics.Graphics) Implements Infragistics.Documents.Report.Projection.IProjectionPage.Draw
             Dim g = graphics.Native
-            Painter.ToPoints(g)
+            ' Mono's printer surface (no visible clip) takes points directly; its text ignores the pixel scale.
+            If g.VisibleClipBounds.IsEmpty Then g.PageUnit = SD.GraphicsUnit.Point Else Painter.ToPoints(g)
             g.TextRenderingHint = SD.Text.TextRenderingHint.AntiAlias
             Paint(New GdiPainter(g))
+            ' Mono hands every page of a print job the same Graphics: leave it as a fresh page's would be.
+            g.ResetTransform()
         End Sub
     End Class
 

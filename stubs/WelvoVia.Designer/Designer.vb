@@ -160,13 +160,8 @@ Namespace WelvoVia.Designer
                 Return _items.Count
             End Get
         End Property
-        Default Public Overloads ReadOnly Property Item(index As Integer) As CustomTable
-            Get
-                Return _items(index)
-            End Get
-        End Property
-        ''' <summary>By display name or name, case-insensitive; Nothing if unknown.</summary>
-        Default Public Overloads ReadOnly Property Item(name As String) As CustomTable
+        ''' <summary>By display name or name, case-insensitive; Nothing if unknown (the only indexer: callers pass names, also Nothing).</summary>
+        Default Public ReadOnly Property Item(name As String) As CustomTable
             Get
                 Return If(_items.FirstOrDefault(Function(t) String.Equals(t.DisplayName, name, StringComparison.OrdinalIgnoreCase)),
                     _items.FirstOrDefault(Function(t) String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(t.Name.Replace(" ", ""), name, StringComparison.OrdinalIgnoreCase)))

@@ -73,7 +73,7 @@ Namespace Act.UI
         End Sub
     End Class
 
-    ''' <summary>Shows the current lookup of one record kind as a list view, or its current record as a detail view.</summary>
+    ''' <summary>Shows the current lookup of one record kind as a list view (its current record when it has none), or its current record as a detail view.</summary>
     Public Class UIRecordManager
         Protected ReadOnly App As ActApplication
         Private ReadOnly _kind As String
@@ -83,7 +83,7 @@ Namespace Act.UI
         End Sub
 
         Public Sub ShowListView()
-            App.ShowRecords(_kind & " List", App.ApplicationState.List(_kind), False)
+            App.ShowRecords(_kind & " List", If(App.ApplicationState.List(_kind), {App.ApplicationState.Current(_kind)}), False)
         End Sub
 
         Public Sub ShowDetailView()
