@@ -168,6 +168,30 @@ Public Class PanelsTests
         aq.QueryItems.BaseQuery = ACTPanels12.Globals.QueryEngine.BaseQueries.Find(Function(q) q.Name = "Contacts with Relationships")
         Dim first As WelvoVia.ListColumn = aq.DefaultFields.Cast(Of WelvoVia.ListColumn)().First()
         Assert.Equal("Relationship From", first.Field.DisplayName)
+        ' Selecting a row reaches its contact through the record ID the row starts with.
+        Dim row As DataRow = aq.Components.Cast(Of DataRow)().First()
+        Assert.IsType(Of Act.Framework.Contacts.Contact)(aq.GetComponent(CType(row(0), Guid)))
+    End Sub
+
+    <Fact>
+    Public Sub CompanyGoToContactMakesItsContactsTheCurrentLookup()
+        Dim app As New Act.UI.ActApplication(Fx.Framework)
+        ACTPanels12.Globals.SetACTUI(app)
+        Try
+            Dim c As CompanyInfo = Fx.NewComponent(Of CompanyInfo)()
+            Dim items As New List(Of ListViewItem)
+            For Each co As Act.Framework.Companies.Company In c.Components
+                If co.Name = "Northwind Traders" Then items.Add(New ListViewItem With {.Tag = co})
+            Next
+            Dim action As WelvoVia.RightClickAction = c.RightClickActions(items).Find(Function(a) a.Name = "Go To Contact")
+            action.Handler.Invoke(Nothing, New WelvoVia.RightClickAction.RightClickActionEventArgs(action.Name, items))
+            Dim current As Act.Framework.Contacts.Contact = app.ApplicationState.CurrentContact
+            Assert.Equal("Nancy Davolio", current.FullName)
+            Assert.Equal(CType(items(0).Tag, Act.Framework.Companies.Company).ID, current.CompanyID)
+        Finally
+            ACTPanels12.Globals.SetACTUI(Nothing)
+            app.Dispose()
+        End Try
     End Sub
 
     <Fact>
