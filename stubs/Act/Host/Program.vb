@@ -30,6 +30,11 @@ Namespace ActHost
             Next
 
             Application.EnableVisualStyles()
+            ' Like the real host, an error in an add-in's window event is reported instead of ending the program.
+            AddHandler Application.ThreadException, Sub(sender, e)
+                                                        Console.Error.WriteLine("ActHost: " & e.Exception.ToString())
+                                                        MessageBox.Show(e.Exception.Message, "ACT!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                                    End Sub
             Dim framework As New ActFramework()
             Try
                 framework.LogOn(db, If(user, DemoUser), password)
