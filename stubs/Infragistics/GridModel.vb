@@ -318,8 +318,6 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
     End Class
 
-
-
     Public Class BandsCollection
         Inherits GridItems(Of UltraGridBand)
         Public ReadOnly Property All As Object()
@@ -413,35 +411,8 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
     End Class
 
-    ''' <summary>An enumerator over a snapshot of the items, typed for the callers' For Each.</summary>
-    Public MustInherit Class TypedEnumerator(Of T)
-        Implements IEnumerator
-        Private ReadOnly _items As List(Of T)
-        Private _pos As Integer = -1
-        Friend Sub New(items As IEnumerable(Of T))
-            _items = items.ToList()
-        End Sub
-        Public ReadOnly Property Current As T
-            Get
-                Return _items(_pos)
-            End Get
-        End Property
-        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
-            Get
-                Return Current
-            End Get
-        End Property
-        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-            _pos += 1
-            Return _pos < _items.Count
-        End Function
-        Public Sub Reset() Implements IEnumerator.Reset
-            _pos = -1
-        End Sub
-    End Class
-
     Public Class ColumnEnumerator
-        Inherits TypedEnumerator(Of UltraGridColumn)
+        Inherits GridEnumerator(Of UltraGridColumn)
         Friend Sub New(items As IEnumerable(Of UltraGridColumn))
             MyBase.New(items)
         End Sub
@@ -1013,7 +984,7 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
     Public Class RowEnumerator
-        Inherits TypedEnumerator(Of UltraGridRow)
+        Inherits GridEnumerator(Of UltraGridRow)
         Friend Sub New(items As IEnumerable(Of UltraGridRow))
             MyBase.New(items)
         End Sub

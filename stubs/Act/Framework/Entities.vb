@@ -419,31 +419,11 @@ End Namespace
 
 Namespace Act.Framework.Histories
     Public Class History
-        Inherits MutableEntity
+        Inherits MutableEntities.LinkedEntity
         Implements Act.Shared.Collections.IData
         Public ReadOnly Property Regarding As String
             Get
                 Return S("REGARDING")
-            End Get
-        End Property
-        Public ReadOnly Property ContactList As Contacts.ContactList
-            Get
-                Return Fw.Contacts.ByIds(Fw.Links.Owners("HISTORY", ID, "CONTACT"))
-            End Get
-        End Property
-        Public ReadOnly Property CompanyList As Companies.CompanyList
-            Get
-                Return Fw.Companies.GetCompaniesByID(Nothing, Fw.Links.Owners("HISTORY", ID, "COMPANY").ToArray())
-            End Get
-        End Property
-        Public ReadOnly Property GroupList As Groups.GroupList
-            Get
-                Return Fw.Groups.GetGroupsByID(Nothing, Fw.Links.Owners("HISTORY", ID, "GROUP").ToArray())
-            End Get
-        End Property
-        Public ReadOnly Property OpportunityList As Opportunities.OpportunityList
-            Get
-                Return Fw.Opportunities.GetOpportunitiesByID(Nothing, Fw.Links.Owners("HISTORY", ID, "OPPORTUNITY").ToArray())
             End Get
         End Property
         Public Property ManageUserID As Guid
@@ -476,31 +456,11 @@ End Namespace
 
 Namespace Act.Framework.Notes
     Public Class Note
-        Inherits MutableEntity
+        Inherits MutableEntities.LinkedEntity
         Implements Act.Shared.Collections.IData
         Public ReadOnly Property NoteText As String
             Get
                 Return S("NOTETEXT")
-            End Get
-        End Property
-        Public ReadOnly Property ContactList As Contacts.ContactList
-            Get
-                Return Fw.Contacts.ByIds(Fw.Links.Owners("NOTE", ID, "CONTACT"))
-            End Get
-        End Property
-        Public ReadOnly Property CompanyList As Companies.CompanyList
-            Get
-                Return Fw.Companies.GetCompaniesByID(Nothing, Fw.Links.Owners("NOTE", ID, "COMPANY").ToArray())
-            End Get
-        End Property
-        Public ReadOnly Property GroupList As Groups.GroupList
-            Get
-                Return Fw.Groups.GetGroupsByID(Nothing, Fw.Links.Owners("NOTE", ID, "GROUP").ToArray())
-            End Get
-        End Property
-        Public ReadOnly Property OpportunityList As Opportunities.OpportunityList
-            Get
-                Return Fw.Opportunities.GetOpportunitiesByID(Nothing, Fw.Links.Owners("NOTE", ID, "OPPORTUNITY").ToArray())
             End Get
         End Property
     End Class

@@ -111,6 +111,31 @@ Namespace Act.Framework.MutableEntities
         End Function
     End Class
 
+    ''' <summary>A record linked to contacts, companies, groups and opportunities (histories and notes).</summary>
+    Public MustInherit Class LinkedEntity
+        Inherits MutableEntity
+        Public ReadOnly Property ContactList As Contacts.ContactList
+            Get
+                Return Fw.Contacts.ByIds(Fw.Links.Owners(Kind.Name, ID, "CONTACT"))
+            End Get
+        End Property
+        Public ReadOnly Property CompanyList As Companies.CompanyList
+            Get
+                Return Fw.Companies.GetCompaniesByID(Nothing, Fw.Links.Owners(Kind.Name, ID, "COMPANY").ToArray())
+            End Get
+        End Property
+        Public ReadOnly Property GroupList As Groups.GroupList
+            Get
+                Return Fw.Groups.GetGroupsByID(Nothing, Fw.Links.Owners(Kind.Name, ID, "GROUP").ToArray())
+            End Get
+        End Property
+        Public ReadOnly Property OpportunityList As Opportunities.OpportunityList
+            Get
+                Return Fw.Opportunities.GetOpportunitiesByID(Nothing, Fw.Links.Owners(Kind.Name, ID, "OPPORTUNITY").ToArray())
+            End Get
+        End Property
+    End Class
+
     ''' <summary>Base of the entity lists: non-generic ICollection over the entities.</summary>
     Public Class MutableEntityList
         Implements ICollection
