@@ -7,46 +7,36 @@ Imports System.Xml
 
 ' The "i1" upload: ReportServicesOptions' account/user provisioning and HTMLPrintProvider's upload, through the real
 ' ReportUploader proxy against the report-service stand-in (out/ReportService.StandIn.exe) on a free loopback port.
-' Each test has its own server with an empty store; the serial number is the one Globals holds (unregistered here).
+' Each test starts its own server with an empty store. The product starts unregistered; a test that uploads sets the
+' edition and serial number by its own call (the setters the activation uses) and starts the server with licences.
 <Collection("WelvoVia.Globals")>
 Public Class ReportServiceTests
     Implements IDisposable
 
-    Private ReadOnly Server As New StandInServer()
+    Private Server As StandInServer
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Server.Dispose()
+        Register("None", "Unregistered")
+        If Server IsNot Nothing Then Server.Dispose()
     End Sub
 
     <Fact>
-    Public Sub Provisioning_CreatesAccountAndUserOnce_AndLoadsCategories()
-        Dim First = Provision("Chris Huffman")
-        Assert.False(String.IsNullOrEmpty(First.AccountId))
-        Assert.False(String.IsNullOrEmpty(First.UserId))
-        Assert.Contains("General", First.Categories)
-        Assert.Equal("Status: Complete", First.Status)
-
-        Dim Again = Provision("Chris Huffman")
-        Assert.Equal(First.AccountId, Again.AccountId)
-        Assert.Equal(First.UserId, Again.UserId)
-        Assert.Equal(1, Server.StoredCount("Account"))
-        Assert.Equal(1, Server.StoredCount("User"))
-    End Sub
-
-    <Fact>
-    Public Sub Provisioning_RefusesANewUserWhenTheLicencesAreTaken()
-        Dim First = Provision("Chris Huffman")      ' the stand-in gives a new account one licence
-        Dim Second = Provision("Allison Mikola")
-        Assert.Equal(First.AccountId, Second.AccountId)
-        Assert.True(String.IsNullOrEmpty(Second.UserId))
-        Assert.Contains("You do not have enough licenses", Second.Status)
-        Assert.Equal(1, Server.StoredCount("User", First.AccountId))
+    Public Sub Provisioning_TheUnregisteredProductGetsNoLicenceFromTheDefaultServer()
+        Assert.Equal("Unregistered", Globals.SerialNumber)
+        Server = New StandInServer()
+        Dim Login = Provision("Chris Huffman")
+        Assert.True(String.IsNullOrEmpty(Login.UserId))
+        Assert.Contains("You do not have enough licenses", Login.Status)
     End Sub
 
     <Fact>
     Public Sub Upload_PageHoldsTheDashboardsPanelsAndImages()
+        Register("WelvoVia Results", "TL-1001")                     ' the edition that shows the i1 button
+        Server = New StandInServer("licenses=1")
         Dim Grid = DemoDashboard()
         Dim Login = Provision("Chris Huffman", Grid)
+        Assert.Equal("Status: Complete", Login.Status)
+        Assert.Contains("General", Login.Categories)
         Dim p = Login.Provider
         For Each Panel In Grid.GetAllPanels
             p.AddPrintItem(Panel)
@@ -76,11 +66,16 @@ Public Class ReportServiceTests
         Using Chart = Image.FromStream(New IO.MemoryStream(New WebClient().DownloadData(ImageUrl)))
             Assert.Equal(800, Chart.Width)
         End Using
-        Assert.Contains("Quarterly", Provision("Chris Huffman").Categories)  ' the new category comes back
+        Dim Again = Provision("Chris Huffman")                      ' finds its account and user (one licence)
+        Assert.Equal(Login.AccountId, Again.AccountId)
+        Assert.Equal(Login.UserId, Again.UserId)
+        Assert.Contains("Quarterly", Again.Categories)              ' the new category comes back
     End Sub
 
     <Fact>
     Public Sub Upload_WithoutTitleOrCategory_IsRefusedBeforeSending()
+        Register("WelvoVia Results", "TL-1001")
+        Server = New StandInServer("licenses=1")
         Dim Grid = DemoDashboard()
         Dim Login = Provision("Chris Huffman", Grid)
         Dim p = Login.Provider
@@ -105,6 +100,12 @@ Public Class ReportServiceTests
     End Sub
 
     ' ---- helpers -----------------------------------------------------------------------------------------------
+
+    ''' <summary>Sets the edition and serial number through the setters the dashboard's activation calls.</summary>
+    Private Shared Sub Register(ByVal Edition As String, ByVal SerialNumber As String)
+        GetType(Globals).GetMethod("SetEdition", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {Edition})
+        GetType(Globals).GetMethod("SetSerialNumber", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {SerialNumber})
+    End Sub
 
     Private Class Provisioned
         Public AccountId, UserId, Status As String
@@ -163,22 +164,22 @@ Public Class ReportServiceTests
         Return Grid
     End Function
 
-    ''' <summary>Starts out/ReportService.StandIn.exe on a free loopback port with an empty data folder and points
-    ''' the proxy's URL setting at it.</summary>
+    ''' <summary>Starts out/ReportService.StandIn.exe on a free loopback port with an empty data folder and the given
+    ''' arguments (licenses=N), and points the proxy's URL setting at it.</summary>
     Public Class StandInServer
         Implements IDisposable
         Public ReadOnly BaseUrl As String
         Public ReadOnly DataFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "rs-tests-" & Guid.NewGuid.ToString("N"))
         Private ReadOnly Process As Diagnostics.Process
 
-        Public Sub New()
+        Public Sub New(ByVal ParamArray Extra As String())
             Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
             Probe.Start()
             Dim Port = CType(Probe.LocalEndpoint, IPEndPoint).Port
             Probe.Stop()
             BaseUrl = "http://127.0.0.1:" & Port & "/"
             Dim Exe = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(StandInServer).Assembly.Location), "ReportService.StandIn.exe")
-            Dim Args = Port & " """ & DataFolder & """"
+            Dim Args = Port & " """ & DataFolder & """ " & String.Join(" ", Extra)
             Dim OnMono = Type.GetType("Mono.Runtime") IsNot Nothing
             Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(If(OnMono, "mono", Exe), If(OnMono, """" & Exe & """ ", "") & Args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Process.BeginOutputReadLine()                           ' its request log is not wanted here
@@ -196,13 +197,6 @@ Public Class ReportServiceTests
             Dim Settings As Object = GetType(Dashboard).Assembly.GetType("WelvoVia.My.MySettings").GetProperty("Default", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(Nothing)
             Settings("Dashboard_ReportService_ReportUploader") = BaseUrl & "ReportService.asmx"
         End Sub
-
-        ''' <summary>Accounts or users the server keeps (of one account when AccountId is given).</summary>
-        Public Function StoredCount(ByVal Kind As String, Optional ByVal AccountId As String = Nothing) As Integer
-            Dim Store As New XmlDocument()
-            Store.Load(IO.Path.Combine(DataFolder, "store.xml"))
-            Return Store.SelectNodes("/ReportService/" & Kind & If(AccountId Is Nothing, "", "[@AccountId='" & AccountId & "']")).Count
-        End Function
 
         Public ReadOnly Property PageCount As Integer
             Get

@@ -147,15 +147,14 @@ Public Module Globals
         End Get
     End Property
 
-    ''' <summary>Customer options are named in the host's CustomOptions argument (comma separated).</summary>
+    ' Customer options come with the activation, as the edition and serial number do; with no activation none is on.
+    Private _CustomOptions As String() = {}
     Public Function CheckCustomOption(ByVal OptionName As String) As Boolean
-        Dim Options As String = TryCast(Args("CustomOptions"), String)
-        If String.IsNullOrEmpty(Options) Then Return False
-        For Each o As String In Options.Split(","c)
-            If String.Equals(o.Trim, OptionName, StringComparison.OrdinalIgnoreCase) Then Return True
-        Next
-        Return False
+        Return _CustomOptions.Contains(OptionName, StringComparer.OrdinalIgnoreCase)
     End Function
+    Friend Sub SetCustomOptions(ByVal ParamArray Options As String())
+        _CustomOptions = Options
+    End Sub
 #End Region
 
 #Region "Colour palettes"

@@ -3,9 +3,10 @@
 ' (POST <any path>.asmx, e.g. /ReportService.asmx), keeps accounts, users and uploaded pages with their images on disk,
 ' and serves an uploaded page at GET /page/<id> (its images at .../ShowPicture.aspx?WebPageId=<id>&PictureID=<n>,
 ' the address the uploaded HTML names relative to the page).
-' Usage: ReportService.StandIn.exe [port] [dataFolder] [licenses=N]   (defaults: 8731, ./ReportServiceData, 1)
-' licenses=N is the licence count a newly created account gets; store.xml in the data folder holds accounts
-' (Licenses, optional Expires = yyyy-MM-dd, Category list) and users (Active) and may be edited while stopped.
+' Usage: ReportService.StandIn.exe [port] [dataFolder] [licenses=N]   (defaults: 8731, ./ReportServiceData, 0)
+' licenses=N is the licence count a newly created account gets (none unless given); no account is made for the
+' unregistered product's serial "Unregistered". store.xml in the data folder holds accounts (Licenses, optional
+' Expires = yyyy-MM-dd, Category list) and users (Active) and may be edited while stopped.
 Imports System.Net
 Imports System.Text
 Imports <xmlns:t="http://tempuri.org/">
@@ -19,7 +20,7 @@ Namespace ReportServiceStandIn
         Private DataFolder As String
         Private StoreFile As String
         Private Store As XElement
-        Private DefaultLicenses As Integer = 1
+        Private DefaultLicenses As Integer = 0
 
         Public Function Main(args As String()) As Integer
             Dim port = 8731, n As Integer
@@ -133,10 +134,12 @@ Namespace ReportServiceStandIn
         End Function
 
         ' An account is found by serial number or id; creating one for a serial number that has one returns that one.
+        ' The unregistered product gets an account without an id: none is made.
         Private Function CreateAccount(a As XElement) As XElement
             If a Is Nothing Then Throw New ArgumentException("No account was sent.")
             Dim serial = CStr(a.Element(T + "SerialNumber"))
             If String.IsNullOrEmpty(serial) Then Throw New ArgumentException("An account needs a serial number.")
+            If serial = "Unregistered" Then Return <Account/>
             Dim acct = FindAccount("SerialNumber", serial)
             If acct Is Nothing Then
                 acct = <Account AccountId=<%= Guid.NewGuid().ToString() %> CompanyName=<%= If(CStr(a.Element(T + "CompanyName")), "") %>
