@@ -166,8 +166,12 @@ Public Class PanelsTests
         Using frm As Form = aq.PropertiesForm
         End Using
         aq.QueryItems.BaseQuery = ACTPanels12.Globals.QueryEngine.BaseQueries.Find(Function(q) q.Name = "Contacts with Relationships")
-        Dim first As WelvoVia.ListColumn = aq.DefaultFields.Cast(Of WelvoVia.ListColumn)().First()
-        Assert.Equal("Relationship From", first.Field.DisplayName)
+        Dim columns As List(Of WelvoVia.ListColumn) = aq.DefaultFields.Cast(Of WelvoVia.ListColumn)().ToList()
+        Assert.Equal("Relationship From", columns(0).Field.DisplayName)
+        ' The related contact (CONTACT2) has its own Company, Contact and ID/Status columns.
+        Assert.Equal(New String() {"CONTACT1", "CONTACT1", "CONTACT1", "CONTACT2", "CONTACT2", "CONTACT2"}, columns.Where(Function(col) col.Field IsNot Nothing AndAlso col.Field.Table.StartsWith("CONTACT")).Select(Function(col) col.Field.Table).ToArray())
+        Dim related As WelvoVia.IField = columns(6).Field
+        Assert.Contains("Andrew Fuller", aq.Components.Cast(Of DataRow)().Select(Function(r) CStr(related.Value(r))))
         ' Selecting a row reaches its contact through the record ID the row starts with.
         Dim row As DataRow = aq.Components.Cast(Of DataRow)().First()
         Assert.IsType(Of Act.Framework.Contacts.Contact)(aq.GetComponent(CType(row(0), Guid)))
@@ -274,6 +278,47 @@ Public Class PanelsTests
     End Sub
 
     <Fact>
+    Public Sub ProductsFollowTheRecordManagerAndDateFilters()
+        Dim c As ProductInfo = Fx.NewComponent(Of ProductInfo)()
+        c.UserNames = New String() {"Jordan Reyes"}
+        c.DateFromText = Date.Today.AddDays(-30).ToString("yyyy-MM-dd")
+        ' Jordan's products are those of opportunities 5 (70 days old) and 6 (6 days old): only 6's is recent.
+        Assert.Equal(New List(Of String) From {"a0000000-0000-0000-0000-000000000009"},
+                     Ids(c.Components, Function(p) CType(p, Act.Framework.Opportunities.OpportunityProduct).ID))
+    End Sub
+
+    ''' <summary>Opens Update Fields on the records, picks the field, lets the caller set the editors and presses OK.</summary>
+    Private Shared Sub RunUpdateFields(ByVal records As ArrayList, ByVal field As String, ByVal setEditors As Action(Of Func(Of String, Control)))
+        Using uf As New UpdateFields
+            uf.Objects = records
+            uf.Show()
+            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+            Dim ctl = Function(n As String) CType(GetType(UpdateFields).GetProperty(n, flags).GetValue(uf, Nothing), Control)
+            Dim fields As ListBox = CType(ctl("lstFields"), ListBox)
+            For Each fd As Act.Framework.ComponentModel.DBFieldDescriptor In fields.Items
+                If fd.DisplayName = field Then fields.SelectedItem = fd
+            Next
+            setEditors(ctl)
+            GetType(UpdateFields).GetMethod("btnOK_Click", flags).Invoke(uf, New Object() {Nothing, EventArgs.Empty})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFieldsChangeShowsOnTheNextRefresh()
+        Dim c As ActivityInfo = Fx.NewComponent(Of ActivityInfo)()
+        Dim id As New Guid("60000000-0000-0000-0000-000000000009")
+        Dim regarding As WelvoVia.IField = ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.Activity, ACTComponentController.FieldNameType.DisplayName, "Regarding")
+        Dim refresh = Function() c.Components.Cast(Of Act.Framework.Activities.Activity)().First(Function(a) a.ActivityID = id)
+        Assert.NotEqual("Renewal call", regarding.Value(refresh()))
+        RunUpdateFields(New ArrayList From {refresh()}, "Regarding",
+                        Sub(ctl)
+                            CType(ctl("optCharReplace"), RadioButton).Checked = True
+                            ctl("txtCharText").Text = "Renewal call"
+                        End Sub)
+        Assert.Equal("Renewal call", regarding.Value(refresh()))
+    End Sub
+
+    <Fact>
     Public Sub UpdateFieldsMovesTheDatesOfTheRecordsItIsGiven()
         Dim ids As Guid() = {New Guid("50000000-0000-0000-0000-000000000006"), New Guid("50000000-0000-0000-0000-000000000007")}
         Dim before As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
@@ -281,20 +326,12 @@ Public Class PanelsTests
         For Each o As Act.Framework.Opportunities.Opportunity In before
             oldDates.Add(o.EstimatedCloseDate)
         Next
-        Using uf As New UpdateFields
-            uf.Objects = New ArrayList(CType(before, ICollection))
-            uf.Show()
-            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-            Dim ctl = Function(n As String) CType(GetType(UpdateFields).GetProperty(n, flags).GetValue(uf, Nothing), Control)
-            Dim fields As ListBox = CType(ctl("lstFields"), ListBox)
-            For Each fd As Act.Framework.ComponentModel.DBFieldDescriptor In fields.Items
-                If fd.DisplayName = "Estimated Close Date" Then fields.SelectedItem = fd
-            Next
-            CType(ctl("optRelative"), RadioButton).Checked = True
-            CType(ctl("optDay"), RadioButton).Checked = True
-            ctl("txtAmount").Text = "5"
-            GetType(UpdateFields).GetMethod("btnOK_Click", flags).Invoke(uf, New Object() {Nothing, EventArgs.Empty})
-        End Using
+        RunUpdateFields(New ArrayList(CType(before, ICollection)), "Estimated Close Date",
+                        Sub(ctl)
+                            CType(ctl("optRelative"), RadioButton).Checked = True
+                            CType(ctl("optDay"), RadioButton).Checked = True
+                            ctl("txtAmount").Text = "5"
+                        End Sub)
         Dim after As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
         For i As Integer = 0 To 1
             Assert.Equal(oldDates(i).AddDays(5), CType(after(i), Act.Framework.Opportunities.Opportunity).EstimatedCloseDate)

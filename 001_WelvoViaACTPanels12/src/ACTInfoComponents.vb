@@ -164,6 +164,11 @@ Public Class ActivityInfo
         If ids.Length = 0 Then Return New ArrayList
         Return Globals.ACTApp.Activities.GetActivityInstancesByActivityId(ids)
     End Function
+    Public Overrides ReadOnly Property fdRecordManager() As IField
+        Get
+            Return GetField(Globals.ComponentTypes.Activity, FieldNameType.Name, "ScheduledFor")
+        End Get
+    End Property
     Public Overrides ReadOnly Property DateField() As ACTField
         Get
             If _DateField Is Nothing Then Return GetField(Globals.ComponentTypes.Activity, FieldNameType.Name, "OccurDate")
@@ -269,6 +274,17 @@ Public Class CompanyInfo
         If ids.Length = 0 Then Return New ArrayList
         Return Globals.ACTApp.Companies.GetCompaniesByID(Nothing, ids)
     End Function
+    Public Overrides ReadOnly Property fdRecordManager() As IField
+        Get
+            Return GetField(Globals.ComponentTypes.Company, FieldNameType.DisplayName, "Record Manager")
+        End Get
+    End Property
+    Public Overrides ReadOnly Property DateField() As ACTField
+        Get
+            If _DateField Is Nothing Then Return GetField(Globals.ComponentTypes.Company, FieldNameType.DisplayName, "Create Date")
+            Return _DateField
+        End Get
+    End Property
     ''' <summary>A company belongs to a group when one of the group's contacts works for it.</summary>
     Protected Overrides Function PassesFilters(ByVal Record As Object, ByVal GroupContacts As HashSet(Of Guid)) As Boolean
         If Not MyBase.PassesFilters(Record, Nothing) Then Return False
@@ -330,6 +346,17 @@ Public Class ContactQueryInfo
         If ids.Length = 0 Then Return New ArrayList
         Return Globals.ACTApp.Contacts.GetContactsByID(Nothing, ids)
     End Function
+    Public Overrides ReadOnly Property fdRecordManager() As IField
+        Get
+            Return GetField(Globals.ComponentTypes.Contact, FieldNameType.DisplayName, "Record Manager")
+        End Get
+    End Property
+    Public Overrides ReadOnly Property DateField() As ACTField
+        Get
+            If _DateField Is Nothing Then Return GetField(Globals.ComponentTypes.Contact, FieldNameType.DisplayName, "Create Date")
+            Return _DateField
+        End Get
+    End Property
     Public Overrides ReadOnly Property Fields() As ICollection
         Get
             Dim list As New ArrayList
@@ -383,6 +410,17 @@ Public Class GroupQueryInfo
         If ids.Length = 0 Then Return New ArrayList
         Return Globals.ACTApp.Groups.GetGroupsByID(Nothing, ids)
     End Function
+    Public Overrides ReadOnly Property fdRecordManager() As IField
+        Get
+            Return GetField(Globals.ComponentTypes.Group, FieldNameType.DisplayName, "Record Manager")
+        End Get
+    End Property
+    Public Overrides ReadOnly Property DateField() As ACTField
+        Get
+            If _DateField Is Nothing Then Return GetField(Globals.ComponentTypes.Group, FieldNameType.DisplayName, "Create Date")
+            Return _DateField
+        End Get
+    End Property
     Protected Overrides Function PassesFilters(ByVal Record As Object, ByVal GroupContacts As HashSet(Of Guid)) As Boolean
         Return MyBase.PassesFilters(Record, Nothing)
     End Function
@@ -428,6 +466,17 @@ Public Class ProductInfo
         Next
         Return list
     End Function
+    Public Overrides ReadOnly Property fdRecordManager() As IField
+        Get
+            Return GetField(Globals.ComponentTypes.Product, FieldNameType.DisplayName, "Record Manager")
+        End Get
+    End Property
+    Public Overrides ReadOnly Property DateField() As ACTField
+        Get
+            If _DateField Is Nothing Then Return GetField(Globals.ComponentTypes.Product, FieldNameType.DisplayName, "Create Date")
+            Return _DateField
+        End Get
+    End Property
     Public Overrides ReadOnly Property Fields() As ICollection
         Get
             Dim list As New ArrayList

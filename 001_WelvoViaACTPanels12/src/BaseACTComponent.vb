@@ -22,6 +22,7 @@ Public MustInherit Class BaseACTComponent
     Public Event RetrieveDataComplete(ByVal sender As Object, ByVal e As EventArgs)
 
     Protected Sub onRetrieveDataBegin(ByVal sender As Object, ByVal e As EventArgs)
+        ACTComponentController.ClearCache()
         RaiseEvent RetrieveDataBegin(sender, e)
         If ParentPanel IsNot Nothing Then ParentPanel.StatusText = "Retrieving data..."
     End Sub

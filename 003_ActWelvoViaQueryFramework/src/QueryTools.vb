@@ -303,15 +303,16 @@ Public Class QueryTools
     End Function
 
     ''' <summary>
-    ''' Only the first field with a given FieldAlias is kept.
+    ''' Only the first field with a given FieldAlias is kept, except the same field under another table alias.
     ''' </summary>
     Private Shared Sub AddToFieldList(ByVal FieldList As List(Of QueryField), ByVal Field As QueryField)
         'check to see if this Field Alias has already been used
         'may exist in the case where two entities contain field with the same physical name
         'i.e. tbl_activity.name may exist in this list twice if TBL_ACTIVITY is joined twice (ACTIVITY and PARENTACTIVITY)
+        'the same field under another alias of its table (CONTACT1, CONTACT2) is a column of its own
         Dim Found As Boolean = False
         For Each ff As QueryField In FieldList
-            If ff.FieldAlias = Field.FieldAlias Then
+            If ff.FieldAlias = Field.FieldAlias AndAlso (ff.QueryTable Is Field.QueryTable OrElse ff.Field IsNot Field.Field) Then
                 Found = True
             End If
         Next
