@@ -3,18 +3,7 @@
 ''' component's records, and a status line with a progress bar.
 ''' </summary>
 Public Class BasePanel
-    Inherits UserControl
 
-    Friend WithEvents lblName As Label
-    Private pnlHeader As Panel
-    Private flpButtons As FlowLayoutPanel
-    Private lblRightHeader As Label
-    Private pnlContent As Panel
-    Private pnlStatus As Panel
-    Private lblStatus As Label
-    Private pbProgress As ProgressBar
-    Private ToolTip1 As ToolTip
-    Private cmHeader As ContextMenuStrip
     Private HeaderButtons As New Dictionary(Of String, Button)
 
     Private _ID As String
@@ -30,40 +19,8 @@ Public Class BasePanel
     End Sub
 
     Public Sub New(ByVal ID As String)
+        InitializeComponent()
         _ID = ID
-        ToolTip1 = New ToolTip
-        pnlHeader = New Panel With {.Dock = DockStyle.Top, .Height = 22}
-        lblName = New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleLeft, .BackColor = Color.Transparent, .Font = New Font(SystemFonts.DefaultFont, FontStyle.Bold), .AutoEllipsis = True}
-        lblRightHeader = New Label With {.Dock = DockStyle.Right, .AutoSize = True, .TextAlign = ContentAlignment.MiddleRight, .BackColor = Color.Transparent, .Padding = New Padding(0, 4, 4, 0)}
-        flpButtons = New FlowLayoutPanel With {.Dock = DockStyle.Right, .Width = 0, .WrapContents = False, .BackColor = Color.Transparent, .Margin = New Padding(0), .Padding = New Padding(0)}
-        pnlHeader.Controls.Add(lblName)
-        pnlHeader.Controls.Add(lblRightHeader)
-        pnlHeader.Controls.Add(flpButtons)
-        pnlContent = New Panel With {.Dock = DockStyle.Fill}
-        pnlStatus = New Panel With {.Dock = DockStyle.Bottom, .Height = 18, .Visible = False}
-        lblStatus = New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleLeft}
-        pbProgress = New ProgressBar With {.Dock = DockStyle.Right, .Width = 120, .Visible = False}
-        pnlStatus.Controls.Add(lblStatus)
-        pnlStatus.Controls.Add(pbProgress)
-        Me.Controls.Add(pnlContent)
-        Me.Controls.Add(pnlStatus)
-        Me.Controls.Add(pnlHeader)
-        Me.BorderStyle = BorderStyle.FixedSingle
-        Me.Title = "Blank"
-
-        cmHeader = New ContextMenuStrip
-        cmHeader.Items.Add("Rename...", Nothing, AddressOf Rename_Click)
-        cmHeader.Items.Add("Panel Setup...", Nothing, AddressOf Setup_Click)
-        cmHeader.Items.Add("Refresh", Nothing, AddressOf Refresh_Click)
-        cmHeader.Items.Add("-")
-        cmHeader.Items.Add("Add Panel Beside", Nothing, AddressOf AddPanel_Click)
-        cmHeader.Items.Add("Add Row Below", Nothing, AddressOf AddStrip_Click)
-        cmHeader.Items.Add("Remove Panel", Nothing, AddressOf RemovePanel_Click)
-        lblName.ContextMenuStrip = cmHeader
-        pnlHeader.ContextMenuStrip = cmHeader
-        AddHandler pnlHeader.Paint, AddressOf pnlHeader_Paint
-        AddHandler lblName.DoubleClick, AddressOf Rename_Click
-
         AddButtonToHeader("ComponentPreferences", "Panel Setup", My.Resources.PanelSettings, AddressOf Setup_Click)
         AddButtonToHeader("Refresh", "Refresh", My.Resources.PanelRefresh, AddressOf Refresh_Click)
     End Sub
@@ -162,7 +119,14 @@ Public Class BasePanel
     ''' <summary>Adds (or replaces) a small image button in the header; HelperText becomes part of its tool tip.</summary>
     Public Sub AddButtonToHeader(ByVal Key As String, ByVal ToolTip As String, ByVal Image As Image, ByVal Handler As EventHandler, Optional ByVal HelperImage As Image = Nothing, Optional ByVal HelperText As String = "")
         RemoveHeaderButton(Key)
-        Dim b As New Button With {.Name = Key, .Size = New Size(20, 20), .Margin = New Padding(1), .FlatStyle = FlatStyle.Flat, .Image = Image, .Tag = Handler, .BackColor = Color.Transparent}
+        Dim b As New Button
+        b.Name = Key
+        b.Size = New Size(20, 20)
+        b.Margin = New Padding(1)
+        b.FlatStyle = FlatStyle.Flat
+        b.Image = Image
+        b.Tag = Handler
+        b.BackColor = Color.Transparent
         b.FlatAppearance.BorderSize = 0
         If Image Is Nothing Then b.Text = ToolTip.Substring(0, Math.Min(1, ToolTip.Length))
         AddHandler b.Click, Handler
@@ -190,10 +154,12 @@ Public Class BasePanel
         Next
     End Sub
 
-    Private Sub pnlHeader_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+    Private Sub pnlHeader_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pnlHeader.Paint
         Dim c1 As Color = SystemColors.Control, c2 As Color = SystemColors.ControlLightLight, tc As Color = SystemColors.ControlText
         If _HostDashboard IsNot Nothing Then
-            c1 = _HostDashboard.Color1 : c2 = _HostDashboard.Color2 : tc = _HostDashboard.TextColor
+            c1 = _HostDashboard.Color1
+            c2 = _HostDashboard.Color2
+            tc = _HostDashboard.TextColor
         End If
         If pnlHeader.Width > 0 AndAlso pnlHeader.Height > 0 Then
             Using b As New Drawing2D.LinearGradientBrush(pnlHeader.ClientRectangle, Color.FromArgb(255, c2), Color.FromArgb(255, c1), Drawing2D.LinearGradientMode.Vertical)
@@ -234,20 +200,20 @@ Public Class BasePanel
         RaiseEvent RefreshComplete(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub Refresh_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Refresh_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRefresh.Click
         BeginRefreshData(False)
     End Sub
 #End Region
 
 #Region "Header menu"
-    Private Sub Rename_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Rename_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRename.Click, lblName.DoubleClick
         Using dlg As New ChangePanelName
             dlg.PanelTitle = Me.Title
             If dlg.ShowDialog(Me) = DialogResult.OK AndAlso dlg.PanelTitle <> "" Then Me.Title = dlg.PanelTitle
         End Using
     End Sub
 
-    Private Sub Setup_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Setup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSetup.Click
         ShowSetup()
     End Sub
 
@@ -262,13 +228,13 @@ Public Class BasePanel
         End Using
     End Sub
 
-    Private Sub AddPanel_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AddPanel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddPanel.Click
         If _HostDashboard IsNot Nothing Then _HostDashboard.AddPanelBeside(Me)
     End Sub
-    Private Sub AddStrip_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AddStrip_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddStrip.Click
         If _HostDashboard IsNot Nothing Then _HostDashboard.AddStripBelow(Me)
     End Sub
-    Private Sub RemovePanel_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RemovePanel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRemovePanel.Click
         If _HostDashboard IsNot Nothing Then _HostDashboard.RemovePanel(Me)
     End Sub
 #End Region

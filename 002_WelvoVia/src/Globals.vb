@@ -256,10 +256,12 @@ Public Module Globals
         While i < s.Length
             Dim c As Char = s(i)
             If c = "{"c Then
-                Skip.Push(Skipping) : i += 1
+                Skip.Push(Skipping)
+                i += 1
                 If i + 1 < s.Length AndAlso s(i) = "\"c AndAlso s(i + 1) = "*"c Then Skipping = True
             ElseIf c = "}"c Then
-                Skipping = If(Skip.Count > 0, Skip.Pop, False) : i += 1
+                Skipping = If(Skip.Count > 0, Skip.Pop, False)
+                i += 1
             ElseIf c = "\"c Then
                 i += 1
                 If i >= s.Length Then Exit While
@@ -273,16 +275,20 @@ Public Module Globals
                 ElseIf Char.IsLetter(n) Then
                     Dim w As New System.Text.StringBuilder
                     While i < s.Length AndAlso Char.IsLetter(s(i))
-                        w.Append(s(i)) : i += 1
+                        w.Append(s(i))
+                        i += 1
                     End While
                     While i < s.Length AndAlso (Char.IsDigit(s(i)) OrElse s(i) = "-"c)
                         i += 1
                     End While
                     If i < s.Length AndAlso s(i) = " "c Then i += 1
                     Select Case w.ToString
-                        Case "par", "line" : If Not Skipping Then sb.Append(vbCrLf)
-                        Case "tab" : If Not Skipping Then sb.Append(vbTab)
-                        Case "fonttbl", "colortbl", "stylesheet", "info", "pict", "header", "footer" : Skipping = True
+                        Case "par", "line"
+                            If Not Skipping Then sb.Append(vbCrLf)
+                        Case "tab"
+                            If Not Skipping Then sb.Append(vbTab)
+                        Case "fonttbl", "colortbl", "stylesheet", "info", "pict", "header", "footer"
+                            Skipping = True
                     End Select
                 Else
                     i += 1
