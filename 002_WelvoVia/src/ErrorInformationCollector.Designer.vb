@@ -38,7 +38,8 @@ Partial Class ErrorInformationCollector
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(306, 5)
+        Me.btnOK.Location = New System.Drawing.Point(291, 5)
+        Me.btnOK.Size = New System.Drawing.Size(90, 23)
         Me.btnOK.Text = "Save Report"
         '
         'btnCancel

@@ -20,7 +20,7 @@ Public Class Preferences
     Public Property RefreshInterval() As Integer
         Get
             Dim Typed As Decimal ' a typed number is not in Value yet under Mono until the box parses it
-            If Decimal.TryParse(nudRefresh.Text, Typed) Then RefreshInterval = CInt(Typed)
+            If Decimal.TryParse(nudRefresh.Text, Typed) Then Me.RefreshInterval = CInt(Typed)
             Return CInt(nudRefresh.Value)
         End Get
         Set(ByVal value As Integer)
