@@ -67,7 +67,7 @@ Partial Class Dashboard
         '
         'ImageList1
         '
-        For i As Integer = 0 To 10 : Me.ImageList1.Images.Add(New System.Drawing.Bitmap(16, 16)) : Next
+        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "")
         Me.ImageList1.Images.SetKeyName(1, "")
@@ -313,7 +313,7 @@ Partial Class Dashboard
         'btnSendErrorReport
         '
         Me.btnSendErrorReport.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-        Me.btnSendErrorReport.Image = My.Resources.Resources.ErrorReport
+        Me.btnSendErrorReport.Image = CType(resources.GetObject("btnSendErrorReport.Image"), System.Drawing.Image)
         Me.btnSendErrorReport.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.btnSendErrorReport.Name = "btnSendErrorReport"
         Me.btnSendErrorReport.Size = New System.Drawing.Size(115, 20)

@@ -328,7 +328,7 @@ Partial Class GraphPreferencesControl
         '
         'btnGroupHelp
         '
-        Me.btnGroupHelp.Image = My.Resources.Resources.HelpIcon
+        Me.btnGroupHelp.Image = CType(resources.GetObject("btnGroupHelp.Image"), System.Drawing.Image)
         Me.btnGroupHelp.Location = New System.Drawing.Point(312, 38)
         Me.btnGroupHelp.Name = "btnGroupHelp"
         Me.btnGroupHelp.Size = New System.Drawing.Size(23, 23)
@@ -337,7 +337,7 @@ Partial Class GraphPreferencesControl
         '
         'btnCategoryHelp
         '
-        Me.btnCategoryHelp.Image = My.Resources.Resources.HelpIcon
+        Me.btnCategoryHelp.Image = CType(resources.GetObject("btnCategoryHelp.Image"), System.Drawing.Image)
         Me.btnCategoryHelp.Location = New System.Drawing.Point(312, 14)
         Me.btnCategoryHelp.Name = "btnCategoryHelp"
         Me.btnCategoryHelp.Size = New System.Drawing.Size(23, 23)
@@ -356,7 +356,7 @@ Partial Class GraphPreferencesControl
         '
         'btnValueHelp
         '
-        Me.btnValueHelp.Image = My.Resources.Resources.HelpIcon
+        Me.btnValueHelp.Image = CType(resources.GetObject("btnValueHelp.Image"), System.Drawing.Image)
         Me.btnValueHelp.Location = New System.Drawing.Point(312, 38)
         Me.btnValueHelp.Name = "btnValueHelp"
         Me.btnValueHelp.Size = New System.Drawing.Size(23, 23)

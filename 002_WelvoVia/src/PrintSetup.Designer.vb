@@ -109,7 +109,7 @@ Partial Class PrintSetup
         '
         'btnMoveDown
         '
-        Me.btnMoveDown.Image = My.Resources.Resources.MoveDown
+        Me.btnMoveDown.Image = CType(resources.GetObject("btnMoveDown.Image"), System.Drawing.Image)
         Me.btnMoveDown.Location = New System.Drawing.Point(544, 128)
         Me.btnMoveDown.Name = "btnMoveDown"
         Me.btnMoveDown.Size = New System.Drawing.Size(24, 23)
@@ -117,7 +117,7 @@ Partial Class PrintSetup
         '
         'btnMoveUp
         '
-        Me.btnMoveUp.Image = My.Resources.Resources.MoveUp
+        Me.btnMoveUp.Image = CType(resources.GetObject("btnMoveUp.Image"), System.Drawing.Image)
         Me.btnMoveUp.Location = New System.Drawing.Point(544, 96)
         Me.btnMoveUp.Name = "btnMoveUp"
         Me.btnMoveUp.Size = New System.Drawing.Size(24, 23)
@@ -286,7 +286,7 @@ Partial Class PrintSetup
         '
         'btnTitleFont
         '
-        Me.btnTitleFont.Image = My.Resources.Resources.FontIcon
+        Me.btnTitleFont.Image = CType(resources.GetObject("btnTitleFont.Image"), System.Drawing.Image)
         Me.btnTitleFont.Location = New System.Drawing.Point(248, 8)
         Me.btnTitleFont.Name = "btnTitleFont"
         Me.btnTitleFont.Size = New System.Drawing.Size(24, 23)

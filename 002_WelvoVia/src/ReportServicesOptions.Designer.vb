@@ -117,7 +117,7 @@ Partial Class ReportServicesOptions
         '
         'btnUpload
         '
-        Me.btnUpload.Image = My.Resources.Resources.Upload
+        Me.btnUpload.Image = CType(resources.GetObject("btnUpload.Image"), System.Drawing.Image)
         Me.btnUpload.ImageAlign = System.Drawing.ContentAlignment.TopCenter
         Me.btnUpload.Location = New System.Drawing.Point(384, 6)
         Me.btnUpload.Name = "btnUpload"
