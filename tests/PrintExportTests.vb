@@ -111,8 +111,7 @@ Public Class PrintExportTests
     <Fact>
     Public Sub PrintedPagesAreDrawnOnePerChosenPanel()
         ' The printer and preview path: the report's pages played through the PrintDocument (here into preview images).
-        ' Previewing needs an installed printer (.ci/run sets up CUPS's virtual PDF printer); without one there is nothing to run.
-        If Not New Drawing.Printing.PrinterSettings().IsValid Then Return
+        ' Previewing needs an installed printer (.ci/run sets up CUPS's virtual PDF printer); without one the test fails.
         Dim Options As New PrintOptions With {.ReportTitle = "Printed"}
         Dim Items As New Collection From {Users, Companies}
         Dim ipm As New InfragisticsPrintManager

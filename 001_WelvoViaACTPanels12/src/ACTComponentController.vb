@@ -115,7 +115,7 @@ Public Class ACTComponentController
 
     ''' <summary>
     ''' Works out ParentType from the record's exact runtime type. Subclasses do not match, and an
-    ''' unlisted type leaves ParentType at the enum's default value. The error paths return the
+    ''' unlisted type leaves ParentType at CustomEntity, so the record comes back unchanged. The error paths return the
     ''' strings "No Data" or "" instead of a record, so callers must handle a String result.
     ''' </summary>
     Public Shared Function GetSubComponent(ByVal ACTField As ACTField, ByVal Component As Object, ByVal SubType As Globals.ComponentTypes, ByVal TableName As String, ByVal FieldDescriptor As DBFieldDescriptor) As Object
@@ -413,13 +413,13 @@ Public Class ACTComponentController
 
                             ' ACTField is used here without a null check. When it is Nothing, the
                             ' outer Catch reports an error and the call returns Nothing.
-                            Dim Relationship As Object = ACTField.Tag
+                            Dim Relationship As Relationship = ACTField.Tag
                             If Relationship Is Nothing OrElse Relationship.ChildTableField Is Nothing OrElse Relationship.ChildTableField.IsContactField = True Then
                                 Contacts = _CustomSubEntity.GetContacts(Nothing)
                             Else
                                 ' Text that is not a valid Guid, or an ID with no matching
                                 ' contact, throws into the local Catch and returns Nothing.
-                                Dim IDString As String = DirectCast(Relationship.ChildTableField.FieldDescriptor.FieldDescriptor, DBFieldDescriptor).GetValue(Component)
+                                Dim IDString As String = DirectCast(CType(Relationship.ChildTableField.FieldDescriptor, ACTFieldDescriptor).FieldDescriptor, DBFieldDescriptor).GetValue(Component)
                                 If IDString IsNot Nothing Then
                                     Try
                                         Return Globals.ACTApp.Contacts.GetContactsByID(Nothing, New Guid() {New Guid(IDString)})(0)
@@ -440,11 +440,11 @@ Public Class ACTComponentController
 
                             Dim Companies As Companies.CompanyList = Nothing
 
-                            Dim Relationship As Object = ACTField.Tag
+                            Dim Relationship As Relationship = ACTField.Tag
                             If Relationship Is Nothing OrElse Relationship.ChildTableField.IsCompanyField = True Then
                                 Companies = _CustomSubEntity.GetCompanies(Nothing)
                             Else
-                                Dim IDString As String = DirectCast(Relationship.ChildTableField.FieldDescriptor.FieldDescriptor, DBFieldDescriptor).GetValue(Component)
+                                Dim IDString As String = DirectCast(CType(Relationship.ChildTableField.FieldDescriptor, ACTFieldDescriptor).FieldDescriptor, DBFieldDescriptor).GetValue(Component)
                                 If String.IsNullOrEmpty(IDString) = False Then
                                     ' Only Nothing and empty text are screened here. Text that is
                                     ' not a valid Guid throws into the outer Catch, which reports
@@ -465,11 +465,11 @@ Public Class ACTComponentController
 
                             Dim Groups As Groups.GroupList = Nothing
 
-                            Dim Relationship As Object = ACTField.Tag
+                            Dim Relationship As Relationship = ACTField.Tag
                             If Relationship Is Nothing OrElse Relationship.ChildTableField.IsGroupField = True Then
                                 Groups = _CustomSubEntity.GetGroups(Nothing)
                             Else
-                                Dim IDString As String = DirectCast(Relationship.ChildTableField.FieldDescriptor.FieldDescriptor, DBFieldDescriptor).GetValue(Component)
+                                Dim IDString As String = DirectCast(CType(Relationship.ChildTableField.FieldDescriptor, ACTFieldDescriptor).FieldDescriptor, DBFieldDescriptor).GetValue(Component)
                                 ' There is no empty or null check on this path. A missing or
                                 ' invalid ID throws into the outer Catch, which reports it and
                                 ' returns Nothing.
@@ -487,16 +487,16 @@ Public Class ACTComponentController
                         ' in ACTField.Tag.
                         Case Globals.ComponentTypes.Activity
 
-                            Dim Relationship As Object = ACTField.Tag
-                            Dim IDString As String = DirectCast(Relationship.ChildTableField.FieldDescriptor.FieldDescriptor, DBFieldDescriptor).GetValue(Component)
+                            Dim Relationship As Relationship = ACTField.Tag
+                            Dim IDString As String = DirectCast(CType(Relationship.ChildTableField.FieldDescriptor, ACTFieldDescriptor).FieldDescriptor, DBFieldDescriptor).GetValue(Component)
                             ' Loads the instances of the activity ID and returns the first one.
                             Return Globals.ACTApp.Activities.GetActivityInstancesByActivityId(New Guid() {New Guid(IDString)})(0)
 
 
                         Case Globals.ComponentTypes.Opportunity
 
-                            Dim Relationship As Object = ACTField.Tag
-                            Dim IDString As String = DirectCast(Relationship.ChildTableField.FieldDescriptor.FieldDescriptor, DBFieldDescriptor).GetValue(Component)
+                            Dim Relationship As Relationship = ACTField.Tag
+                            Dim IDString As String = DirectCast(CType(Relationship.ChildTableField.FieldDescriptor, ACTFieldDescriptor).FieldDescriptor, DBFieldDescriptor).GetValue(Component)
                             Return Globals.ACTApp.Opportunities.GetOpportunities(New Guid() {New Guid(IDString)}, Nothing)(0)
 
                         ' When FieldDescriptor can read a value from this record, Component is

@@ -271,8 +271,8 @@ Public Class ACTField
         xw.WriteAttributeString("TableName", _TableName)
         If Not String.IsNullOrEmpty(DisplayCategory) Then xw.WriteAttributeString("DisplayCategory", DisplayCategory)
         If Tag IsNot Nothing Then
-            ' Tag must hold a Relationship here (read late-bound: no custom-tables product type in this method).
-            xw.WriteAttributeString("RelationshipName", Tag.RelationshipName)
+            ' Tag must hold a Relationship here, or the cast throws.
+            xw.WriteAttributeString("RelationshipName", CType(Tag, WelvoVia.Designer.Relationship).RelationshipName)
         End If
         xw.WriteEndElement()
 
@@ -358,12 +358,12 @@ Public Class ACTField
             ' returns Nothing.
             Dim RelationshipName As String = reader("RelationshipName")
 
-            Dim r As Object = Nothing
+            Dim r As WelvoVia.Designer.Relationship = Nothing
             ' When a saved relationship name matches, the caller's DataComponent is searched
             ' instead of the one chosen above. If several relationships share the name, the
             ' last match wins.
             If RelationshipName IsNot Nothing AndAlso RelationshipName.Length > 0 Then
-                For Each temp As Object In Globals.Designer.Relationships
+                For Each temp As WelvoVia.Designer.Relationship In Globals.Designer.Relationships
                     If temp.RelationshipName = RelationshipName Then
                         r = temp
                         DataC = DataComponent

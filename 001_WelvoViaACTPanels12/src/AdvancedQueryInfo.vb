@@ -159,7 +159,7 @@ Public Class AdvancedQueryInfo
         Try
             ' Any failure here is logged and swallowed. Queries already added for earlier custom
             ' tables stay registered.
-            For Each ctt As Object In Globals.Designer.CTM.CustomTables
+            For Each ctt As WelvoVia.Designer.CustomTable In Globals.Designer.CTM.CustomTables
 
                 'Determine if this custom table is allowed to link to the current BaseTable
                 Dim Allowed As Boolean = False
@@ -196,7 +196,7 @@ Public Class AdvancedQueryInfo
                     Dim SQL2 As String = String.Format("SELECT ""{3}"".""{3}ID"" FROM ""{3}"" INNER JOIN ""{1}"" ON ""{3}"".""{3}ID"" = ""{1}"".{3}ID INNER JOIN ""{0}"" ON ""{1}"".{2} = ""{0}"".{2}", TableName, SubTableName, IDFieldName, BaseTable)
 
                     'Loop through all of the relationships.
-                    For Each rel As Object In ctt.Relationships
+                    For Each rel As Relationship In ctt.Relationships
 
                         'Discard any relationships that pertain to a field that is not a child field
                         If rel.ChildTableField IsNot Nothing Then

@@ -65,8 +65,8 @@ Public Class CustomSubEntityInfo
         Get
 
             If Globals.IsVersionAllowed Then
-                ' The panel is offered only with the custom-tables product and at least one custom sub-entity.
-                If Not Globals.ACTApp Is Nothing AndAlso Globals.Designer IsNot Nothing AndAlso Globals.ACTApp.CustomEntities.GetCustomSubEntities.Length > 0 Then
+                ' The panel is offered only when at least one custom sub-entity exists.
+                If Not Globals.ACTApp Is Nothing AndAlso Globals.ACTApp.CustomEntities.GetCustomSubEntities.Length > 0 Then
                     Return True
                 End If
             End If
@@ -838,7 +838,7 @@ Public Class CustomSubEntityInfo
     Private _SubEntityName As String
     Private _SubEntityDescriptor As CustomEntityDescriptor
     Private _SubEntityManager As CustomSubEntityManager(Of CustomSubEntity)
-    Private _CustomTable As Object
+    Private _CustomTable As WelvoVia.Designer.CustomTable
 
     Private _Field As ACTField
 
