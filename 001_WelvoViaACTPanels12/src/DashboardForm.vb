@@ -3,18 +3,20 @@
 ''' logged-on user's contact and the ACT! version. Created once, through Globals.DashboardForm.
 ''' </summary>
 Public Class DashboardForm
-    Inherits UserControl
 
-    Public WithEvents Dashboard1 As WelvoVia.Dashboard
+    ' What InitializeComponent makes the dashboard with: the logged-on user's contact and the ACT! version.
+    Private _UserContact As Object
+    Private _ActVersion As Integer
 
     Public Sub New()
-        Dim contact As Object = Nothing
-        If Globals.ACTApp IsNot Nothing AndAlso Globals.ACTApp.CurrentUser IsNot Nothing Then contact = Globals.ACTApp.CurrentUser.Contact
-        Dashboard1 = New WelvoVia.Dashboard(contact, GetType(Act.Framework.ActFramework).Assembly.GetName.Version.Major)
-        Dashboard1.Dock = DockStyle.Fill
-        Me.Name = "DashboardForm"
+        If Globals.ACTApp IsNot Nothing AndAlso Globals.ACTApp.CurrentUser IsNot Nothing Then _UserContact = Globals.ACTApp.CurrentUser.Contact
+        _ActVersion = GetType(Act.Framework.ActFramework).Assembly.GetName.Version.Major
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
         Me.Text = InterfaceDisplayName
-        Me.Controls.Add(Dashboard1)
     End Sub
 
     ''' <summary>The view's name in ACT!.</summary>

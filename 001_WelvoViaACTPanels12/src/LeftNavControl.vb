@@ -3,18 +3,13 @@
 ''' dashboard and a tip naming the dashboard shown.
 ''' </summary>
 Public Class LeftNavControl
-    Inherits UserControl
-
-    Friend WithEvents btnOpen As Button
-    Friend WithEvents lblTip As Label
-    Private picIcon As PictureBox
 
     Public Sub New()
-        picIcon = New PictureBox With {.Image = My.Resources.TLD_Icon32, .Size = New Size(32, 32), .Location = New Point(6, 6)}
-        btnOpen = New Button With {.Text = "Open the dashboard", .Location = New Point(44, 10), .AutoSize = True}
-        lblTip = New Label With {.Location = New Point(6, 48), .Size = New Size(180, 60), .Anchor = AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Right}
-        Me.Controls.AddRange(New Control() {picIcon, btnOpen, lblTip})
-        Me.Name = "LeftNavControl"
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
         RefreshTip()
     End Sub
 
