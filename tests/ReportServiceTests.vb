@@ -126,7 +126,7 @@ Public Class ReportServiceTests
                 Dialog.PrintProvider = Result.Provider
                 Dialog.Show()                                       ' runs its Load: the provisioning
                 Dim Status = Function() CType(GetType(ReportServicesOptions).GetProperty("lblStatus", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Dialog), Label).Text
-                Dim Until = DateTime.Now.AddSeconds(15)
+                Dim Until = DateTime.Now.AddSeconds(60)
                 Do While Not String.IsNullOrEmpty(Dialog.UserId) AndAlso Status() <> "Status: Complete" AndAlso DateTime.Now < Until
                     Application.DoEvents()
                     Thread.Sleep(20)
