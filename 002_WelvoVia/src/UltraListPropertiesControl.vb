@@ -1,29 +1,30 @@
-''' <summary>Settings page of a list: which fields are columns, in which order. Applied when the page leaves its parent.</summary>
+''' <summary>
+''' Settings page of a list: which fields are columns, in which order, and the list's font, grid lines
+''' and maximum row height. Read from the list when the page is loaded, applied when the page leaves
+''' its parent.
+''' </summary>
 Public Class UltraListPropertiesControl
-    Inherits BaseDisplayStyleProperties
     Private ReadOnly _List As UltraList
     Private ReadOnly _Component As IDataComponent
-    Private lstFields As New CheckedListBox With {.CheckOnClick = True, .Location = New Point(8, 24), .Size = New Size(300, 280), .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Bottom}
-    Private btnUp As New Button With {.Text = "Up", .Location = New Point(316, 24), .Size = New Size(70, 23)}
-    Private btnDown As New Button With {.Text = "Down", .Location = New Point(316, 52), .Size = New Size(70, 23)}
     Private _Loaded As Boolean
+    ' The font chosen on this page; Nothing while the list keeps its own.
+    Private _ListFont As Font
 
     Public Property ExistingColumns As ArrayList
 
     Public Sub New(ByVal List As UltraList, ByVal Component As IDataComponent)
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
         _List = List
         _Component = Component
-        Me.Size = New Size(400, 310)
-        Me.Controls.Add(New Label With {.Text = "Columns:", .Location = New Point(8, 6), .AutoSize = True})
-        Me.Controls.Add(lstFields)
-        Me.Controls.Add(btnUp)
-        Me.Controls.Add(btnDown)
-        AddHandler btnUp.Click, Sub() MoveItem(-1)
-        AddHandler btnDown.Click, Sub() MoveItem(1)
-        AddHandler lstFields.ItemCheck, Sub() SetHasChanged(True)
     End Sub
 
-    ''' <summary>Lists the current columns (checked, in order) followed by the component's other fields.</summary>
+    ''' <summary>
+    ''' Lists the current columns (checked, in order) followed by the component's other fields, and
+    ''' shows the list's font, grid lines and maximum row height.
+    ''' </summary>
     Public Sub LoadItems()
         lstFields.Items.Clear()
         Dim Shown As New List(Of String)
@@ -42,12 +43,22 @@ Public Class UltraListPropertiesControl
                 Shown.Add(Key(fi))
             Next
         End If
+        If _List IsNot Nothing Then
+            lblFont.Text = FontText(_List.ListFont)
+            chkShowGridLines.Checked = _List.ShowGridLines
+            nudMaxRowHeight.Value = Math.Max(nudMaxRowHeight.Minimum, Math.Min(nudMaxRowHeight.Maximum, _List.MaxRowHeight))
+        End If
         _Loaded = True
         SetHasChanged(False)
     End Sub
 
     Private Shared Function Key(ByVal f As IField) As String
         Return f.Table & "|" & f.Name
+    End Function
+
+    Private Shared Function FontText(ByVal f As Font) As String
+        If f Is Nothing Then Return ""
+        Return f.Name & ", " & f.SizeInPoints & "pt"
     End Function
 
     Private Sub MoveItem(ByVal Offset As Integer)
@@ -71,12 +82,42 @@ Public Class UltraListPropertiesControl
         Return Result
     End Function
 
-    Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
-        MyBase.OnParentChanged(e)
-        If Me.Parent Is Nothing AndAlso _Loaded AndAlso HasChanged AndAlso _List IsNot Nothing Then
-            Dim Cols As ArrayList = SelectedColumns()
-            If Cols.Count > 0 Then _List.Columns = Cols
-            SetHasChanged(False)
+    Private Sub btnUp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUp.Click
+        MoveItem(-1)
+    End Sub
+
+    Private Sub btnDown_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDown.Click
+        MoveItem(1)
+    End Sub
+
+    Private Sub lstFields_ItemCheck(ByVal sender As Object, ByVal e As ItemCheckEventArgs) Handles lstFields.ItemCheck
+        SetHasChanged(True)
+    End Sub
+
+    Private Sub btnFont_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFont.Click
+        Using dlg As New FontDialog
+            dlg.Font = If(_ListFont, _List.ListFont)
+            If dlg.ShowDialog(Me) = DialogResult.OK Then
+                _ListFont = dlg.Font
+                lblFont.Text = FontText(_ListFont)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs when the page is taken off its container: the columns reach the list only when they were
+    ''' changed here; font, grid lines and maximum row height are written as the page shows them.
+    ''' </summary>
+    Private Sub UltraListPropertiesControl_ParentChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ParentChanged
+        If Me.Parent Is Nothing AndAlso _Loaded AndAlso _List IsNot Nothing Then
+            If HasChanged Then
+                Dim Cols As ArrayList = SelectedColumns()
+                If Cols.Count > 0 Then _List.Columns = Cols
+                SetHasChanged(False)
+            End If
+            If _ListFont IsNot Nothing Then _List.ListFont = _ListFont
+            _List.ShowGridLines = chkShowGridLines.Checked
+            _List.MaxRowHeight = CInt(nudMaxRowHeight.Value)
         End If
     End Sub
 End Class
