@@ -269,6 +269,13 @@ Namespace Infragistics.Win.UltraWinGrid
             RebuildView()
         End Sub
 
+        ' The grid's font is the font of its cells and headers (Mono's DataGridView keeps the font it was made with).
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            _view.DefaultCellStyle.Font = Font
+            _view.ColumnHeadersDefaultCellStyle.Font = Font
+        End Sub
+
         Private Sub RebuildView()
             _refreshPending = False
             If IsDisposed Then Return
