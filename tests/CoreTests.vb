@@ -295,3 +295,57 @@ Public Class CoreTests
         d.FindForm.Close()
     End Sub
 End Class
+
+''' <summary>Panel Setup and the list settings page, with the panels plug-in loaded as the dashboard loads it.</summary>
+<Collection("WelvoVia.Globals")>
+Public Class PanelSetupTests
+    Implements IClassFixture(Of PanelsFixture)
+
+    Public Sub New(ByVal fixture As PanelsFixture)
+    End Sub
+
+    Private Shared Sub Choose(ByVal Box As Control, ByVal Text As String)
+        Dim cbo As ComboBox = CType(Box, ComboBox)
+        cbo.SelectedIndex = cbo.FindStringExact(Text)
+    End Sub
+
+    ' Closes with OK the settings form that Panel Setup shows for a data item, as the user would.
+    Private Shared Sub AcceptSettings(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If f.Modal Then f.DialogResult = DialogResult.OK
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ContactQueryListMadeInPanelSetupTakesItsTitleAndColumnsFromTheQuery()
+        Dim panel As New WelvoVia.ACTPanels12.ACTPanel
+        Using dlg As New PanelSetup(panel)
+            AddHandler Application.Idle, AddressOf AcceptSettings
+            Try
+                Choose(dlg.Controls.Find("cboComponent", True)(0), "Legacy - Company")
+                Choose(dlg.Controls.Find("cboComponent", True)(0), "Contact - Contact Query")
+                Choose(dlg.Controls.Find("cboStyle", True)(0), "List (ACTList)")
+            Finally
+                RemoveHandler Application.Idle, AddressOf AcceptSettings
+            End Try
+            Assert.Equal("Contact Query", panel.Title)
+            Dim Names = Function(Columns As ICollection) Columns.Cast(Of ListColumn).Select(Function(c) If(c.Field Is Nothing, "", c.Field.Name)).ToList
+            Assert.Equal(Names(panel.Component.DefaultFields), Names(CType(panel.DisplayStyle, UltraList).Columns))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListSettingsPageSetsGridLinesAndRowHeightAndShowsThemAgain()
+        Dim list As New UltraList
+        Dim page As Control = list.PropertiesControl
+        CType(page.Controls.Find("chkShowGridLines", True)(0), CheckBox).Checked = True
+        CType(page.Controls.Find("nudMaxRowHeight", True)(0), NumericUpDown).Value = 2
+        Using host As New Panel
+            host.Controls.Add(page)
+            host.Controls.Remove(page)
+        End Using
+        Assert.True(list.ShowGridLines)
+        Assert.Equal(2, list.MaxRowHeight)
+        Assert.Equal(2D, CType(list.PropertiesControl.Controls.Find("nudMaxRowHeight", True)(0), NumericUpDown).Value)
+    End Sub
+End Class
