@@ -28,7 +28,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Private _dataSource As Object
         Private _rows As RowsCollection
-        Private ReadOnly _view As DataGridView
+        Private ReadOnly _view As GridView
         Private _entries As New List(Of GridLine)
         Private _shownColumns As New List(Of UltraGridColumn)
         Private _refreshPending, _building, _initializing, _userAction As Boolean
@@ -43,7 +43,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Event AfterSelectChange As EventHandler(Of AfterSelectChangeEventArgs)
 
         Public Sub New()
-            _view = New DataGridView With {.Dock = DockStyle.Fill, .VirtualMode = True, .ReadOnly = True,
+            _view = New GridView With {.Dock = DockStyle.Fill, .VirtualMode = True, .ReadOnly = True,
                 .AllowUserToAddRows = False, .AllowUserToDeleteRows = False, .AllowUserToResizeRows = False,
                 .RowHeadersVisible = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect,
                 .AutoGenerateColumns = False, .BackgroundColor = SystemColors.Window, .BorderStyle = BorderStyle.None,
@@ -453,7 +453,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         ''' <summary>Selection made by the user fills Selected.Rows (the view's own initial selection is undone: no row starts selected).</summary>
         Private Sub View_SelectionChanged(sender As Object, e As EventArgs)
-            If _building Then Return
+            If _building OrElse _view.KeepingSelection Then Return
             If Not _userAction Then
                 _building = True
                 _view.ClearSelection()
@@ -469,6 +469,31 @@ Namespace Infragistics.Win.UltraWinGrid
             _activeRow = If(cur IsNot Nothing AndAlso cur.Kind = GridLineKind.Data, cur.Row, Nothing)
             RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs(GetType(UltraGridRow)))
         End Sub
+
+        ''' <summary>The view under the grid: a right-click on a selected row keeps the whole selection (Mono's
+        ''' DataGridView selects the clicked row, or with Ctrl unselects it, on a right button press too).</summary>
+        Private Class GridView
+            Inherits DataGridView
+            Friend KeepingSelection As Boolean
+            Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+                Dim hit = HitTest(e.X, e.Y)
+                If e.Button <> MouseButtons.Right OrElse hit.RowIndex < 0 OrElse Not Rows(hit.RowIndex).Selected Then
+                    MyBase.OnMouseDown(e)
+                    Return
+                End If
+                Dim kept = SelectedRows.Cast(Of DataGridViewRow)().Select(Function(r) r.Index).ToList()
+                KeepingSelection = True
+                Try
+                    MyBase.OnMouseDown(e)
+                    ClearSelection()
+                    For Each i In kept
+                        Rows(i).Selected = True
+                    Next
+                Finally
+                    KeepingSelection = False
+                End Try
+            End Sub
+        End Class
 
         Private Sub View_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs)
             If _building OrElse e.Column.Index >= _shownColumns.Count Then Return

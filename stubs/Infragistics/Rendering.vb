@@ -540,7 +540,7 @@ Namespace Infragistics.Documents.Rendering
             Next
             Dim total = pages.Count
             For i = 0 To total - 1
-                Dim pg = pages(i), number = i + 1
+                Dim pg = pages(i)
                 If Header IsNot Nothing AndAlso (i = 0 OrElse Header.Repeat) Then
                     Dim area As New SD.RectangleF(content.Left, content.Top, content.Width, headerH)
                     Dim hb = Header
@@ -551,8 +551,18 @@ Namespace Infragistics.Documents.Rendering
                     Dim fb = Footer
                     pg.Ops.Add(Sub(p) fb.Paint(p, area))
                 End If
+            Next
+            Return pages
+        End Function
+
+        ''' <summary>Adds the page numbers to this section's pages: [Page #] counts from firstNumber through the
+        ''' whole document, [TotalPages] is the document's page count.</summary>
+        Public Sub NumberPages(pages As List(Of ProjectionPage), firstNumber As Integer, documentPages As Integer)
+            Dim dims = PageDims
+            For i = 0 To pages.Count - 1
+                Dim pg = pages(i), number = firstNumber + i
                 If Not String.IsNullOrEmpty(_numbering.Template) AndAlso Not (_numbering.SkipFirst AndAlso i = 0) Then
-                    Dim text = _numbering.Template.Replace("[Page #]", number.ToString()).Replace("[TotalPages]", total.ToString())
+                    Dim text = _numbering.Template.Replace("[Page #]", number.ToString()).Replace("[TotalPages]", documentPages.ToString())
                     Dim font = If(_numbering.Style Is Nothing OrElse _numbering.Style.Font Is Nothing, Infragistics.Documents.Graphics.Fonts.Arial.Native, _numbering.Style.Font.Native)
                     Dim color = If(_numbering.Style Is Nothing OrElse _numbering.Style.Brush Is Nothing, SD.Color.Black, _numbering.Style.Brush.Color)
                     Dim box As New SD.RectangleF(_numbering.OffsetX, _numbering.OffsetY, dims.Width, dims.Height)
@@ -560,8 +570,7 @@ Namespace Infragistics.Documents.Rendering
                     pg.Ops.Add(Sub(p) p.DrawText(text, font, color, box, ha, va, 1))
                 End If
             Next
-            Return pages
-        End Function
+        End Sub
     End Class
 #End Region
 

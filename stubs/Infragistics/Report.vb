@@ -214,8 +214,15 @@ Namespace Infragistics.Documents.Report
         ''' <summary>Lays out every section into pages.</summary>
         Public Function Generate() As Projection.IProjectionPageCollection
             Dim pages As New PageCollection
+            Dim sectionPages As New List(Of List(Of ProjectionPage))
             For Each s In Sections
-                pages.List.AddRange(s.Paginate())
+                sectionPages.Add(s.Paginate())
+                pages.List.AddRange(sectionPages(sectionPages.Count - 1))
+            Next
+            Dim first = 1
+            For i = 0 To Sections.Count - 1
+                Sections(i).NumberPages(sectionPages(i), first, pages.List.Count)
+                first += sectionPages(i).Count
             Next
             Return pages
         End Function
