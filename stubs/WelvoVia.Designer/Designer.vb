@@ -113,9 +113,9 @@ Namespace WelvoVia.Designer
                         .ChildTableName = t.Name, .ParentTableName = ent.DisplayName, .ParentTable = ent, .ChildTableFieldName = parentName & "ID"})
                 Next
             Next
-            ' lookup fields of a custom table pointing at another table: metadata columns named "FIELD>PARENT"
+            ' lookup fields of a custom table pointing at another table: its key columns of another view ("FIELD>PARENT")
             Try
-                For Each r As DataRow In designer.Query("SELECT Provider_ViewName, ViewName FROM ACT_COLUMNS WHERE ViewName LIKE '%>%'").Rows
+                For Each r As DataRow In designer.Query("SELECT Provider_ViewName, FunctionColumn || '>' || ViewName FROM ACT_COLUMNS WHERE ActDataType = 'KeyID' AND ViewName <> Provider_ViewName").Rows
                     Dim child = _tables(CStr(r(0)))
                     If child Is Nothing Then Continue For
                     Dim parts = CStr(r(1)).Split(">"c)

@@ -184,6 +184,7 @@ Namespace Act.Framework
         Friend Shared ReadOnly History As EntityKind = MakeHistory()
         Friend Shared ReadOnly Note As EntityKind = MakeNote()
         Friend Shared ReadOnly Equipment As EntityKind = MakeEquipment()
+        Friend Shared ReadOnly ServiceVisit As EntityKind = MakeServiceVisit()
 
         Private Shared Function MakeContact() As EntityKind
             Dim k As New EntityKind("CONTACT", "TBL_CONTACT", "CONTACTID", "FULLNAME", "SELECT X.*, (X.FIRSTNAME || ' ' || X.LASTNAME) AS FULLNAME, U.DISPLAYNAME AS MANAGERNAME FROM TBL_CONTACT X" & UserJoin, GetType(Contacts.Contact), Function() New Contacts.Contact())
@@ -359,6 +360,25 @@ Namespace Act.Framework
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.CREATEUSERNAME", "Record Creator", NoAttr), "CREATORNAME", FieldDataType.Character, True)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.EDITDATE", "Edit Date", NoAttr), "EDITDATE", FieldDataType.DateTime, True)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.EDITUSERNAME", "Last Edited By", NoAttr), "EDITORNAME", FieldDataType.Character, True)
+            Return k
+        End Function
+
+        ''' <summary>Service visits: each may look up the Equipment record serviced (EQUIPMENT holds its EQUIPMENTID).</summary>
+        Private Shared Function MakeServiceVisit() As EntityKind
+            Dim k As New EntityKind("SERVICEVISIT", "TBL_SERVICEVISIT", "SERVICEVISITID", "WORKDONE",
+                "SELECT X.*, U.DISPLAYNAME AS MANAGERNAME, C.DISPLAYNAME AS CREATORNAME, E.DISPLAYNAME AS EDITORNAME FROM TBL_SERVICEVISIT X" & UserJoin &
+                " LEFT JOIN TBL_USER C ON C.USERID = X.CREATEUSERID LEFT JOIN TBL_USER E ON E.USERID = X.EDITUSERID", GetType(CustomEntities.CustomSubEntity), Function() New CustomEntities.CustomSubEntity())
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.VISITDATE", "Visit Date", NoAttr), "VISITDATE", FieldDataType.Date, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.WORKDONE", "Work Done", NoAttr), "WORKDONE", FieldDataType.Character, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.TECHNICIAN", "Technician", NoAttr), "TECHNICIAN", FieldDataType.Character, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.COST", "Cost", Money), "COST", FieldDataType.Decimal, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EQUIPMENT", "Equipment", NoAttr), "EQUIPMENT", FieldDataType.Character, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.MANAGERUSERNAME", "Record Manager", NoAttr), "MANAGERNAME", FieldDataType.Character, False).Setter = AddressOf SetManager
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.ISPRIVATE", "Private", NoAttr), "ISPRIVATE", FieldDataType.Boolean, False)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.CREATEDATE", "Create Date", NoAttr), "CREATEDATE", FieldDataType.DateTime, True)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.CREATEUSERNAME", "Record Creator", NoAttr), "CREATORNAME", FieldDataType.Character, True)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EDITDATE", "Edit Date", NoAttr), "EDITDATE", FieldDataType.DateTime, True)
+            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EDITUSERNAME", "Last Edited By", NoAttr), "EDITORNAME", FieldDataType.Character, True)
             Return k
         End Function
     End Class
@@ -577,7 +597,7 @@ Namespace Act.Framework.CustomEntities
         Private ReadOnly _descs As CustomEntityDescriptor()
         Friend Sub New(fw As ActFramework)
             _fw = fw
-            _descs = {New CustomEntityDescriptor(Catalog.Equipment, "Equipment", ParentEntity.Contacts)}
+            _descs = {New CustomEntityDescriptor(Catalog.Equipment, "Equipment", ParentEntity.Contacts), New CustomEntityDescriptor(Catalog.ServiceVisit, "ServiceVisit", ParentEntity.Contacts)}
         End Sub
         Public Function GetCustomSubEntities() As CustomEntityDescriptor()
             Return CType(_descs.Clone(), CustomEntityDescriptor())
