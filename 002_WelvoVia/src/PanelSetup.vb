@@ -97,10 +97,15 @@ Public Class PanelSetup
         Next
         If _Panel.Component IsNot Nothing Then
             Dim Current As New Item(_Panel.Component.Name, _Panel.Component)
+            ' The panel's component takes the place of its own entry (for a component over several tables, its table's).
+            Dim MultiName = _Panel.Component.GetType.GetProperty("SelectedMultiName")
+            Dim Chosen As NameDescriptionPair = If(MultiName Is Nothing, Nothing, TryCast(MultiName.GetValue(_Panel.Component, Nothing), NameDescriptionPair))
             For i As Integer = 0 To cboComponent.Items.Count - 1
-                If CType(cboComponent.Items(i), Item).Value.GetType Is _Panel.Component.GetType Then
+                Dim Value As Object = CType(cboComponent.Items(i), Item).Value
+                If Value.GetType Is _Panel.Component.GetType AndAlso (Chosen Is Nothing OrElse TryCast(MultiName.GetValue(Value, Nothing), NameDescriptionPair)?.Name = Chosen.Name) Then
                     Current.Text = cboComponent.Items(i).ToString
                     cboComponent.Items(i) = Current
+                    Exit For
                 End If
             Next
             If Not cboComponent.Items.Contains(Current) Then
