@@ -38,13 +38,14 @@ Public Class Dashboard
             'Deserialize global settings
             DeserializeGlobalSettings()
 
+            ' Taken before LoadSaveList: its CreateGraphics can raise Load (under Mono), which opens StartupDash.
+            If (Not Globals.Args Is Nothing) AndAlso Globals.Args.ContainsKey("StartupDash") Then _
+                Me.StartupDash = Globals.Args("StartupDash")
+
             'Load saves to the save panel
             LoadSaveList()
 
             btnAlerts.Visible = Globals.IsAlertsInstalled
-
-            If (Not Globals.Args Is Nothing) AndAlso Globals.Args.ContainsKey("StartupDash") Then _
-                Me.StartupDash = Globals.Args("StartupDash")
 
             ToolTip1.SetToolTip(picSelectColors, "Select the titlebar colors for your dashboard.")
 

@@ -35,7 +35,7 @@ Public Class DashboardStrip
             Else
                 _Panels.Add(value)
             End If
-            value.HostDashboard = _Grid
+            _Grid.Host(value)
             Layout_Panels()
         End Set
     End Property
@@ -48,7 +48,7 @@ Public Class DashboardStrip
 
     Friend Sub Insert(ByVal Index As Integer, ByVal Panel As BasePanel)
         _Panels.Insert(Index, Panel)
-        Panel.HostDashboard = _Grid
+        _Grid.Host(Panel)
         Layout_Panels()
     End Sub
     Friend Sub Remove(ByVal Panel As BasePanel)
@@ -84,6 +84,9 @@ Public Class DashboardGrid
     Private _Color3 As Color = SystemColors.Control
     Private _TextColor As Color = SystemColors.ControlText
     Private _RefreshPending As Boolean
+    Private _RefreshingAll As Boolean
+    Private _LastRefresh As DateTime = DateTime.Now
+    Private WithEvents tmrAutoRefresh As New Timer With {.Interval = 5000}
 
     Public Event PanelsRefreshComplete(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -247,22 +250,52 @@ Public Class DashboardGrid
 #End Region
 
 #Region "Refresh"
-    ''' <summary>Refreshes every panel, then raises PanelsRefreshComplete; waits for the window when it has none yet.</summary>
+    ''' <summary>Refreshes every panel, then raises PanelsRefreshComplete once; waits for the window when it has none yet.</summary>
     Public Sub RefreshAllPanels()
         If Not Me.IsHandleCreated Then
             _RefreshPending = True
             Return
         End If
         _RefreshPending = False
-        For Each p As BasePanel In GetAllPanels()
-            p.BeginRefreshData(False)
-        Next
+        _LastRefresh = DateTime.Now
+        _RefreshingAll = True
+        Try
+            For Each p As BasePanel In GetAllPanels()
+                p.BeginRefreshData(False)
+            Next
+        Finally
+            _RefreshingAll = False
+        End Try
         RaiseEvent PanelsRefreshComplete(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Puts a panel on this grid; a refresh of that panel alone also raises PanelsRefreshComplete.</summary>
+    Friend Sub Host(ByVal Panel As BasePanel)
+        Panel.HostDashboard = Me
+        RemoveHandler Panel.RefreshComplete, AddressOf Panel_RefreshComplete
+        AddHandler Panel.RefreshComplete, AddressOf Panel_RefreshComplete
+    End Sub
+
+    Private Sub Panel_RefreshComplete(ByVal sender As Object, ByVal e As EventArgs)
+        If Not _RefreshingAll Then RaiseEvent PanelsRefreshComplete(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Auto refresh: every panel again once the dashboard's RefreshInterval (minutes, 0 = never) has passed.</summary>
+    Private Sub tmrAutoRefresh_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAutoRefresh.Tick
+        Dim Dash As Dashboard = ParentDashboard
+        If Dash Is Nothing OrElse Dash.RefreshInterval <= 0 Then Return
+        If DateTime.Now - _LastRefresh >= TimeSpan.FromMinutes(Dash.RefreshInterval) Then RefreshAllPanels()
     End Sub
 
     Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
         MyBase.OnHandleCreated(e)
+        tmrAutoRefresh.Start()
         If _RefreshPending Then Me.BeginInvoke(New MethodInvoker(AddressOf RefreshAllPanels))
+    End Sub
+
+    Protected Overrides Sub OnHandleDestroyed(ByVal e As EventArgs)
+        tmrAutoRefresh.Stop()
+        MyBase.OnHandleDestroyed(e)
     End Sub
 #End Region
 
