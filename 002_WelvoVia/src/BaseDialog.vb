@@ -1,40 +1,14 @@
-''' <summary>Base of the dashboard's dialogs: a title band, the content panel pnlMain and the OK/Cancel bar Panel2.</summary>
+''' <summary>
+''' Base of the dashboard's dialogs: a title band, the content panel pnlMain and the OK/Cancel bar Panel2.
+''' OK closes the dialog with DialogResult.OK once btnOK's own Click handlers have run, unless one of them set
+''' DialogResult to None to keep it open.
+''' </summary>
 Public Class BaseDialog
-    Inherits Form
 
-    Private pnlTitle As Panel
-    Private lblTitle As Label
-    Protected Friend WithEvents Panel2 As Panel
-    Protected Friend WithEvents pnlMain As Panel
-    Protected Friend WithEvents btnOK As Button
-    Protected Friend WithEvents btnCancel As Button
-    Protected Friend WithEvents GroupBox1 As GroupBox
+    Private _OKVetoed As Boolean
 
     Public Sub New()
-        Me.SuspendLayout()
-        pnlTitle = New Panel With {.Dock = DockStyle.Top, .Height = 56, .BackColor = SystemColors.Window}
-        lblTitle = New Label With {.Dock = DockStyle.Fill, .Font = New Font(SystemFonts.DefaultFont.FontFamily, 12, FontStyle.Bold), .TextAlign = ContentAlignment.MiddleLeft, .Padding = New Padding(12, 0, 0, 0)}
-        pnlTitle.Controls.Add(lblTitle)
-        pnlMain = New Panel With {.Location = New Point(0, 56), .Size = New Size(400, 200), .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom}
-        Panel2 = New Panel With {.Dock = DockStyle.Bottom, .Height = 32}
-        GroupBox1 = New GroupBox With {.Location = New Point(0, -6), .Size = New Size(2000, 8), .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right}
-        btnOK = New Button With {.Text = "OK", .Size = New Size(75, 23), .DialogResult = DialogResult.OK, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
-        btnCancel = New Button With {.Text = "Cancel", .Size = New Size(75, 23), .DialogResult = DialogResult.Cancel, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
-        btnOK.Location = New Point(240, 6) : btnCancel.Location = New Point(320, 6)
-        Panel2.Controls.Add(GroupBox1)
-        Panel2.Controls.Add(btnOK)
-        Panel2.Controls.Add(btnCancel)
-        Me.Controls.Add(pnlMain)
-        Me.Controls.Add(Panel2)
-        Me.Controls.Add(pnlTitle)
-        Me.ClientSize = New Size(400, 288)
-        Me.FormBorderStyle = FormBorderStyle.FixedDialog
-        Me.MaximizeBox = False
-        Me.MinimizeBox = False
-        Me.ShowInTaskbar = False
-        Me.StartPosition = FormStartPosition.CenterParent
-        Me.CancelButton = btnCancel
-        Me.ResumeLayout(False)
+        InitializeComponent()
     End Sub
 
     ''' <summary>The text of the title band and of the window.</summary>
@@ -48,9 +22,39 @@ Public Class BaseDialog
         End Set
     End Property
 
+    ''' <summary>The form's DialogResult; None set while btnOK is clicked keeps the dialog open.</summary>
+    Public Shadows Property DialogResult() As System.Windows.Forms.DialogResult
+        Get
+            Return MyBase.DialogResult
+        End Get
+        Set(ByVal value As System.Windows.Forms.DialogResult)
+            _OKVetoed = (value = System.Windows.Forms.DialogResult.None)
+            MyBase.DialogResult = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Mono closes a modal form as soon as a button hands it its DialogResult, before the button's Click handlers
+    ''' run, so btnOK has none: OKClicked, added here after every Handles btnOK.Click, gives OK after them.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        RemoveHandler btnOK.Click, AddressOf OKClicked
+        AddHandler btnOK.Click, AddressOf OKClicked
+        MyBase.OnLoad(e)
+    End Sub
+
+    Private Sub OKClicked(ByVal sender As Object, ByVal e As EventArgs)
+        If Not _OKVetoed Then MyBase.DialogResult = System.Windows.Forms.DialogResult.OK
+        _OKVetoed = False
+    End Sub
+
     ''' <summary>Adds a label and a control on one line of pnlMain; returns the next free line.</summary>
     Protected Function AddRow(ByVal Caption As String, ByVal Ctl As Control, ByVal Top As Integer, Optional ByVal Width As Integer = 220) As Integer
-        pnlMain.Controls.Add(New Label With {.Text = Caption, .Location = New Point(12, Top + 3), .AutoSize = True})
+        Dim lbl As New Label
+        lbl.Text = Caption
+        lbl.Location = New Point(12, Top + 3)
+        lbl.AutoSize = True
+        pnlMain.Controls.Add(lbl)
         Ctl.Location = New Point(150, Top)
         Ctl.Width = Width
         pnlMain.Controls.Add(Ctl)

@@ -143,20 +143,22 @@ Public Class InfragisticsPrintManager
     Private Sub PrintPage(ByVal sender As Object, ByVal ev As PrintPageEventArgs)
         Dim projectionPage As Infragistics.Documents.Report.Projection.IProjectionPage = _pages(_index)
         Dim g As New Infragistics.Documents.Graphics.Graphics(ev.Graphics)
-        ' Mono leaves PrintableArea empty; the paper (also in portrait terms) stands in for it there.
-        Dim printableArea As RectangleF = ev.PageSettings.PrintableArea
-        If printableArea.IsEmpty Then printableArea = New RectangleF(0, 0, ev.PageSettings.PaperSize.Width, ev.PageSettings.PaperSize.Height)
-        If _report.Preferences.Printing.FitToMargins Then
+        If ev.PageSettings.PrintableArea.IsEmpty Then
+            ' Mono leaves PrintableArea empty and draws every page, a landscape one too, on the portrait page
+            ' bounds: there the page is fitted into those bounds at one scale.
+            Dim fit As Single = Math.Min(ev.PageBounds.Width * 72 / 100 / projectionPage.Width, ev.PageBounds.Height * 72 / 100 / projectionPage.Height)
+            g.Scale(fit, fit)
+        ElseIf _report.Preferences.Printing.FitToMargins Then
             If ev.PageSettings.Landscape Then
                 ' PrintableArea is in hundredths of an inch, and * 72 / 100 turns it into points,
                 ' e.g. 1100 -> 792. In landscape its height is paired with the page width and its
                 ' width with the page height.
-                Dim scalex As Single = printableArea.Height * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = printableArea.Width * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             Else
-                Dim scalex As Single = printableArea.Width * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = printableArea.Height * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             End If
         Else

@@ -86,8 +86,6 @@ Partial Class PrintSetup
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(496, 8)
-        Me.btnCancel.Size = New System.Drawing.Size(80, 23)
         Me.btnCancel.Text = "Close"
         '
         'pnlMain
