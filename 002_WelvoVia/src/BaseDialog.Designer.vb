@@ -69,6 +69,7 @@ Partial Class BaseDialog
         Me.Panel2.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.Panel2.Location = New System.Drawing.Point(0, 256)
         Me.Panel2.Name = "Panel2"
+        Me.Panel2.Padding = New System.Windows.Forms.Padding(0, 6, 3, 3)
         Me.Panel2.Size = New System.Drawing.Size(400, 32)
         Me.Panel2.TabIndex = 1
         '
@@ -93,8 +94,8 @@ Partial Class BaseDialog
         '
         'btnCancel
         '
-        Me.btnCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnCancel.Dock = System.Windows.Forms.DockStyle.Right
         Me.btnCancel.Location = New System.Drawing.Point(322, 6)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(75, 23)

@@ -144,9 +144,14 @@ Public Class InfragisticsPrintManager
         Dim projectionPage As Infragistics.Documents.Report.Projection.IProjectionPage = _pages(_index)
         Dim g As New Infragistics.Documents.Graphics.Graphics(ev.Graphics)
         If ev.PageSettings.PrintableArea.IsEmpty Then
-            ' Mono leaves PrintableArea empty and draws every page, a landscape one too, on the portrait page
-            ' bounds: there the page is fitted into those bounds at one scale.
-            Dim fit As Single = Math.Min(ev.PageBounds.Width * 72 / 100 / projectionPage.Width, ev.PageBounds.Height * 72 / 100 / projectionPage.Height)
+            ' Mono leaves PrintableArea empty and ignores the paper and orientation chosen per page: its preview
+            ' draws every page on its portrait visible clip, its printer (no clip) on the document's default
+            ' paper, turned when that is landscape. The page is fitted into that area at one scale.
+            Dim area As RectangleF = ev.Graphics.VisibleClipBounds
+            Dim Paper As PaperSize = _pd.DefaultPageSettings.PaperSize
+            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then area = New RectangleF(0, 0, Paper.Height, Paper.Width)
+            If area.IsEmpty Then area = New RectangleF(0, 0, Paper.Width, Paper.Height)
+            Dim fit As Single = Math.Min(area.Width * 72 / 100 / projectionPage.Width, area.Height * 72 / 100 / projectionPage.Height)
             g.Scale(fit, fit)
         ElseIf _report.Preferences.Printing.FitToMargins Then
             If ev.PageSettings.Landscape Then
