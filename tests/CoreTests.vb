@@ -128,6 +128,28 @@ Public Class CoreTestStyle
     End Sub
 End Class
 
+''' <summary>A dialog whose OK handler keeps it open once (DialogResult None), as the product's dialogs veto a bad entry.</summary>
+Public Class CoreTestDialog
+    Inherits BaseDialog
+    Public Vetoes As Integer = 1
+    Public ClosingBeforeHandler As Boolean
+    Private ClosingSeen As Boolean
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        If ClosingSeen Then ClosingBeforeHandler = True
+        If Vetoes > 0 Then
+            Vetoes -= 1
+            Me.DialogResult = DialogResult.None
+        End If
+    End Sub
+    Private Sub CoreTestDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ClosingSeen = True
+    End Sub
+    Private Sub CoreTestDialog_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        btnOK.PerformClick()
+        btnOK.PerformClick()
+    End Sub
+End Class
+
 <CollectionDefinition("WelvoVia.Globals", DisableParallelization:=True)>
 Public Class WelvoViaGlobalsCollection
 End Class
@@ -293,5 +315,65 @@ Public Class CoreTests
         Assert.Equal("x1", p.ID)
         Assert.Equal("Kept title", p.Title)
         d.FindForm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub StartupDashArgumentWinsOverTheLastOpenedDashboard()
+        Globals.SavesFolder = Temp
+        Dim d As Dashboard = ShowDashboard()
+        d.Title = "Last opened"
+        d.SaveDashboard(Path.Combine(Temp, "Last.tld"))
+        d.FindForm.Close()
+        Dim FileName As String = Path.Combine(Temp, "Startup.tld")
+        File.WriteAllText(FileName, "<WelvoViaDash Version=""1""><General Title=""From the argument"" Color1=""-1"" Color2=""-1"" Color3=""-1"" TextColor=""-16777216""/><Structure/></WelvoViaDash>")
+        Globals.Args("StartupDash") = FileName
+        Dim d2 As Dashboard = ShowDashboard()
+        Assert.Equal("From the argument", d2.Title)
+        d2.FindForm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub RefreshOfOnePanelEndsInitialStartupAndAllPanelsRaiseRefreshCompleteOnce()
+        Dim d As Dashboard = ShowDashboard()
+        Dim g As DashboardGrid = Grid(d)
+        g.Reset(True)
+        Dim p As New CoreTestPanel()
+        p.Component = New CoreTestComponent
+        p.DisplayStyle = New CoreTestStyle
+        g.GetStrip(0).Panel(1) = p
+        Dim Raised As Integer = 0
+        AddHandler g.PanelsRefreshComplete, Sub(sender, e) Raised += 1
+        Assert.True(d.IsInitialStartup)
+        p.BeginRefreshData()
+        Assert.Equal(1, Raised)
+        Assert.False(d.IsInitialStartup)
+        g.RefreshAllPanels()
+        Assert.Equal(2, Raised)
+        d.FindForm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub KpiTotalRowAddsUpCountsAndAmountsOnly()
+        Dim c As New CoreTestComponent
+        c.KPIs.Add(New KPI("# Words", Function(sender, e) New KPI.KPIReturnSet(New Dictionary(Of String, Double) From {{"a", 2}, {"b", 3}})))
+        c.KPIs.Add(New KPI("Average Length", Function(sender, e) New KPI.KPIReturnSet(New Dictionary(Of String, Double) From {{"a", 4}, {"b", 6}})))
+        Dim p As New CoreTestPanel()
+        p.Component = c
+        Dim k As New UltraKPIControl
+        p.DisplayStyle = k
+        p.BeginRefreshData()
+        Dim Total As DataRow = k.Table.Rows(k.Table.Rows.Count - 1)
+        Assert.Equal("Total", Total("Name"))
+        Assert.Equal(5.0, Total("# Words"))
+        Assert.True(IsDBNull(Total("Average Length")))
+    End Sub
+
+    <Fact>
+    Public Sub DialogOkWaitsForItsHandlersWhichMayKeepItOpen()
+        Using dlg As New CoreTestDialog
+            Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+            Assert.Equal(0, dlg.Vetoes)
+            Assert.False(dlg.ClosingBeforeHandler)
+        End Using
     End Sub
 End Class
