@@ -143,20 +143,27 @@ Public Class InfragisticsPrintManager
     Private Sub PrintPage(ByVal sender As Object, ByVal ev As PrintPageEventArgs)
         Dim projectionPage As Infragistics.Documents.Report.Projection.IProjectionPage = _pages(_index)
         Dim g As New Infragistics.Documents.Graphics.Graphics(ev.Graphics)
-        ' Mono leaves PrintableArea empty; the paper (also in portrait terms) stands in for it there.
-        Dim printableArea As RectangleF = ev.PageSettings.PrintableArea
-        If printableArea.IsEmpty Then printableArea = New RectangleF(0, 0, ev.PageSettings.PaperSize.Width, ev.PageSettings.PaperSize.Height)
-        If _report.Preferences.Printing.FitToMargins Then
+        If ev.PageSettings.PrintableArea.IsEmpty Then
+            ' Mono leaves PrintableArea empty and ignores the paper and orientation chosen per page: its preview
+            ' draws every page on its portrait visible clip, its printer (no clip) on the document's default
+            ' paper, turned when that is landscape. The page is fitted into that area at one scale.
+            Dim area As RectangleF = ev.Graphics.VisibleClipBounds
+            Dim Paper As PaperSize = _pd.DefaultPageSettings.PaperSize
+            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then area = New RectangleF(0, 0, Paper.Height, Paper.Width)
+            If area.IsEmpty Then area = New RectangleF(0, 0, Paper.Width, Paper.Height)
+            Dim fit As Single = Math.Min(area.Width * 72 / 100 / projectionPage.Width, area.Height * 72 / 100 / projectionPage.Height)
+            g.Scale(fit, fit)
+        ElseIf _report.Preferences.Printing.FitToMargins Then
             If ev.PageSettings.Landscape Then
                 ' PrintableArea is in hundredths of an inch, and * 72 / 100 turns it into points,
                 ' e.g. 1100 -> 792. In landscape its height is paired with the page width and its
                 ' width with the page height.
-                Dim scalex As Single = printableArea.Height * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = printableArea.Width * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             Else
-                Dim scalex As Single = printableArea.Width * 72 / 100 / projectionPage.Width
-                Dim scaley As Single = printableArea.Height * 72 / 100 / projectionPage.Height
+                Dim scalex As Single = ev.PageSettings.PrintableArea.Width * 72 / 100 / projectionPage.Width
+                Dim scaley As Single = ev.PageSettings.PrintableArea.Height * 72 / 100 / projectionPage.Height
                 g.Scale(scalex, scaley)
             End If
         Else
