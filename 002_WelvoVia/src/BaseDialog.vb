@@ -47,26 +47,4 @@ Public Class BaseDialog
         If Not _OKVetoed Then MyBase.DialogResult = System.Windows.Forms.DialogResult.OK
         _OKVetoed = False
     End Sub
-
-    ''' <summary>Adds a label and a control on one line of pnlMain; returns the next free line.</summary>
-    Protected Function AddRow(ByVal Caption As String, ByVal Ctl As Control, ByVal Top As Integer, Optional ByVal Width As Integer = 220) As Integer
-        Dim lbl As New Label
-        lbl.Text = Caption
-        lbl.Location = New Point(12, Top + 3)
-        lbl.AutoSize = True
-        pnlMain.Controls.Add(lbl)
-        Ctl.Location = New Point(150, Top)
-        Ctl.Width = Width
-        pnlMain.Controls.Add(Ctl)
-        Return Top + Math.Max(Ctl.Height, 23) + 6
-    End Function
-
-    ''' <summary>Fits pnlMain between the title band and the button bar.</summary>
-    Protected Sub FitMain(ByVal Width As Integer, ByVal Height As Integer)
-        Me.ClientSize = New Size(Width, 56 + Height + 32)
-        pnlMain.Location = New Point(0, 56)
-        pnlMain.Size = New Size(Width, Height)
-        btnOK.Location = New Point(Width - 164, 5)
-        btnCancel.Location = New Point(Width - 84, 5)
-    End Sub
 End Class
