@@ -417,6 +417,22 @@ Public Class PanelSetupTests
     End Sub
 
     <Fact>
+    Public Sub TitleGivenToABlankPanelStaysWhenItGetsATypeAndData()
+        Dim panel As New BlankPanel With {.Title = "My contacts"}
+        Using dlg As New PanelSetup(panel)
+            AddHandler Application.Idle, AddressOf AcceptSettings
+            Try
+                Choose(dlg.Controls.Find("cboPanelType", True)(0), "ACT Panel")
+                Choose(dlg.Controls.Find("cboComponent", True)(0), "Contact - Contact Query")
+            Finally
+                RemoveHandler Application.Idle, AddressOf AcceptSettings
+            End Try
+            Assert.IsNotType(Of BlankPanel)(dlg.ResultPanel)
+            Assert.Equal("My contacts", dlg.ResultPanel.Title)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListSettingsPageSetsGridLinesAndRowHeightAndShowsThemAgain()
         Dim list As New UltraList
         Dim page As Control = list.PropertiesControl

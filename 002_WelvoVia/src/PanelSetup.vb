@@ -72,6 +72,8 @@ Public Class PanelSetup
             p.ID = _OriginalPanel.ID
         End Try
         p.HostDashboard = _OriginalPanel.HostDashboard
+        ' The new panel keeps the title the blank panel had (one the user gave stays).
+        p.Title = _OriginalPanel.Title
         _Panel = p
     End Sub
 
