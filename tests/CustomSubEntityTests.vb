@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports WelvoVia.ACTPanels12
 Imports Act.Framework.CustomEntities
@@ -62,6 +63,22 @@ Public Class CustomSubEntityTests
         c.Operator = "Contains"
         c.Value = "server"
         Assert.Equal(New List(Of String) From {"Server R5"}, Names(c.Components))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSwitchedToAnotherTableDropTheFirstTablesDateField()
+        Dim c As CustomSubEntityInfo = Fx.NewComponent(Of CustomSubEntityInfo)()
+        c.SubEntityName = "ServiceVisit"
+        c.FilterByDate = True
+        Using frm As Form = c.PropertiesForm
+            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+            Dim dateField As ComboBox = CType(GetType(CustomSubEntityPreferences).GetProperty("cboDateField", flags).GetValue(frm, Nothing), ComboBox)
+            dateField.SelectedItem = dateField.Items.Cast(Of ACTField)().First(Function(f) f.FieldDescriptor.DisplayName = "Visit Date")
+            CType(GetType(CustomSubEntityPreferences).GetProperty("cboTable", flags).GetValue(frm, Nothing), ComboBox).SelectedItem = "Equipment"
+            GetType(ACTPreferencesForm).GetMethod("btnOK_Click", flags).Invoke(frm, New Object() {Nothing, EventArgs.Empty})
+        End Using
+        ' Equipment has no Visit Date: its range falls back to its own Create Date.
+        Assert.Equal("Create Date", c.DateField.FieldDescriptor.DisplayName)
     End Sub
 
     <Fact>

@@ -39,11 +39,13 @@ Public Class CustomSubEntityPreferences
 
     Protected Overrides Sub Apply()
         Dim cse As CustomSubEntityInfo = CType(Entity, CustomSubEntityInfo)
-        If cboTable.SelectedItem IsNot Nothing AndAlso CStr(cboTable.SelectedItem) <> cse.SubEntityName Then cse.SubEntityName = CStr(cboTable.SelectedItem)
+        ' The date and filter fields offered are those of the table the form opened with: another table starts without them.
+        Dim otherTable As Boolean = cboTable.SelectedItem IsNot Nothing AndAlso CStr(cboTable.SelectedItem) <> cse.SubEntityName
+        If otherTable Then cse.SubEntityName = CStr(cboTable.SelectedItem)
         cse.FilterByDate = chkFilterByDate.Checked
-        cse.SetDateField(TryCast(cboDateField.SelectedItem, ACTField))
+        cse.SetDateField(If(otherTable, Nothing, TryCast(cboDateField.SelectedItem, ACTField)))
         MyBase.Apply()
-        cse.Field = TryCast(cboField.SelectedItem, ACTField)
+        cse.Field = If(otherTable, Nothing, TryCast(cboField.SelectedItem, ACTField))
         cse.Operator = CStr(cboOperator.SelectedItem)
         cse.Value = txtValue.Text
     End Sub
