@@ -1,6 +1,3 @@
-Imports System.Xml
-Imports System.Windows.Forms
-Imports System.Drawing
 Imports WelvoVia
 
 ' Plug-in types the loader finds when this assembly sits in the plug-ins folder as a "...Panels" dll.

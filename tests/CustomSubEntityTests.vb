@@ -1,5 +1,3 @@
-Imports System.Reflection
-Imports System.Windows.Forms
 Imports WelvoVia.ACTPanels12
 Imports Act.Framework.CustomEntities
 Imports Act.WelvoVia.QueryFramework

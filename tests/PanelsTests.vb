@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Xml
-Imports System.Windows.Forms
 Imports WelvoVia.ACTPanels12
 Imports Act.WelvoVia.QueryFramework
 

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports WelvoVia
 Imports WelvoVia.ACTPanels12
 Imports Infragistics.Win.UltraWinGrid

@@ -1,9 +1,4 @@
-Imports System.Drawing
-Imports System.Net
-Imports System.Reflection
 Imports System.Threading
-Imports System.Windows.Forms
-Imports System.Xml
 
 ' The "i1" upload: ReportServicesOptions' account/user provisioning and HTMLPrintProvider's upload, through the real
 ' ReportUploader proxy against the report-service stand-in (out/ReportService.StandIn.exe) on a free loopback port.
