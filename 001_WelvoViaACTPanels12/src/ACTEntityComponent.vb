@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' A component listing ACT! records through the framework's managers, filtered by a date range on
 ''' DateField, by record managers (UserNames) and by a group.

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports WelvoVia.ACTPanels12.ACTComponentController
 
 ''' <summary>

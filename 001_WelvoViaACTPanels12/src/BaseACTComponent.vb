@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>An ACT! data component: knows which kind of ACT! record or query it lists.</summary>
 Public Interface IACTDataComponent
     ReadOnly Property ComponentType() As Globals.ComponentTypes

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>Product, version, edition and serial number of the given assembly.</summary>
 Public Class AboutBox
     Private _AppEntryAssembly As Assembly

@@ -1,7 +1,3 @@
-Imports System.Xml
-Imports System.IO
-Imports System.Text
-
 ''' <summary>Base of every display style (list, graph, KPI ...) shown inside a panel.</summary>
 Public Class BaseDisplayStyle
     Inherits UserControl

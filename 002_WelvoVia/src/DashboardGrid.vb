@@ -1,6 +1,4 @@
-Imports System.Xml
 Imports System.Xml.Linq
-Imports System.IO
 
 ''' <summary>One row of the dashboard: panels side by side, equal widths.</summary>
 Public Class DashboardStrip

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>Collects the user's name, e-mail and a description for an error and writes the report file.</summary>
 Public Class ErrorInformationCollector
     Private ReadOnly _Exception As Exception

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>A grid column descriptor over an IField: the grid reads each record's value through the field.</summary>
 Public Class Field
     Inherits PropertyDescriptor

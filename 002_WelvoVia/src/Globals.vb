@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Xml
-Imports System.ComponentModel
-
 ''' <summary>Application-wide state of the dashboard: host arguments, folders, edition, palettes and helpers.</summary>
 Public Module Globals
 

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>One field of a data component: name, type, value of a record, ordering and XML persistence.</summary>
 Public Interface IField
     Enum DataTypes

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The data layer of the logged-on ACT! session: the session's command loader (its connection string)
 ''' and a command processor that runs statements against it.

@@ -1,5 +1,3 @@
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' A preset query offered by the advanced-query editor. QuerySQL is the inner SELECT the criteria filter;
 ''' ReturnSQL, when set, wraps it through its {0} placeholder.

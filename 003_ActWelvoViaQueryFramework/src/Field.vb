@@ -1,5 +1,3 @@
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' One column of an ACT! reporting view, as listed in ACT_COLUMNS. Text members default to "" because
 ''' callers upper-case them without checking for Nothing.

@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' One criteria row of an advanced query: [(] [NOT] table.field operator value [)] AND/OR.
 ''' </summary>

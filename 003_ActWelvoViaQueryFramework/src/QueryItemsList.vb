@@ -1,5 +1,3 @@
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' The criteria rows of an advanced query and the base query they filter. Serialized by XmlSerializer as
 ''' ArrayOfQueryItem (items only; QueryEngine writes the BaseQuery separately).
