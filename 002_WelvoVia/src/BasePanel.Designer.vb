@@ -32,6 +32,8 @@ Partial Class BasePanel
         Me.mnuRemovePanel = New System.Windows.Forms.ToolStripMenuItem()
         Me.lblRightHeader = New System.Windows.Forms.Label()
         Me.flpButtons = New System.Windows.Forms.FlowLayoutPanel()
+        Me.btnRefresh = New System.Windows.Forms.Button()
+        Me.btnSetup = New System.Windows.Forms.Button()
         Me.pnlContent = New System.Windows.Forms.Panel()
         Me.pnlStatus = New System.Windows.Forms.Panel()
         Me.lblStatus = New System.Windows.Forms.Label()
@@ -39,6 +41,7 @@ Partial Class BasePanel
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.pnlHeader.SuspendLayout()
         Me.cmHeader.SuspendLayout()
+        Me.flpButtons.SuspendLayout()
         Me.pnlStatus.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -117,13 +120,41 @@ Partial Class BasePanel
         'flpButtons
         '
         Me.flpButtons.BackColor = System.Drawing.Color.Transparent
+        Me.flpButtons.Controls.Add(Me.btnRefresh)
+        Me.flpButtons.Controls.Add(Me.btnSetup)
         Me.flpButtons.Dock = System.Windows.Forms.DockStyle.Right
         Me.flpButtons.Margin = New System.Windows.Forms.Padding(0)
         Me.flpButtons.Name = "flpButtons"
         Me.flpButtons.Padding = New System.Windows.Forms.Padding(0)
-        Me.flpButtons.Size = New System.Drawing.Size(0, 22)
+        Me.flpButtons.Size = New System.Drawing.Size(44, 22)
         Me.flpButtons.TabIndex = 2
         Me.flpButtons.WrapContents = False
+        '
+        'btnRefresh
+        '
+        Me.btnRefresh.BackColor = System.Drawing.Color.Transparent
+        Me.btnRefresh.FlatAppearance.BorderSize = 0
+        Me.btnRefresh.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnRefresh.Image = My.Resources.Resources.PanelRefresh
+        Me.btnRefresh.Location = New System.Drawing.Point(1, 1)
+        Me.btnRefresh.Margin = New System.Windows.Forms.Padding(1)
+        Me.btnRefresh.Name = "Refresh"
+        Me.btnRefresh.Size = New System.Drawing.Size(20, 20)
+        Me.btnRefresh.TabIndex = 0
+        Me.ToolTip1.SetToolTip(Me.btnRefresh, "Refresh")
+        '
+        'btnSetup
+        '
+        Me.btnSetup.BackColor = System.Drawing.Color.Transparent
+        Me.btnSetup.FlatAppearance.BorderSize = 0
+        Me.btnSetup.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnSetup.Image = My.Resources.Resources.PanelSettings
+        Me.btnSetup.Location = New System.Drawing.Point(23, 1)
+        Me.btnSetup.Margin = New System.Windows.Forms.Padding(1)
+        Me.btnSetup.Name = "ComponentPreferences"
+        Me.btnSetup.Size = New System.Drawing.Size(20, 20)
+        Me.btnSetup.TabIndex = 1
+        Me.ToolTip1.SetToolTip(Me.btnSetup, "Panel Setup")
         '
         'pnlContent
         '
@@ -165,6 +196,7 @@ Partial Class BasePanel
         Me.pnlHeader.ResumeLayout(False)
         Me.pnlHeader.PerformLayout()
         Me.cmHeader.ResumeLayout(False)
+        Me.flpButtons.ResumeLayout(False)
         Me.pnlStatus.ResumeLayout(False)
         Me.ResumeLayout(False)
 
@@ -181,6 +213,8 @@ Partial Class BasePanel
     Friend WithEvents mnuRemovePanel As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents lblRightHeader As System.Windows.Forms.Label
     Friend WithEvents flpButtons As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents btnRefresh As System.Windows.Forms.Button
+    Friend WithEvents btnSetup As System.Windows.Forms.Button
     Friend WithEvents pnlContent As System.Windows.Forms.Panel
     Friend WithEvents pnlStatus As System.Windows.Forms.Panel
     Friend WithEvents lblStatus As System.Windows.Forms.Label

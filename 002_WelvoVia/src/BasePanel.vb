@@ -21,8 +21,8 @@ Public Class BasePanel
     Public Sub New(ByVal ID As String)
         InitializeComponent()
         _ID = ID
-        AddButtonToHeader("ComponentPreferences", "Panel Setup", My.Resources.PanelSettings, AddressOf Setup_Click)
-        AddButtonToHeader("Refresh", "Refresh", My.Resources.PanelRefresh, AddressOf Refresh_Click)
+        HeaderButtons("ComponentPreferences") = btnSetup
+        HeaderButtons("Refresh") = btnRefresh
     End Sub
 
 #Region "Properties"
@@ -200,7 +200,7 @@ Public Class BasePanel
         RaiseEvent RefreshComplete(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub Refresh_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRefresh.Click
+    Private Sub Refresh_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRefresh.Click, btnRefresh.Click
         BeginRefreshData(False)
     End Sub
 #End Region
@@ -213,7 +213,7 @@ Public Class BasePanel
         End Using
     End Sub
 
-    Private Sub Setup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSetup.Click
+    Private Sub Setup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSetup.Click, btnSetup.Click
         ShowSetup()
     End Sub
 

@@ -75,9 +75,7 @@ End Class
 
 ''' <summary>The dashboard's panel grid: rows (strips) of panels, their colours and their XML (the Structure element).</summary>
 Public Class DashboardGrid
-    Inherits UserControl
 
-    Private ReadOnly tlpStrips As TableLayoutPanel
     Private ReadOnly _Strips As New List(Of DashboardStrip)
     Private _Color1 As Color = SystemColors.Control
     Private _Color2 As Color = SystemColors.ControlLightLight
@@ -86,14 +84,11 @@ Public Class DashboardGrid
     Private _RefreshPending As Boolean
     Private _RefreshingAll As Boolean
     Private _LastRefresh As DateTime = DateTime.Now
-    Private WithEvents tmrAutoRefresh As New Timer With {.Interval = 5000}
 
     Public Event PanelsRefreshComplete(ByVal sender As Object, ByVal e As EventArgs)
 
     Public Sub New()
-        tlpStrips = New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1, .Margin = New Padding(0)}
-        tlpStrips.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
-        Me.Controls.Add(tlpStrips)
+        InitializeComponent()
     End Sub
 
 #Region "Colours"
@@ -102,7 +97,8 @@ Public Class DashboardGrid
             Return _Color1
         End Get
         Set(ByVal value As Color)
-            _Color1 = value : RepaintPanels()
+            _Color1 = value
+            RepaintPanels()
         End Set
     End Property
     Public Property Color2() As Color
@@ -110,7 +106,8 @@ Public Class DashboardGrid
             Return _Color2
         End Get
         Set(ByVal value As Color)
-            _Color2 = value : RepaintPanels()
+            _Color2 = value
+            RepaintPanels()
         End Set
     End Property
     Public Property Color3() As Color
@@ -118,7 +115,8 @@ Public Class DashboardGrid
             Return _Color3
         End Get
         Set(ByVal value As Color)
-            _Color3 = value : RepaintPanels()
+            _Color3 = value
+            RepaintPanels()
         End Set
     End Property
     Public Property TextColor() As Color
@@ -126,7 +124,8 @@ Public Class DashboardGrid
             Return _TextColor
         End Get
         Set(ByVal value As Color)
-            _TextColor = value : RepaintPanels()
+            _TextColor = value
+            RepaintPanels()
         End Set
     End Property
     Private Sub RepaintPanels()
