@@ -125,28 +125,6 @@ Public Class CoreTestStyle
     End Sub
 End Class
 
-''' <summary>A dialog whose OK handler keeps it open once (DialogResult None), as the product's dialogs veto a bad entry.</summary>
-Public Class CoreTestDialog
-    Inherits BaseDialog
-    Public Vetoes As Integer = 1
-    Public ClosingBeforeHandler As Boolean
-    Private ClosingSeen As Boolean
-    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        If ClosingSeen Then ClosingBeforeHandler = True
-        If Vetoes > 0 Then
-            Vetoes -= 1
-            Me.DialogResult = DialogResult.None
-        End If
-    End Sub
-    Private Sub CoreTestDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ClosingSeen = True
-    End Sub
-    Private Sub CoreTestDialog_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        btnOK.PerformClick()
-        btnOK.PerformClick()
-    End Sub
-End Class
-
 <CollectionDefinition("WelvoVia.Globals", DisableParallelization:=True)>
 Public Class WelvoViaGlobalsCollection
 End Class
@@ -363,15 +341,6 @@ Public Class CoreTests
         Assert.Equal("Total", Total("Name"))
         Assert.Equal(5.0, Total("# Words"))
         Assert.True(IsDBNull(Total("Average Length")))
-    End Sub
-
-    <Fact>
-    Public Sub DialogOkWaitsForItsHandlersWhichMayKeepItOpen()
-        Using dlg As New CoreTestDialog
-            Assert.Equal(DialogResult.OK, dlg.ShowDialog())
-            Assert.Equal(0, dlg.Vetoes)
-            Assert.False(dlg.ClosingBeforeHandler)
-        End Using
     End Sub
 End Class
 

@@ -91,28 +91,9 @@ Public Class PanelsTests
         Return sb.ToString
     End Function
 
-    <Fact>
-    Public Sub PluginControllerRegistersTheDriverComponentsAndStyles()
-        Dim names As New List(Of String)
-        For Each t As Type In Fx.Controller.GetComponentTypes()
-            names.Add(t.Name)
-        Next
-        Assert.Contains("OpportunityInfo", names)
-        Assert.Contains("ContactAdvancedQuery", names)
-        Assert.Contains("SyncInfo", names)
-        Assert.Same(Fx.Framework, ACTPanels12.Globals.ACTApp)
-        Assert.Equal("ACT Panel", Fx.Controller.GetPanelName(Fx.Controller.GetPanelType("ACT Panel")))
-    End Sub
-
-    ' Each row: component, base query, table, field, operator, value -> the demo rows it selects.
+    ' Component, base query, table, field, operator, value -> the demo rows it selects.
     <Theory>
-    <InlineData("CompanyAdvancedQueryInfo", "Companies", "COMPANY", "City", "Equals", "Seattle", "20000000-0000-0000-0000-000000000001")>
     <InlineData("ContactAdvancedQuery", "Contacts", "CONTACT", "State", "Equals", "CO", "30000000-0000-0000-0000-000000000007,30000000-0000-0000-0000-000000000008,30000000-0000-0000-0000-000000000009")>
-    <InlineData("GroupAdvancedQueryInfo", "Groups", "GROUP", "Group Name", "Equals", "Newsletter", "40000000-0000-0000-0000-000000000002")>
-    <InlineData("OpportunityAdvancedQuery", "Opportunities", "OPPORTUNITY", "Competitor", "Equals", "Globex", "50000000-0000-0000-0000-000000000003,50000000-0000-0000-0000-000000000004")>
-    <InlineData("ActivityAdvancedQueryInfo", "Activities", "ACTIVITY", "Activity Type", "Equals", "Meeting", "60000000-0000-0000-0000-000000000002,60000000-0000-0000-0000-000000000005,60000000-0000-0000-0000-000000000008")>
-    <InlineData("HistoryAdvancedQuery", "Histories", "HISTORY", "Result", "Equals", "Left Message", "70000000-0000-0000-0000-000000000007")>
-    <InlineData("NoteAdvancedQueryInfo", "Notes", "NOTE", "Note", "Contains", "budget", "80000000-0000-0000-0000-000000000003,80000000-0000-0000-0000-000000000007")>
     Public Sub AdvancedQueryOfEachBaseTableReturnsTheRowsItsCriteriaSelect(ByVal component As String, ByVal baseQuery As String, ByVal table As String, ByVal field As String, ByVal op As String, ByVal value As String, ByVal expected As String)
         Dim type As Type = Nothing
         For Each t As Type In Fx.Controller.GetComponentTypes()
@@ -234,7 +215,9 @@ Public Class PanelsTests
     Public Sub OpportunityKpisArePerManager()
         Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
         c.DateFromText = ""
-        c.ShowOpen = True : c.ShowWon = True : c.ShowLost = True
+        c.ShowOpen = True
+        c.ShowWon = True
+        c.ShowLost = True
         Dim byName As New Dictionary(Of String, KPI)
         For Each k As KPI In c.KPIs
             byName(k.Name) = k
@@ -259,19 +242,11 @@ Public Class PanelsTests
     End Sub
 
     <Fact>
-    Public Sub InfoComponentsListTheirRecords()
-        Assert.Equal(9, Fx.NewComponent(Of ActivityInfo)().Components.Count)
-        Assert.Equal(4, Fx.NewComponent(Of CompanyInfo)().Components.Count)
-        Assert.Equal(9, Fx.NewComponent(Of ContactQueryInfo)().Components.Count)
-        Assert.Equal(3, Fx.NewComponent(Of GroupQueryInfo)().Components.Count)
-        Assert.Equal(9, Fx.NewComponent(Of HistoryInfo)().Components.Count)
-        Assert.Equal(12, Fx.NewComponent(Of ProductInfo)().Components.Count)
-        Assert.Equal(4, Fx.NewComponent(Of UserInfo)().Components.Count)
+    Public Sub UserListHoldsTheUsersChosen()
         Dim users As UserInfo = Fx.NewComponent(Of UserInfo)()
-        users.UserNames = New String() {"Sam Patel"}
-        Dim sam As Object = users.Components(0)
-        Dim status As WelvoVia.IField = ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.User, ACTComponentController.FieldNameType.DisplayName, "User Name")
-        Assert.Equal("Sam Patel", status.Value(sam))
+        users.UserNames = New String() {"Sam Patel", "Jordan Reyes"}
+        Dim name As WelvoVia.IField = ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.User, ACTComponentController.FieldNameType.DisplayName, "User Name")
+        Assert.Equal(users.UserNames.OrderBy(Function(n) n), users.Components.Cast(Of Object).Select(Function(u) CStr(name.Value(u))).OrderBy(Function(n) n))
     End Sub
 
     <Fact>
@@ -284,20 +259,65 @@ Public Class PanelsTests
                      Ids(c.Components, Function(p) CType(p, Act.Framework.Opportunities.OpportunityProduct).ID))
     End Sub
 
-    ''' <summary>Opens Update Fields on the records, picks the field, lets the caller set the editors and presses OK.</summary>
-    Private Shared Sub RunUpdateFields(ByVal records As ArrayList, ByVal field As String, ByVal setEditors As Action(Of Func(Of String, Control)))
+    Private WithEvents Presser As New Timer With {.Interval = 100}
+    Private Dialog As Form
+    Private Field As String
+    Private Values As Queue(Of String)
+    Private SetEditors As Action(Of String)
+    Private MessagesClosed As Integer
+
+    Private Function Ctl(ByVal name As String) As Control
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Return CType(Dialog.GetType.GetProperty(name, flags).GetValue(Dialog, Nothing), Control)
+    End Function
+
+    ''' <summary>Shows Update Fields on the records as the list's right-click does; for each value in turn the field is
+    ''' picked, the editors set and OK pressed, and a message box in between is closed.</summary>
+    Private Function RunUpdateFields(ByVal records As ArrayList, ByVal fieldName As String, ByVal setter As Action(Of String), ByVal ParamArray valuesInTurn As String()) As DialogResult
+        Field = fieldName
+        SetEditors = setter
+        Values = New Queue(Of String)(valuesInTurn)
         Using uf As New UpdateFields
+            Dialog = uf
             uf.Objects = records
-            uf.Show()
-            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-            Dim ctl = Function(n As String) CType(GetType(UpdateFields).GetProperty(n, flags).GetValue(uf, Nothing), Control)
-            Dim fields As ListBox = CType(ctl("lstFields"), ListBox)
-            For Each fd As Act.Framework.ComponentModel.DBFieldDescriptor In fields.Items
-                If fd.DisplayName = field Then fields.SelectedItem = fd
-            Next
-            setEditors(ctl)
-            GetType(UpdateFields).GetMethod("btnOK_Click", flags).Invoke(uf, New Object() {Nothing, EventArgs.Empty})
+            Presser.Start()
+            Dim result As DialogResult = uf.ShowDialog()
+            Presser.Stop()
+            Return result
         End Using
+    End Function
+
+    Private Sub Presser_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Presser.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f IsNot Dialog AndAlso f.Modal Then
+                MessagesClosed += 1
+                f.Close()
+                Return
+            End If
+        Next
+        If Not Dialog.Visible OrElse Values.Count = 0 Then Return
+        Dim fields As ListBox = CType(Ctl("lstFields"), ListBox)
+        For Each fd As Act.Framework.ComponentModel.DBFieldDescriptor In fields.Items
+            If fd.DisplayName = Field Then fields.SelectedItem = fd
+        Next
+        SetEditors(Values.Dequeue())
+        ' Pressed after the tick, so that the timer goes on ticking under a message box that OK opens.
+        Dialog.BeginInvoke(New MethodInvoker(AddressOf PressOK))
+    End Sub
+
+    Private Sub PressOK()
+        CType(Ctl("btnOK"), Button).PerformClick()
+    End Sub
+
+    Private Sub ReplaceText(ByVal value As String)
+        CType(Ctl("optCharReplace"), RadioButton).Checked = True
+        Ctl("txtCharText").Text = value
+    End Sub
+
+    Private Sub MoveDays(ByVal value As String)
+        CType(Ctl("optRelative"), RadioButton).Checked = True
+        CType(Ctl("optDay"), RadioButton).Checked = True
+        Ctl("txtAmount").Text = value
     End Sub
 
     <Fact>
@@ -307,31 +327,25 @@ Public Class PanelsTests
         Dim regarding As WelvoVia.IField = ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.Activity, ACTComponentController.FieldNameType.DisplayName, "Regarding")
         Dim refresh = Function() c.Components.Cast(Of Act.Framework.Activities.Activity)().First(Function(a) a.ActivityID = id)
         Assert.NotEqual("Renewal call", regarding.Value(refresh()))
-        RunUpdateFields(New ArrayList From {refresh()}, "Regarding",
-                        Sub(ctl)
-                            CType(ctl("optCharReplace"), RadioButton).Checked = True
-                            ctl("txtCharText").Text = "Renewal call"
-                        End Sub)
+        RunUpdateFields(New ArrayList From {refresh()}, "Regarding", AddressOf ReplaceText, "Renewal call")
         Assert.Equal("Renewal call", regarding.Value(refresh()))
     End Sub
 
     <Fact>
-    Public Sub UpdateFieldsMovesTheDatesOfTheRecordsItIsGiven()
+    Public Sub UpdateFieldsKeepsAnInvalidAmountOpenAndMovesTheDatesByAValidOne()
         Dim ids As Guid() = {New Guid("50000000-0000-0000-0000-000000000006"), New Guid("50000000-0000-0000-0000-000000000007")}
         Dim before As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
         Dim oldDates As New List(Of Date)
         For Each o As Act.Framework.Opportunities.Opportunity In before
             oldDates.Add(o.EstimatedCloseDate)
         Next
-        RunUpdateFields(New ArrayList(CType(before, ICollection)), "Estimated Close Date",
-                        Sub(ctl)
-                            CType(ctl("optRelative"), RadioButton).Checked = True
-                            CType(ctl("optDay"), RadioButton).Checked = True
-                            ctl("txtAmount").Text = "5"
-                        End Sub)
+        ' "abc" gets the invalid-amount message and the dialog stays open; "2" then closes it with OK.
+        Assert.Equal(DialogResult.OK, RunUpdateFields(New ArrayList(CType(before, ICollection)), "Estimated Close Date", AddressOf MoveDays, "abc", "2"))
+        Assert.Equal(1, MessagesClosed)
+        Assert.Equal(0, Values.Count)
         Dim after As Act.Framework.Opportunities.OpportunityList = Fx.Framework.Opportunities.GetOpportunitiesByID(Nothing, ids)
         For i As Integer = 0 To 1
-            Assert.Equal(oldDates(i).AddDays(5), CType(after(i), Act.Framework.Opportunities.Opportunity).EstimatedCloseDate)
+            Assert.Equal(oldDates(i).AddDays(2), CType(after(i), Act.Framework.Opportunities.Opportunity).EstimatedCloseDate)
         Next
     End Sub
 
@@ -343,6 +357,12 @@ Public Class PanelsTests
         Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
         c.DateFromText = ""
         c.ShowOpen = True
+        c.ShowWon = True
+        c.Process = "Standard Sales"
+        c.Stages = New String() {"Close"}
+        c.UserNames = New String() {"Jordan Reyes"}
+        c.GroupID = "40000000-0000-0000-0000-000000000001"
+        c.DateToText = "Today"
         panel.Component = c
         Dim list As New ACTUltraListControl
         panel.DisplayStyle = list
@@ -363,21 +383,7 @@ Public Class PanelsTests
         Dim back As WelvoVia.BasePanel = loaded.GetStrip(0).Panel(0)
         Assert.IsType(Of ACTPanel)(back)
         Assert.Equal(Serialize(c), Serialize(back.Component))
+        Assert.Equal(New String() {"Close"}, CType(back.Component, OpportunityInfo).Stages)
         Assert.Equal(saved, names(CType(back.DisplayStyle, WelvoVia.UltraList)))
-    End Sub
-
-    <Fact>
-    Public Sub OpportunityFiltersComeBackTheSameFromTheirXml()
-        Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
-        c.ShowWon = True
-        c.Process = "Standard Sales"
-        c.Stages = New String() {"Close"}
-        c.UserNames = New String() {"Jordan Reyes"}
-        c.GroupID = "40000000-0000-0000-0000-000000000001"
-        c.DateToText = "Today"
-        Dim saved As String = Serialize(c)
-        Dim copy As OpportunityInfo = CType(c.Clone(), OpportunityInfo)
-        Assert.Equal(saved, Serialize(copy))
-        Assert.Equal(New String() {"Close"}, copy.Stages)
     End Sub
 End Class

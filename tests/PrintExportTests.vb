@@ -198,6 +198,17 @@ Public Class PrintExportTests
             If Not exited Then p.Kill()
             Assert.True(exited, "the headless run did not exit")
         End Using
-        Assert.True(New FileInfo(output).Length > 0)
+        Dim written As String
+        If mode = "PrintAtStartup" Then
+            written = Run("pdftotext", """" & output & """ -")
+        Else
+            Using fs As New FileStream(output, FileMode.Open, FileAccess.Read)
+                Dim sheet As NPOI.SS.UserModel.ISheet = New NPOI.XSSF.UserModel.XSSFWorkbook(fs).GetSheetAt(0)
+                written = String.Join(vbLf, Enumerable.Range(0, sheet.LastRowNum + 1).Select(Function(r) sheet.GetRow(r)?.GetCell(0)?.ToString))
+            End Using
+        End If
+        For Each row As String() In VisibleRows(GridOf(Companies))
+            Assert.Contains(row(0), written)
+        Next
     End Sub
 End Class

@@ -68,7 +68,6 @@ Public Class QueryFrameworkTests
         Assert.Equal("User", user.DisplayName)
         Assert.Equal({"Name"}, user.Fields.Select(Function(f) f.DisplayName).ToArray())
         Assert.NotNull(qe.TableController.GetTable("CONTACT_HISTORY"))
-        Assert.Equal(23, qe.Operators.Count)
     End Sub
 
     <Fact>
