@@ -183,7 +183,7 @@ Public Class PanelSetup
     ''' <summary>The table and name of every field the panel's component offers.</summary>
     Private Function FieldKeys() As String
         Dim Keys As New System.Text.StringBuilder
-        For Each f As Object In _Panel.Component.Fields
+        For Each f As Object In If(_Panel.Component.Fields, New ArrayList)
             Dim fi As IField = If(TypeOf f Is ListColumn, CType(f, ListColumn).Field, TryCast(f, IField))
             If fi IsNot Nothing Then
                 Keys.Append(fi.Table & "|" & fi.Name & ";")
