@@ -105,6 +105,17 @@ Public Class UltraListPropertiesControl
     End Sub
 
     ''' <summary>
+    ''' The list keeps its sort as a column's place: the place in Cols of the column it is sorted by
+    ''' (-1 when that column is left out).
+    ''' </summary>
+    Private Function SortedPlace(ByVal Cols As ArrayList) As Integer
+        Dim Old As List(Of ListColumn) = ExistingColumns.Cast(Of ListColumn).Where(Function(c) c.Field IsNot Nothing).ToList
+        Dim i As Integer = _List.SortColumn
+        If i < 0 OrElse i >= Old.Count Then Return i
+        Return Cols.IndexOf(Old(i))
+    End Function
+
+    ''' <summary>
     ''' Runs when the page is taken off its container: the columns reach the list only when they were
     ''' changed here; font, grid lines and maximum row height are written as the page shows them.
     ''' </summary>
@@ -112,7 +123,10 @@ Public Class UltraListPropertiesControl
         If Me.Parent Is Nothing AndAlso _Loaded AndAlso _List IsNot Nothing Then
             If HasChanged Then
                 Dim Cols As ArrayList = SelectedColumns()
-                If Cols.Count > 0 Then _List.Columns = Cols
+                If Cols.Count > 0 Then
+                    _List.SortColumn = SortedPlace(Cols)
+                    _List.Columns = Cols
+                End If
                 SetHasChanged(False)
             End If
             If _ListFont IsNot Nothing Then _List.ListFont = _ListFont

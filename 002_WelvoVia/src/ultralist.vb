@@ -94,7 +94,7 @@ Public Class UltraList
     ''' The getter reads the live grid, while the setter only stores _SortColumn. Setting a value
     ''' therefore does not change what the getter returns.
     ''' </summary>
-    Protected Property SortColumn() As Integer
+    Protected Friend Property SortColumn() As Integer
         Get
             If grdData.DisplayLayout.Bands(0).SortedColumns.Count > 0 Then
                 ' Find index of first non-group-by column
