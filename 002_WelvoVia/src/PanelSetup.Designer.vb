@@ -33,16 +33,16 @@ Partial Class PanelSetup
         '
         'Panel2
         '
-        Me.Panel2.Location = New System.Drawing.Point(0, 489)
-        Me.Panel2.Size = New System.Drawing.Size(550, 32)
+        Me.Panel2.Location = New System.Drawing.Point(0, 543)
+        Me.Panel2.Size = New System.Drawing.Size(632, 32)
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(386, 5)
+        Me.btnOK.Location = New System.Drawing.Point(468, 5)
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(466, 5)
+        Me.btnCancel.Location = New System.Drawing.Point(548, 5)
         '
         'pnlMain
         '
@@ -55,7 +55,7 @@ Partial Class PanelSetup
         Me.pnlMain.Controls.Add(Me.cboStyle)
         Me.pnlMain.Controls.Add(Me.pnlStyleProperties)
         Me.pnlMain.Location = New System.Drawing.Point(0, 56)
-        Me.pnlMain.Size = New System.Drawing.Size(550, 433)
+        Me.pnlMain.Size = New System.Drawing.Size(632, 487)
         '
         'lblPanelType
         '
@@ -119,12 +119,12 @@ Partial Class PanelSetup
         Me.pnlStyleProperties.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.pnlStyleProperties.Location = New System.Drawing.Point(12, 95)
         Me.pnlStyleProperties.Name = "pnlStyleProperties"
-        Me.pnlStyleProperties.Size = New System.Drawing.Size(526, 330)
+        Me.pnlStyleProperties.Size = New System.Drawing.Size(608, 384)
         Me.pnlStyleProperties.TabIndex = 7
         '
         'PanelSetup
         '
-        Me.ClientSize = New System.Drawing.Size(550, 521)
+        Me.ClientSize = New System.Drawing.Size(632, 575)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Sizable
         Me.Name = "PanelSetup"
         Me.Title = "Panel Setup"
