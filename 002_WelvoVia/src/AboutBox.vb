@@ -25,10 +25,4 @@ Public Class AboutBox
                 "Edition: " & Globals.Edition & vbCrLf & "Serial number: " & Globals.SerialNumber & vbCrLf & vbCrLf & Copyright
         End Set
     End Property
-
-    Public ReadOnly Property InfoText() As String
-        Get
-            Return lblInfo.Text
-        End Get
-    End Property
 End Class

@@ -308,7 +308,6 @@ Public Class DashboardGrid
                 xw.WriteStartElement("Panel")
                 Dim PanelName As String = Globals.Plugins.GetPanelName(p.GetType)
                 xw.WriteAttributeString("Type", If(PanelName = "", BlankPanel.PanelName, PanelName))
-                xw.WriteAttributeString("Class", p.GetType.FullName)
                 xw.WriteAttributeString("ID", p.ID)
                 xw.WriteAttributeString("Title", p.Title)
                 If p.Component IsNot Nothing Then
@@ -345,16 +344,24 @@ Public Class DashboardGrid
         If _Strips.Count = 0 Then AddStrip().Panel(0) = New BlankPanel()
     End Sub
 
+    ''' <summary>A new panel of the type with the ID: through the constructor taking the ID, else the parameterless one.</summary>
+    Friend Shared Function NewPanel(ByVal PanelType As Type, ByVal ID As String) As BasePanel
+        Dim Panel As BasePanel
+        Try
+            Panel = Globals.Plugins.GetNewInstance(PanelType, ID)
+        Catch ex As Exception
+            Panel = CType(Activator.CreateInstance(PanelType), BasePanel)
+            Panel.ID = ID
+        End Try
+        Return Panel
+    End Function
+
     Private Function CreatePanel(ByVal PanelEl As XElement) As BasePanel
         Dim ID As String = If(CStr(PanelEl.Attribute("ID")), Guid.NewGuid.ToString)
         Dim PanelType As Type = Globals.Plugins.GetPanelType(If(CStr(PanelEl.Attribute("Type")), ""))
         Dim Panel As BasePanel = Nothing
         If PanelType IsNot Nothing Then
-            Try
-                Panel = Globals.Plugins.GetNewInstance(PanelType, ID)
-            Catch ex As Exception
-                Panel = CType(Activator.CreateInstance(PanelType), BasePanel)
-            End Try
+            Panel = NewPanel(PanelType, ID)
         End If
         If Panel Is Nothing Then
             ' An unknown panel type (plug-in missing or not allowed) keeps its place as a blank panel.

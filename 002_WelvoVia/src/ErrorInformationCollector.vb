@@ -1,7 +1,6 @@
 ''' <summary>Collects the user's name, e-mail and a description for an error and writes the report file.</summary>
 Public Class ErrorInformationCollector
     Private ReadOnly _Exception As Exception
-    Private _ReportFile As String
 
     Public Sub New(ByVal ex As Exception)
         InitializeComponent()
@@ -10,13 +9,6 @@ Public Class ErrorInformationCollector
         txtEmail.Text = Globals.ErrorEmail
         txtError.Text = If(ex Is Nothing, "(no error recorded)", ex.ToString)
     End Sub
-
-    ''' <summary>The file the last report was written to.</summary>
-    Public ReadOnly Property ReportFile() As String
-        Get
-            Return _ReportFile
-        End Get
-    End Property
 
     ''' <summary>Writes the report (sender, description, error, edition and the log's tail) into the application data folder.</summary>
     Public Function SaveReport() As String
@@ -38,9 +30,9 @@ Public Class ErrorInformationCollector
                 sb.AppendLine(Lines(i))
             Next
         End If
-        _ReportFile = Path.Combine(Globals.AppDataFolder, "ErrorReport_" & DateTime.Now.ToString("yyyyMMdd_HHmmss") & ".txt")
-        File.WriteAllText(_ReportFile, sb.ToString)
-        Return _ReportFile
+        Dim ReportFile As String = Path.Combine(Globals.AppDataFolder, "ErrorReport_" & DateTime.Now.ToString("yyyyMMdd_HHmmss") & ".txt")
+        File.WriteAllText(ReportFile, sb.ToString)
+        Return ReportFile
     End Function
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click

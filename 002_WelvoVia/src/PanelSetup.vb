@@ -64,13 +64,7 @@ Public Class PanelSetup
     Private Sub UsePanelType()
         Dim it As Item = TryCast(cboPanelType.SelectedItem, Item)
         If it Is Nothing OrElse _Panel.GetType Is it.Value Then Return
-        Dim p As BasePanel
-        Try
-            p = Globals.Plugins.GetNewInstance(CType(it.Value, Type), _OriginalPanel.ID)
-        Catch
-            p = CType(Activator.CreateInstance(CType(it.Value, Type)), BasePanel)
-            p.ID = _OriginalPanel.ID
-        End Try
+        Dim p As BasePanel = DashboardGrid.NewPanel(CType(it.Value, Type), _OriginalPanel.ID)
         p.HostDashboard = _OriginalPanel.HostDashboard
         ' The new panel keeps the title the blank panel had (one the user gave stays).
         p.Title = _OriginalPanel.Title

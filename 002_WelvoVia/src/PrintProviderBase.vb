@@ -102,10 +102,6 @@ Public MustInherit Class PrintProvider
         Return BeginPrint()
     End Function
 
-    Protected Overridable Sub EndPrint()
-        OnComplete(Me, EventArgs.Empty)
-    End Sub
-
     Protected Sub OnComplete(ByVal sender As Object, ByVal e As EventArgs)
         RaiseEvent PrintComplete(sender, e)
     End Sub
