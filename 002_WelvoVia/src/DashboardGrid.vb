@@ -1,5 +1,3 @@
-Imports System.Xml.Linq
-
 ''' <summary>One row of the dashboard: panels side by side, equal widths.</summary>
 Public Class DashboardStrip
     Inherits TableLayoutPanel

@@ -66,7 +66,10 @@ Public Class Excel
                 Dim Text As String = If(c < Cells.Length, Cells(c), Nothing)
                 If String.IsNullOrEmpty(Text) Then Continue For
                 Any = True
-                If Not IsNumber(Text, Nothing) Then Numeric(c) = False : Exit For
+                If Not IsNumber(Text, Nothing) Then
+                    Numeric(c) = False
+                    Exit For
+                End If
             Next
             Numeric(c) = Numeric(c) AndAlso Any
         Next

@@ -104,7 +104,8 @@ Public Class NameDescriptionPair
     Public Sub New()
     End Sub
     Public Sub New(ByVal Name As String, ByVal Description As String)
-        Me.Name = Name : Me.Description = Description
+        Me.Name = Name
+        Me.Description = Description
     End Sub
     Public Overrides Function ToString() As String
         Return If(String.IsNullOrEmpty(Description), Name, Description)
@@ -136,7 +137,9 @@ Public Class KPI
         Me.New(Name, False, Handler)
     End Sub
     Public Sub New(ByVal Name As String, ByVal IsCurrency As Boolean, ByVal Handler As KPIEventHandler)
-        Me.Name = Name : Me.IsCurrency = IsCurrency : _Handler = Handler
+        Me.Name = Name
+        Me.IsCurrency = IsCurrency
+        _Handler = Handler
     End Sub
     ''' <summary>Runs the handler; Nothing when there is none.</summary>
     Public Function GetValues(ByVal sender As Object) As KPIReturnSet

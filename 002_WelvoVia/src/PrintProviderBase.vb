@@ -1,5 +1,3 @@
-Imports System.Drawing.Printing
-
 ''' <summary>
 ''' Base of the print and export providers. Print items are stored as panel IDs (or "-PageBreak-") in the
 ''' dashboard's own PrintOptions, so what PrintSetup chooses is saved with the dashboard; CurrentPrintList
@@ -15,7 +13,9 @@ Public MustInherit Class PrintProvider
         Public Property PrintPosition As Single
         Public Property PrintOptions As PrintOptions
         Public Sub New(ByVal Graphics As Graphics, ByVal PrintPosition As Single, ByVal PrintOptions As PrintOptions)
-            Me.Graphics = Graphics : Me.PrintPosition = PrintPosition : Me.PrintOptions = PrintOptions
+            Me.Graphics = Graphics
+            Me.PrintPosition = PrintPosition
+            Me.PrintOptions = PrintOptions
         End Sub
     End Class
 
@@ -77,7 +77,10 @@ Public MustInherit Class PrintProvider
                     Result.Add(PageBreak)
                 Else
                     For Each p As BasePanel In Panels
-                        If p.ID = CStr(ID) Then Result.Add(p) : Exit For
+                        If p.ID = CStr(ID) Then
+                            Result.Add(p)
+                            Exit For
+                        End If
                     Next
                 End If
             Next
@@ -136,7 +139,10 @@ Public MustInherit Class PrintProvider
                 Continue While
             End If
             Dim Panel As BasePanel = CType(Item, BasePanel)
-            If Panel.DisplayStyle Is Nothing Then _ItemIndex += 1 : Continue While
+            If Panel.DisplayStyle Is Nothing Then
+                _ItemIndex += 1
+                Continue While
+            End If
             PrintOptions.IsFirstPanelOnPage = Not PrintedOnPage
             Dim StartPosition As Single = pa.PrintPosition
             Dim TitleHeight As Single = g.MeasureString(Panel.Title, TextFont).Height

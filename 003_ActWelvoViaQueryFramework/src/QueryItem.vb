@@ -50,7 +50,8 @@ Public Class QueryItem
     ''' values outside quotes must be numbers. False when a needed value is missing or does not parse.
     ''' </summary>
     Friend Function TryGetSQLValues(ByRef v2 As String, ByRef v3 As String) As Boolean
-        v2 = "" : v3 = ""
+        v2 = ""
+        v3 = ""
         If Not NeedsValue Then Return True
         Dim val As String = If(Value, "").Trim()
         If val = "" Then Return False

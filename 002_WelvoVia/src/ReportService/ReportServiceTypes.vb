@@ -1,6 +1,5 @@
 ' Data and event-argument types of the ReportUploaderSoap proxy (ReportUploader.vb) that Reference.vb lacks,
 ' in the shape the SOAP service (namespace http://tempuri.org/) sends and expects.
-Imports System
 
 Namespace ReportService
 

@@ -1,6 +1,5 @@
 ' Event-argument types named by the activation service proxy's delegates in Reference.vb (a licence-check
 ' client). Only what Reference.vb needs to compile: there is no client or server behind them.
-Imports System
 
 Namespace wsActivation
 
