@@ -760,7 +760,6 @@ Public Class Dashboard
             ' The grid is cleared first so panels from the previous dashboard do not remain when
             ' the new file has fewer.
             Me.DashboardGrid.Reset()
-            Me.PrintOptions = New PrintOptions
             Do
                 Reader.Read()
                 If (Reader.NodeType = XmlNodeType.Element) Then
@@ -1003,7 +1002,7 @@ Public Class Dashboard
     Private Sub btnAlerts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAlerts.Click
 
         If Globals.IsAlertsInstalled Then
-            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\DalviVel\WelvoViaAlerts\", True)
+            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\DalviVel\\WelvoViaAlerts\\", True)
             If RegistryKey IsNot Nothing Then
                 Dim Path As String = RegistryKey.GetValue("InstallPath")
                 If IO.Directory.Exists(Path) Then
@@ -1245,7 +1244,7 @@ Public Class Dashboard
                 Else
                     If Globals.Args("OutputToExcel") Then
                         Try
-                            Logging.WriteToLog("Printing to Excel: " & Globals.Args("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
+                            Logging.WriteToLog("Printing to Excel: " & Globals.Args.ContainsKey("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
                             System.Windows.Forms.Application.DoEvents()
 
                             Me.PrintProvider = New ExcelPrintProvider(Me.DashboardGrid)

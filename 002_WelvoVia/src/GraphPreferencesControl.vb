@@ -38,9 +38,9 @@ Public Class GraphPreferencesControl
         End Get
     End Property
     Private Sub GraphPreferences_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        cboCategory.DisplayMember = "DisplayName"
-        cboGroup.DisplayMember = "DisplayName"
-        cboValue.DisplayMember = "DisplayName"
+        cboCategory.DisplayMember = "DiplayName"
+        cboGroup.DisplayMember = "DiplayName"
+        cboValue.DisplayMember = "DiplayName"
 
         ' With the parameterless constructor Component stays Nothing, and the panel loads no
         ' settings.
