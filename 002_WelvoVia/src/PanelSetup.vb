@@ -64,13 +64,7 @@ Public Class PanelSetup
     Private Sub UsePanelType()
         Dim it As Item = TryCast(cboPanelType.SelectedItem, Item)
         If it Is Nothing OrElse _Panel.GetType Is it.Value Then Return
-        Dim p As BasePanel
-        Try
-            p = Globals.Plugins.GetNewInstance(CType(it.Value, Type), _OriginalPanel.ID)
-        Catch
-            p = CType(Activator.CreateInstance(CType(it.Value, Type)), BasePanel)
-            p.ID = _OriginalPanel.ID
-        End Try
+        Dim p As BasePanel = DashboardGrid.NewPanel(CType(it.Value, Type), _OriginalPanel.ID)
         p.HostDashboard = _OriginalPanel.HostDashboard
         ' The new panel keeps the title the blank panel had (one the user gave stays).
         p.Title = _OriginalPanel.Title
@@ -183,7 +177,7 @@ Public Class PanelSetup
     ''' <summary>The table and name of every field the panel's component offers.</summary>
     Private Function FieldKeys() As String
         Dim Keys As New System.Text.StringBuilder
-        For Each f As Object In _Panel.Component.Fields
+        For Each f As Object In If(_Panel.Component.Fields, New ArrayList)
             Dim fi As IField = If(TypeOf f Is ListColumn, CType(f, ListColumn).Field, TryCast(f, IField))
             If fi IsNot Nothing Then
                 Keys.Append(fi.Table & "|" & fi.Name & ";")
