@@ -368,7 +368,7 @@ Public Class ACTComponentController
                             If Opps.Count > 0 Then
                                 Opp = Opps(0)
                                 Dim Contact As Contacts.Contact = GetSubComponent(ACTField, Opp, Globals.ComponentTypes.Opportunity, Globals.ComponentTypes.Contact, TableName, FieldDescriptor)
-                                If Contact IsNot Nothing Then Component = Contact Else Component = Nothing
+                                If Contact IsNot Nothing Then Component = Contact Else Contact = Nothing
                             Else
                                 Opp = Nothing
                                 Component = Nothing

@@ -199,9 +199,9 @@ Public Class ACTDriver
             Try
                 ' All three settings share one Try, so the first failure skips the rest and is
                 ' only logged.
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("DatabaseName") = Globals.ACTApp.CurrentDatabase
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("UserName") = Globals.ACTApp.CurrentUser.UserLogOn
-                Globals.DashboardForm.Dashboard1.CustomGlobalSettings("Company") = Globals.ACTApp.CurrentUser.Contact.Company
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("DatabaseName", Globals.ACTApp.CurrentDatabase)
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("UserName", Globals.ACTApp.CurrentUser.UserLogOn)
+                Globals.DashboardForm.Dashboard1.CustomGlobalSettings.Add("Company", Globals.ACTApp.CurrentUser.Contact.Company)
             Catch ex As Exception
                 Logging.WriteToLog("There was a problem setting the custom settings.", Logging.DiagnosticLevel.Shortform, ex, False)
             End Try
@@ -257,7 +257,7 @@ Public Class ACTDriver
 
                 _fldInit.SetValue(_uiManager, True)
 
-                If LeftPanel IsNot Nothing Then LeftPanel.RefreshTip()
+                LeftPanel.RefreshTip()
             End If
 
             DashForm.Dashboard1.MakeDashboardGridVisible()
@@ -398,7 +398,6 @@ Public Class ACTDriver
             ' A new container is created on every tick, including ticks that find no "Contacts"
             ' control.
             CC = New UltraExplorerBarContainerControl
-            If barGroup Is Nothing Then barGroup = New UltraExplorerBarGroup
 
 
             Dim uExpBar As UltraExplorerBar = DirectCast(Globals.ACTUI.Controls.Find("ultraExplorerBar1", True)(0), Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)

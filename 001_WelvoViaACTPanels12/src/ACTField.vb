@@ -454,7 +454,7 @@ Public Class ACTField
         _DataType = DataType
     End Sub
 
-    Public Overridable ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType
+    Public Overridable ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType, IField.FieldType
         Get
             ' Unknown means no type was set through SetDataType, so the type is worked out
             ' from the descriptor.

@@ -213,11 +213,7 @@ Public Class HistoryInfo
     Protected Overrides Function LoadRecords() As IEnumerable
         Dim ids As Guid() = GetIDs("SELECT HISTORYID FROM HISTORY")
         If ids.Length = 0 Then Return New ArrayList
-        Dim tHMD As Type = GetType(Act.Framework.ActFramework).Assembly.GetType("Act.Framework.Histories.HistoryManagerDB", True)
-        Dim piCommandLoader As PropertyInfo = GetType(Act.Framework.Security.SessionManager).GetProperty("CommandLoader", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.GetProperty)
-        Dim miAttachmentProxy As MethodInfo = GetType(Act.Framework.SupplementalFiles.SupplementalFileManager).GetMethod("GetAttachmentProxy", BindingFlags.Instance Or BindingFlags.NonPublic)
-        Dim HMD As Object = Activator.CreateInstance(tHMD, New Object() {Globals.ACTApp, piCommandLoader.GetValue(Globals.ACTApp.SessionManager, Nothing), Globals.ACTApp.CurrentUser.ID, miAttachmentProxy.Invoke(Globals.ACTApp.SupplementalFileManager, New Object() {})})
-        Return CType(HMD.getdatarange(ids), IEnumerable)
+        Return HistoryAdvancedQuery.GetHistory(ids)
     End Function
     Public Overrides ReadOnly Property fdRecordManager() As IField
         Get
@@ -511,6 +507,11 @@ Public Class UserInfo
         End Get
     End Property
     Public Overrides ReadOnly Property UsesDateFields() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+    Public Overrides ReadOnly Property ShowSelectGroupButton() As Boolean
         Get
             Return False
         End Get

@@ -62,7 +62,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             Me.lblDescription.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
             Me.lblDescription.Location = New System.Drawing.Point(8, 36)
             Me.lblDescription.Name = "lblDescription"
-            Me.lblDescription.Size = New System.Drawing.Size(842, 40)
+            Me.lblDescription.Size = New System.Drawing.Size(842, 48)
             Me.lblDescription.TabIndex = 2
             '
             'pnlRows
@@ -71,9 +71,9 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             Me.pnlRows.AutoScroll = True
             Me.pnlRows.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
             Me.pnlRows.FlowDirection = System.Windows.Forms.FlowDirection.TopDown
-            Me.pnlRows.Location = New System.Drawing.Point(8, 98)
+            Me.pnlRows.Location = New System.Drawing.Point(8, 106)
             Me.pnlRows.Name = "pnlRows"
-            Me.pnlRows.Size = New System.Drawing.Size(844, 250)
+            Me.pnlRows.Size = New System.Drawing.Size(844, 242)
             Me.pnlRows.TabIndex = 3
             Me.pnlRows.WrapContents = False
             '
@@ -116,7 +116,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadL
             '
             Me.lblHeadL.AutoSize = True
-            Me.lblHeadL.Location = New System.Drawing.Point(10, 80)
+            Me.lblHeadL.Location = New System.Drawing.Point(10, 88)
             Me.lblHeadL.Name = "lblHeadL"
             Me.lblHeadL.TabIndex = 8
             Me.lblHeadL.Text = "("
@@ -124,7 +124,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadNot
             '
             Me.lblHeadNot.AutoSize = True
-            Me.lblHeadNot.Location = New System.Drawing.Point(64, 80)
+            Me.lblHeadNot.Location = New System.Drawing.Point(64, 88)
             Me.lblHeadNot.Name = "lblHeadNot"
             Me.lblHeadNot.TabIndex = 9
             Me.lblHeadNot.Text = "Not"
@@ -132,7 +132,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadTable
             '
             Me.lblHeadTable.AutoSize = True
-            Me.lblHeadTable.Location = New System.Drawing.Point(108, 80)
+            Me.lblHeadTable.Location = New System.Drawing.Point(108, 88)
             Me.lblHeadTable.Name = "lblHeadTable"
             Me.lblHeadTable.TabIndex = 10
             Me.lblHeadTable.Text = "Table"
@@ -140,7 +140,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadField
             '
             Me.lblHeadField.AutoSize = True
-            Me.lblHeadField.Location = New System.Drawing.Point(242, 80)
+            Me.lblHeadField.Location = New System.Drawing.Point(242, 88)
             Me.lblHeadField.Name = "lblHeadField"
             Me.lblHeadField.TabIndex = 11
             Me.lblHeadField.Text = "Field"
@@ -148,7 +148,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadOperator
             '
             Me.lblHeadOperator.AutoSize = True
-            Me.lblHeadOperator.Location = New System.Drawing.Point(406, 80)
+            Me.lblHeadOperator.Location = New System.Drawing.Point(406, 88)
             Me.lblHeadOperator.Name = "lblHeadOperator"
             Me.lblHeadOperator.TabIndex = 12
             Me.lblHeadOperator.Text = "Operator"
@@ -156,7 +156,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadValue
             '
             Me.lblHeadValue.AutoSize = True
-            Me.lblHeadValue.Location = New System.Drawing.Point(560, 80)
+            Me.lblHeadValue.Location = New System.Drawing.Point(560, 88)
             Me.lblHeadValue.Name = "lblHeadValue"
             Me.lblHeadValue.TabIndex = 13
             Me.lblHeadValue.Text = "Value"
@@ -164,7 +164,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadR
             '
             Me.lblHeadR.AutoSize = True
-            Me.lblHeadR.Location = New System.Drawing.Point(684, 80)
+            Me.lblHeadR.Location = New System.Drawing.Point(684, 88)
             Me.lblHeadR.Name = "lblHeadR"
             Me.lblHeadR.TabIndex = 14
             Me.lblHeadR.Text = ")"
@@ -172,7 +172,7 @@ Namespace Global.Act.WelvoVia.AdvancedQuery
             'lblHeadNext
             '
             Me.lblHeadNext.AutoSize = True
-            Me.lblHeadNext.Location = New System.Drawing.Point(738, 80)
+            Me.lblHeadNext.Location = New System.Drawing.Point(738, 88)
             Me.lblHeadNext.Name = "lblHeadNext"
             Me.lblHeadNext.TabIndex = 15
             Me.lblHeadNext.Text = "And/Or"

@@ -529,7 +529,6 @@ Public Class AdvancedQueryInfo
                             For Each row As DataRow In dt.Rows
                                 oal.Add(row)
                             Next
-                            onRetrieveDataComplete(Me, New EventArgs())
                             Return (oal)
                         End If
                     End If

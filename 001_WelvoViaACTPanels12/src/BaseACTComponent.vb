@@ -15,18 +15,12 @@ Public MustInherit Class BaseACTComponent
     Private _ParentPanel As BasePanel
     Private _SelectedMultiName As NameDescriptionPair
 
-    ''' <summary>Raised when the component starts and ends fetching its records.</summary>
-    Public Event RetrieveDataBegin(ByVal sender As Object, ByVal e As EventArgs)
-    Public Event RetrieveDataComplete(ByVal sender As Object, ByVal e As EventArgs)
-
     Protected Sub onRetrieveDataBegin(ByVal sender As Object, ByVal e As EventArgs)
         ACTComponentController.ClearCache()
-        RaiseEvent RetrieveDataBegin(sender, e)
         If ParentPanel IsNot Nothing Then ParentPanel.StatusText = "Retrieving data..."
     End Sub
 
     Protected Sub onRetrieveDataComplete(ByVal sender As Object, ByVal e As EventArgs)
-        RaiseEvent RetrieveDataComplete(sender, e)
         If ParentPanel IsNot Nothing Then ParentPanel.StatusText = ""
     End Sub
 

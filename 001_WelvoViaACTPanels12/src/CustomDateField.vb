@@ -68,7 +68,7 @@ Public Class CustomDateField
 
     End Function
 
-    ReadOnly Property FieldType() As IField.DataTypes
+    ReadOnly Property FieldType() As IField.DataTypes Implements IField.FieldType
         Get
             Return _FieldType
         End Get

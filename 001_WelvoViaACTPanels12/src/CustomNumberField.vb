@@ -13,7 +13,7 @@ Public Class CustomNumberField
         Me._Name = Name
         Me._Type = Type
     End Sub
-    ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType
+    ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType, IField.FieldType
         Get
             Return _Type
         End Get

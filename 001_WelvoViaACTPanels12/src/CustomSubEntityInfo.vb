@@ -332,7 +332,10 @@ Public Class CustomSubEntityInfo
         Get
             If _DateField Is Nothing Then
                 ' With no saved date field, the field is found by its display name "Create Date".
-                Return ACTComponentController.GetCustomSubEntityFields(Me.SubEntityManager).Cast(Of ACTField)().FirstOrDefault(Function(f) f.FieldDescriptor.DisplayName = "Create Date")
+                For Each Field As ACTField In ACTComponentController.GetCustomSubEntityFields(Me.SubEntityManager)
+                    If Field.FieldDescriptor.DisplayName = "Create Date" Then Return Field
+                Next
+                Return Nothing
             Else
                 Return _DateField
             End If

@@ -11,23 +11,15 @@ Public Class CustomSubEntityPreferences
                 cboTable.Items.Add(d.DisplayName)
             Next
         End If
+        ' Choosing the table fills the date and filter field lists (cboTable_SelectedIndexChanged).
         cboTable.SelectedItem = cse.SubEntityName
         chkFilterByDate.Checked = cse.FilterByDate
         MyBase.SetComponent(Component)
         ' The range can be ticked on at any time, so its boxes and defaults are always there.
         pnlDates.Visible = True
-        For Each f As ACTField In ACTComponentController.GetCustomSubEntityFields(cse.SubEntityManager)
-            If f.IsDate Then cboDateField.Items.Add(f)
-        Next
         For Each f As ACTField In cboDateField.Items
             If cse.DateField IsNot Nothing AndAlso f.Name = cse.DateField.Name Then cboDateField.SelectedItem = f
         Next
-        cboField.Items.Add("")
-        If cse.SubEntityManager IsNot Nothing Then
-            For Each f As Object In cse.Fields
-                If TypeOf f Is ACTField Then cboField.Items.Add(f)
-            Next
-        End If
         If cse.Field IsNot Nothing Then
             For Each f As Object In cboField.Items
                 If TypeOf f Is ACTField AndAlso CType(f, ACTField).Name = cse.Field.Name Then cboField.SelectedItem = f
@@ -37,15 +29,30 @@ Public Class CustomSubEntityPreferences
         txtValue.Text = cse.Value
     End Sub
 
+    ''' <summary>Offers the date and filter fields of the table chosen.</summary>
+    Private Sub cboTable_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboTable.SelectedIndexChanged
+        Dim chosen As New CustomSubEntityInfo
+        chosen.SubEntityName = CStr(cboTable.SelectedItem)
+        cboDateField.Items.Clear()
+        cboField.Items.Clear()
+        For Each f As ACTField In ACTComponentController.GetCustomSubEntityFields(chosen.SubEntityManager)
+            If f.IsDate Then cboDateField.Items.Add(f)
+        Next
+        cboField.Items.Add("")
+        If chosen.SubEntityManager IsNot Nothing Then
+            For Each f As Object In chosen.Fields
+                If TypeOf f Is ACTField Then cboField.Items.Add(f)
+            Next
+        End If
+    End Sub
+
     Protected Overrides Sub Apply()
         Dim cse As CustomSubEntityInfo = CType(Entity, CustomSubEntityInfo)
-        ' The date and filter fields offered are those of the table the form opened with: another table starts without them.
-        Dim otherTable As Boolean = cboTable.SelectedItem IsNot Nothing AndAlso CStr(cboTable.SelectedItem) <> cse.SubEntityName
-        If otherTable Then cse.SubEntityName = CStr(cboTable.SelectedItem)
+        If cboTable.SelectedItem IsNot Nothing Then cse.SubEntityName = CStr(cboTable.SelectedItem)
         cse.FilterByDate = chkFilterByDate.Checked
-        cse.SetDateField(If(otherTable, Nothing, TryCast(cboDateField.SelectedItem, ACTField)))
+        cse.SetDateField(TryCast(cboDateField.SelectedItem, ACTField))
         MyBase.Apply()
-        cse.Field = If(otherTable, Nothing, TryCast(cboField.SelectedItem, ACTField))
+        cse.Field = TryCast(cboField.SelectedItem, ACTField)
         cse.Operator = CStr(cboOperator.SelectedItem)
         cse.Value = txtValue.Text
     End Sub

@@ -12,7 +12,7 @@ Public Class CustomTextField
     ''' <summary>
     ''' Always dtString; the constructor takes no type.
     ''' </summary>
-    ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType
+    ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType, IField.FieldType
         Get
             Return IField.DataTypes.dtString
         End Get

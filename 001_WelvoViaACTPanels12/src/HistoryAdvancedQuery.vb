@@ -196,7 +196,7 @@ Public Class HistoryAdvancedQuery
     End Try
   End Function
 
-  Private Function GetHistory(ByVal ID As Guid()) As Act.Shared.Collections.IData()
+  Friend Shared Function GetHistory(ByVal ID As Guid()) As Act.Shared.Collections.IData()
     Dim HMD As Object
     ' Same construction as the single-ID overload. Only the lookup call differs.
     Dim tHMD As Object = GetType(Act.Framework.ActFramework).Assembly.GetType("Act.Framework.Histories.HistoryManagerDB", True)

@@ -46,7 +46,7 @@ Public Class OLEDBField
         End Get
     End Property
 
-    Public ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType
+    Public ReadOnly Property DataType() As IField.DataTypes Implements IField.DataType, IField.FieldType
         Get
             ' Matching is exact, and unknown names map to CharText. "KeyID" maps to CharText,
             ' not KeyID.

@@ -43,7 +43,7 @@ Public Class BlankField
             Return Nothing
         End Get
     End Property
-    Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType
+    Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType, IField.FieldType
         Get
             Return -1
         End Get

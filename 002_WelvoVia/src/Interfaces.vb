@@ -47,6 +47,7 @@ Public Interface IField
     ReadOnly Property DisplayName() As String
     ReadOnly Property Table() As String
     ReadOnly Property DataType() As DataTypes
+    ReadOnly Property FieldType() As DataTypes
     ReadOnly Property IsDate() As Boolean
     ReadOnly Property IsNumeric() As Boolean
     ReadOnly Property Value(ByVal Obj As Object) As Object
