@@ -149,7 +149,13 @@ Public Class InfragisticsPrintManager
             ' paper, turned when that is landscape. The page is fitted into that area at one scale.
             Dim area As RectangleF = ev.Graphics.VisibleClipBounds
             Dim Paper As PaperSize = _pd.DefaultPageSettings.PaperSize
-            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then area = New RectangleF(0, 0, Paper.Height, Paper.Width)
+            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then
+                ' The job's options are read from these settings when it ends: the turned paper, not landscape, so
+                ' that CUPS does not turn the already turned pages again and cut them.
+                Paper = New PaperSize(Paper.PaperName, Paper.Height, Paper.Width)
+                _pd.DefaultPageSettings.PaperSize = Paper
+                _pd.DefaultPageSettings.Landscape = False
+            End If
             If area.IsEmpty Then area = New RectangleF(0, 0, Paper.Width, Paper.Height)
             Dim fit As Single = Math.Min(area.Width * 72 / 100 / projectionPage.Width, area.Height * 72 / 100 / projectionPage.Height)
             g.Scale(fit, fit)
