@@ -44,8 +44,8 @@ Public Class InfragisticsPrintManager
         AddHandler _pd.QueryPageSettings, New QueryPageSettingsEventHandler(AddressOf QueryPageSettings)
         AddHandler _pd.PrintPage, New PrintPageEventHandler(AddressOf PrintPage)
         ' The paper list comes from whatever printer the document holds at this moment. Callers
-        ' must set PrinterSettings before this call for the list to match their printer. With no
-        ' printer installed the list is empty, so no paper is matched.
+        ' must set PrinterSettings before this call for the list to match their printer.
+        ' With no printer installed the list is empty, so no paper is matched.
         Try
             _paperSizes = _pd.PrinterSettings.PaperSizes
         Catch ex As InvalidPrinterException
@@ -307,9 +307,9 @@ Public Class InfragisticsPrintManager
                     _excelExporter.AutoSize = AutoSize.All
 
                     Try
-                        ' Uses the default printer's paper, turned from hundredths of an inch into
-                        ' the report's points. InvalidPrinterException means there is no usable
-                        ' printer, so Letter, 8.5 x 11 in, is assumed.
+                        ' Uses the default printer's paper, turned from hundredths of an inch into points.
+                        ' InvalidPrinterException means there is no usable printer, so Letter, 8.5
+                        ' x 11 in, is assumed.
                         _excelExporter.TargetPaperSize = New PageSize(PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Width * 72 / 100, PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Height * 72 / 100)
                     Catch ex As System.Drawing.Printing.InvalidPrinterException
                         _excelExporter.TargetPaperSize = New PageSize(850 * 72 / 100, 1100 * 72 / 100)
