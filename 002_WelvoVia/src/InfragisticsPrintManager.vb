@@ -44,8 +44,8 @@ Public Class InfragisticsPrintManager
         AddHandler _pd.QueryPageSettings, New QueryPageSettingsEventHandler(AddressOf QueryPageSettings)
         AddHandler _pd.PrintPage, New PrintPageEventHandler(AddressOf PrintPage)
         ' The paper list comes from whatever printer the document holds at this moment. Callers
-        ' must set PrinterSettings before this call for the list to match their printer. With no
-        ' printer installed the list is empty, so no paper is matched.
+        ' must set PrinterSettings before this call for the list to match their printer.
+        ' With no printer installed the list is empty, so no paper is matched.
         Try
             _paperSizes = _pd.PrinterSettings.PaperSizes
         Catch ex As InvalidPrinterException
@@ -149,7 +149,13 @@ Public Class InfragisticsPrintManager
             ' paper, turned when that is landscape. The page is fitted into that area at one scale.
             Dim area As RectangleF = ev.Graphics.VisibleClipBounds
             Dim Paper As PaperSize = _pd.DefaultPageSettings.PaperSize
-            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then area = New RectangleF(0, 0, Paper.Height, Paper.Width)
+            If area.IsEmpty AndAlso _pd.DefaultPageSettings.Landscape Then
+                ' The job's options are read from these settings when it ends: the turned paper, not landscape, so
+                ' that CUPS does not turn the already turned pages again and cut them.
+                Paper = New PaperSize(Paper.PaperName, Paper.Height, Paper.Width)
+                _pd.DefaultPageSettings.PaperSize = Paper
+                _pd.DefaultPageSettings.Landscape = False
+            End If
             If area.IsEmpty Then area = New RectangleF(0, 0, Paper.Width, Paper.Height)
             Dim fit As Single = Math.Min(area.Width * 72 / 100 / projectionPage.Width, area.Height * 72 / 100 / projectionPage.Height)
             g.Scale(fit, fit)
@@ -301,9 +307,9 @@ Public Class InfragisticsPrintManager
                     _excelExporter.AutoSize = AutoSize.All
 
                     Try
-                        ' Uses the default printer's paper, turned from hundredths of an inch into
-                        ' the report's points. InvalidPrinterException means there is no usable
-                        ' printer, so Letter, 8.5 x 11 in, is assumed.
+                        ' Uses the default printer's paper, turned from hundredths of an inch into points.
+                        ' InvalidPrinterException means there is no usable printer, so Letter, 8.5
+                        ' x 11 in, is assumed.
                         _excelExporter.TargetPaperSize = New PageSize(PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Width * 72 / 100, PrintDocument.PrinterSettings.DefaultPageSettings.PaperSize.Height * 72 / 100)
                     Catch ex As System.Drawing.Printing.InvalidPrinterException
                         _excelExporter.TargetPaperSize = New PageSize(850 * 72 / 100, 1100 * 72 / 100)
