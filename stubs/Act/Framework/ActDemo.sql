@@ -28,9 +28,9 @@ CREATE TABLE TBL_SYNCLOG(LOGDATE DATETIME, DBNAME NVARCHAR(64) COLLATE NOCASE, C
 
 INSERT INTO TBL_USER VALUES
 ('10000000-0000-0000-0000-000000000001','Chris Huffman','Chris Huffman','','Administrator','True',datetime('now','-1 days'),'30000000-0000-0000-0000-000000000009'),
-('10000000-0000-0000-0000-000000000002','Allison Mikola','Allison Mikola','','Manager','True',datetime('now','-3 days'),NULL),
-('10000000-0000-0000-0000-000000000003','Jordan Reyes','Jordan Reyes','','Standard','True',datetime('now','-12 days'),NULL),
-('10000000-0000-0000-0000-000000000004','Sam Patel','Sam Patel','','Restricted','False',NULL,NULL);
+('10000000-0000-0000-0000-000000000002','Allison Mikola','Allison Mikola','','Manager','True',datetime('now','-3 days'),'30000000-0000-0000-0000-000000000010'),
+('10000000-0000-0000-0000-000000000003','Jordan Reyes','Jordan Reyes','','Standard','True',datetime('now','-12 days'),'30000000-0000-0000-0000-000000000011'),
+('10000000-0000-0000-0000-000000000004','Sam Patel','Sam Patel','','Restricted','False',NULL,'30000000-0000-0000-0000-000000000012');
 INSERT INTO TBL_COMPANY VALUES
 ('20000000-0000-0000-0000-000000000001','Northwind Traders','206-555-0100','12 Pike St','Seattle','WA','Retail','Web Site','Customer','10000000-0000-0000-0000-000000000001',datetime('now','-400 days'),datetime('now','-20 days')),
 ('20000000-0000-0000-0000-000000000002','Contoso Ltd','617-555-0142','88 Beacon Rd','Boston','MA','Manufacturing','Trade Show','Prospect','10000000-0000-0000-0000-000000000002',datetime('now','-200 days'),datetime('now','-5 days')),
@@ -45,7 +45,10 @@ INSERT INTO TBL_CONTACT VALUES
 ('30000000-0000-0000-0000-000000000006','20000000-0000-0000-0000-000000000003','Michael','Suyama','Fabrikam Inc','Developer','512-555-0179','michael@fabrikam.example','400 Congress Ave','Austin','TX','Web Site','Customer','Influencer',date('now','start of month','-12 months','+15 days'),'Silver','Active','10000000-0000-0000-0000-000000000003',datetime('now','-80 days'),datetime('now','-60 days')),
 ('30000000-0000-0000-0000-000000000007','20000000-0000-0000-0000-000000000004','Robert','King','Litware Corp','Owner','303-555-0191','robert@litware.example','7 Larimer Sq','Denver','CO','Web Site','Vendor','Key Account',date('now','start of month','-36 months','+3 days'),'Bronze','Active','10000000-0000-0000-0000-000000000001',datetime('now','-25 days'),datetime('now','-25 days')),
 ('30000000-0000-0000-0000-000000000008',NULL,'Laura','Callahan','','Consultant','720-555-0110','laura@mail.example','9 Elm St','Boulder','CO','Referral','Prospect','Influencer',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000004',datetime('now','-10 days'),datetime('now','-10 days')),
-('30000000-0000-0000-0000-000000000009','20000000-0000-0000-0000-000000000004','Chris','Huffman','Litware Corp','Sales Director','303-555-0199','chris@litware.example','7 Larimer Sq','Denver','CO','','Employee','',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000001',datetime('now','-500 days'),datetime('now','-100 days'));
+('30000000-0000-0000-0000-000000000009','20000000-0000-0000-0000-000000000004','Chris','Huffman','Litware Corp','Sales Director','303-555-0199','chris@litware.example','7 Larimer Sq','Denver','CO','','Employee','',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000001',datetime('now','-500 days'),datetime('now','-100 days')),
+('30000000-0000-0000-0000-000000000010','20000000-0000-0000-0000-000000000004','Allison','Mikola','Litware Corp','Sales Manager','602-555-0120','allison@litware.example','2 Camelback Rd','Phoenix','AZ','','Employee','',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000002',datetime('now','-450 days'),datetime('now','-200 days')),
+('30000000-0000-0000-0000-000000000011','20000000-0000-0000-0000-000000000004','Jordan','Reyes','Litware Corp','Account Executive','505-555-0130','jordan@litware.example','15 Canyon Rd','Santa Fe','NM','','Employee','',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000003',datetime('now','-420 days'),datetime('now','-150 days')),
+('30000000-0000-0000-0000-000000000012','20000000-0000-0000-0000-000000000004','Sam','Patel','Litware Corp','Sales Assistant','801-555-0140','sam@litware.example','30 Main St','Salt Lake City','UT','','Employee','',NULL,NULL,NULL,'10000000-0000-0000-0000-000000000004',datetime('now','-300 days'),datetime('now','-120 days'));
 INSERT INTO TBL_GROUP VALUES
 ('40000000-0000-0000-0000-000000000001','Key Accounts','Customers with the largest revenue','10000000-0000-0000-0000-000000000001',datetime('now','-300 days'),datetime('now','-7 days')),
 ('40000000-0000-0000-0000-000000000002','Newsletter','Monthly newsletter readers','10000000-0000-0000-0000-000000000002',datetime('now','-250 days'),datetime('now','-50 days')),

@@ -1,6 +1,5 @@
 ' Stand-in for the ACT! 12 framework entry point (Act.Framework.ActFramework) and its session (Act.Framework.Security):
 ' logs a user on to the SQLite demo database, which is created from the embedded script ActDemo.sql when missing.
-Imports System.IO
 Imports Mono.Data.Sqlite
 
 Namespace Act.Framework
@@ -99,7 +98,9 @@ Namespace Act.Framework.Security
         Private ReadOnly _db As Db
         Private ReadOnly _userId As Guid
         Friend Sub New(loader As Database.CommandLoader, db As Db, userId As Guid)
-            _loader = loader : _db = db : _userId = userId
+            _loader = loader
+            _db = db
+            _userId = userId
         End Sub
         ''' <summary>Non-public on purpose: callers reach it by reflection.</summary>
         Friend ReadOnly Property CommandLoader As Database.CommandLoader
@@ -169,14 +170,6 @@ Namespace Act.Framework
                 cn.Open()
                 Using c = Cmd(cn, sql, args)
                     Return c.ExecuteNonQuery()
-                End Using
-            End Using
-        End Function
-        Friend Function Scalar(sql As String, ParamArray args As Object()) As Object
-            Using cn As New SqliteConnection(_cs)
-                cn.Open()
-                Using c = Cmd(cn, sql, args)
-                    Return c.ExecuteScalar()
                 End Using
             End Using
         End Function

@@ -1,8 +1,5 @@
 ' Stand-in for the ACT! framework's data layer (Act.Framework.Database): the session's command loader and the
 ' command processor, over the SQLite demo database (Mono.Data.Sqlite). T-SQL-only forms are turned into SQLite here.
-Imports System.Globalization
-Imports System.Text
-Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace Act.Framework.Database
@@ -88,7 +85,8 @@ Namespace Act.Framework.Database
                         If t Is Nothing Then
                             t = row(i).GetType()
                         ElseIf t IsNot row(i).GetType() Then
-                            t = GetType(Object) : Exit For
+                            t = GetType(Object)
+                            Exit For
                         End If
                     Next
                     If t Is Nothing Then t = GetType(String)
@@ -97,7 +95,8 @@ Namespace Act.Framework.Database
                 If String.IsNullOrEmpty(name) Then name = "Column" & (i + 1)
                 Dim unique = name, k = 1
                 While dt.Columns.Contains(unique)
-                    unique = name & k : k += 1
+                    unique = name & k
+                    k += 1
                 End While
                 dt.Columns.Add(unique, t)
             Next
@@ -136,7 +135,10 @@ Namespace Act.Framework.Database
                     Dim j = i + 1
                     While j < sql.Length
                         If sql(j) = "'"c Then
-                            If j + 1 < sql.Length AndAlso sql(j + 1) = "'"c Then j += 2 : Continue While
+                            If j + 1 < sql.Length AndAlso sql(j + 1) = "'"c Then
+                                j += 2
+                                Continue While
+                            End If
                             Exit While
                         End If
                         j += 1
@@ -145,7 +147,8 @@ Namespace Act.Framework.Database
                     sb.Append(ChrW(1)).Append(lits.Count - 1).Append(ChrW(2))
                     i = j + 1
                 Else
-                    sb.Append(c) : i += 1
+                    sb.Append(c)
+                    i += 1
                 End If
             End While
             Dim s = sb.ToString()

@@ -1,6 +1,5 @@
 ' Stand-in for the ACT! 12 SDK entity classes (Act.Framework.Contacts/Companies/Groups/Opportunities/Activities/
 ' Histories/Notes/Users/CustomEntities): records of the demo database with the members the add-in reads and writes.
-Imports System.ComponentModel
 Imports Act.Framework.MutableEntities
 
 Namespace Act.Framework.Contacts
@@ -113,11 +112,6 @@ Namespace Act.Framework.Opportunities
         Public ReadOnly Property EstimatedCloseDate As DateTime
             Get
                 Return D("ESTIMATEDCLOSEDATE")
-            End Get
-        End Property
-        Public ReadOnly Property ActualCloseDate As DateTime
-            Get
-                Return D("ACTUALCLOSEDATE")
             End Get
         End Property
         Public ReadOnly Property Probability As Integer
@@ -328,7 +322,8 @@ Namespace Act.Framework.Activities
     Public Class ActivityContact
         Private ReadOnly _key As Guid, _name As String
         Friend Sub New(key As Guid, name As String)
-            _key = key : _name = name
+            _key = key
+            _name = name
         End Sub
         Public ReadOnly Property Key As Guid
             Get
@@ -341,29 +336,12 @@ Namespace Act.Framework.Activities
             End Get
         End Property
     End Class
+    ''' <summary>An activity priority or an activity type: its number and name.</summary>
     Public Class ActivityPriority
         Private ReadOnly _id As Integer, _name As String
         Friend Sub New(id As Integer, name As String)
-            _id = id : _name = name
-        End Sub
-        Public ReadOnly Property ID As Integer
-            Get
-                Return _id
-            End Get
-        End Property
-        Public ReadOnly Property Name As String
-            Get
-                Return _name
-            End Get
-        End Property
-        Public Overrides Function ToString() As String
-            Return _name
-        End Function
-    End Class
-    Public Class ActivityType
-        Private ReadOnly _id As Integer, _name As String
-        Friend Sub New(id As Integer, name As String)
-            _id = id : _name = name
+            _id = id
+            _name = name
         End Sub
         Public ReadOnly Property ID As Integer
             Get
@@ -441,16 +419,10 @@ Namespace Act.Framework.Histories
 
     ''' <summary>Record access used through reflection by the add-in: public ctor and getdata/getdatarange.</summary>
     Public Class HistoryManagerDB
-        Private ReadOnly _fw As ActFramework
+        Inherits RecordManagerDB(Of History, HistoryList)
         Public Sub New(framework As ActFramework, commandLoader As Object, userId As Guid, attachmentProxy As Object)
-            _fw = framework
+            MyBase.New(framework.Histories)
         End Sub
-        Public Function getdata(id As Guid) As History
-            Return _fw.Histories.ByIds({id}).FirstOrDefault()
-        End Function
-        Public Function getdatarange(ids As Guid()) As Act.Shared.Collections.IData()
-            Return _fw.Histories.ByIds(ids).Cast(Of Act.Shared.Collections.IData)().ToArray()
-        End Function
     End Class
 End Namespace
 
@@ -491,17 +463,12 @@ Namespace Act.Framework.Notes
         End Sub
     End Class
 
+    ''' <summary>Record access used through reflection by the add-in: public ctor and getdata/getdatarange.</summary>
     Public Class NoteManagerDB
-        Private ReadOnly _fw As ActFramework
+        Inherits RecordManagerDB(Of Note, NoteList)
         Public Sub New(framework As ActFramework, commandLoader As Object, userId As Guid, attachmentProxy As Object)
-            _fw = framework
+            MyBase.New(framework.Notes)
         End Sub
-        Public Function getdata(id As Guid) As Note
-            Return _fw.Notes.ByIds({id}).FirstOrDefault()
-        End Function
-        Public Function getdatarange(ids As Guid()) As Act.Shared.Collections.IData()
-            Return _fw.Notes.ByIds(ids).Cast(Of Act.Shared.Collections.IData)().ToArray()
-        End Function
     End Class
 End Namespace
 
@@ -631,7 +598,9 @@ Namespace Act.Framework.CustomEntities
         Friend ReadOnly Kind As EntityKind
         Private ReadOnly _name As String, _parents As ParentEntity
         Friend Sub New(kind As EntityKind, name As String, parents As ParentEntity)
-            Me.Kind = kind : _name = name : _parents = parents
+            Me.Kind = kind
+            _name = name
+            _parents = parents
         End Sub
         Public ReadOnly Property Name As String
             Get
@@ -657,7 +626,8 @@ Namespace Act.Framework.CustomEntities
         Private ReadOnly _fw As ActFramework
         Private ReadOnly _desc As CustomEntityDescriptor
         Friend Sub New(fw As ActFramework, desc As CustomEntityDescriptor)
-            _fw = fw : _desc = desc
+            _fw = fw
+            _desc = desc
         End Sub
         Friend ReadOnly Property Kind As EntityKind
             Get
@@ -698,7 +668,7 @@ Namespace Act.Framework.Synchronization
         End Enum
     End Namespace
     Public Class SyncDB
-        Friend _id As Guid, _name As String, _created, _lastSuccess As DateTime, _status As Utils.SyncDBStatus
+        Friend _id As Guid, _name As String, _lastSuccess As DateTime, _status As Utils.SyncDBStatus
         Public ReadOnly Property SyncDBID As String
             Get
                 Return _id.ToString()
@@ -707,11 +677,6 @@ Namespace Act.Framework.Synchronization
         Public ReadOnly Property DBName As String
             Get
                 Return _name
-            End Get
-        End Property
-        Public ReadOnly Property CreateDate As DateTime
-            Get
-                Return _created
             End Get
         End Property
         Public ReadOnly Property LastSuccessSyncDate As DateTime

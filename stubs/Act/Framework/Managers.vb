@@ -1,8 +1,6 @@
 ' Stand-in for the ACT! 12 SDK managers (Act.Framework.ActFramework's Contacts, Companies, Groups, Opportunities,
 ' Activities, Histories, Notes, Products, PickLists, StageManager, Lookups, CustomEntities, Fields, Users,
 ' SynchronizationManager, SupplementalFileManager) and the field catalogue of each record kind.
-Imports System.ComponentModel
-Imports System.IO
 Imports Act.Framework.ComponentModel
 Imports Act.Framework.Database
 Imports Act.Framework.MutableEntities
@@ -18,18 +16,43 @@ Namespace Act.Framework
         Private _files As SupplementalFiles.SupplementalFileManager, _links As LinkStore
 
         Private Sub OnLoggedOn()
-            _contacts = New Contacts.ContactManager(Me) : _companies = New Companies.CompanyManager(Me) : _groups = New Groups.GroupManager(Me)
-            _opps = New Opportunities.OpportunityManager(Me) : _acts = New Activities.ActivityManager(Me) : _hists = New Histories.HistoryManager(Me)
-            _notes = New Notes.NoteManager(Me) : _products = New Opportunities.ProductsManager(Me) : _pick = New PickLists.PickListManager(Me)
-            _stages = New Opportunities.StageManager(Me) : _lookups = New Lookups.LookupManager() : _custom = New CustomEntities.CustomEntityManager(Me)
-            _fields = New Database.FieldManager() : _users = New Users.UserManager(Me) : _sync = New Synchronization.SynchronizationManager(Me)
-            _files = New SupplementalFiles.SupplementalFileManager(Me) : _links = New LinkStore(Me)
+            _contacts = New Contacts.ContactManager(Me)
+            _companies = New Companies.CompanyManager(Me)
+            _groups = New Groups.GroupManager(Me)
+            _opps = New Opportunities.OpportunityManager(Me)
+            _acts = New Activities.ActivityManager(Me)
+            _hists = New Histories.HistoryManager(Me)
+            _notes = New Notes.NoteManager(Me)
+            _products = New Opportunities.ProductsManager(Me)
+            _pick = New PickLists.PickListManager(Me)
+            _stages = New Opportunities.StageManager(Me)
+            _lookups = New Lookups.LookupManager()
+            _custom = New CustomEntities.CustomEntityManager(Me)
+            _fields = New Database.FieldManager()
+            _users = New Users.UserManager(Me)
+            _sync = New Synchronization.SynchronizationManager(Me)
+            _files = New SupplementalFiles.SupplementalFileManager(Me)
+            _links = New LinkStore(Me)
             _user = CType(Catalog.User.Load(Me, {_session.UserId})(0), Users.User)
         End Sub
         Private Sub ResetManagers()
-            _contacts = Nothing : _companies = Nothing : _groups = Nothing : _opps = Nothing : _acts = Nothing : _hists = Nothing
-            _notes = Nothing : _products = Nothing : _pick = Nothing : _stages = Nothing : _lookups = Nothing : _custom = Nothing
-            _fields = Nothing : _users = Nothing : _sync = Nothing : _files = Nothing : _links = Nothing
+            _contacts = Nothing
+            _companies = Nothing
+            _groups = Nothing
+            _opps = Nothing
+            _acts = Nothing
+            _hists = Nothing
+            _notes = Nothing
+            _products = Nothing
+            _pick = Nothing
+            _stages = Nothing
+            _lookups = Nothing
+            _custom = Nothing
+            _fields = Nothing
+            _users = Nothing
+            _sync = Nothing
+            _files = Nothing
+            _links = Nothing
         End Sub
 
         Public ReadOnly Property CurrentUser As Users.User
@@ -168,6 +191,25 @@ Namespace Act.Framework
             If u Is Nothing Then Throw New ArgumentException("Unknown user: " & name)
             e.SetV("MANAGERID", u.ID)
         End Sub
+        ''' <summary>The stage field takes a stage name, looked up in the opportunity's own process first.</summary>
+        Private Shared Sub SetStage(e As MutableEntity, v As Object)
+            Dim opp = CType(e, Opportunities.Opportunity)
+            Dim name = If(v, "").ToString()
+            Dim st = e.Fw.StageManager.Processes.OrderBy(Function(p) If(p.Name = CStr(If(e.V("PROCESSNAME"), "")), 0, 1)).SelectMany(Function(p) p.Stages).FirstOrDefault(Function(s) String.Equals(s.Name, name, StringComparison.OrdinalIgnoreCase))
+            If st Is Nothing Then Throw New ArgumentException("Unknown stage: " & name)
+            opp.Stage = st
+        End Sub
+        ''' <summary>The status field takes a status number or name.</summary>
+        Private Shared Sub SetStatus(e As MutableEntity, v As Object)
+            Dim st As Opportunities.OpportunityStatus
+            If TypeOf v Is String AndAlso Not IsNumeric(v) AndAlso [Enum].TryParse(CStr(v), True, st) Then v = st
+            CType(e, Opportunities.Opportunity).Status = CType(CInt(v), Opportunities.OpportunityStatus)
+        End Sub
+        ''' <summary>The priority field takes a priority name.</summary>
+        Private Shared Sub SetPriority(e As MutableEntity, v As Object)
+            Dim p = e.Fw.Activities.GetActivityPriorities(True).FirstOrDefault(Function(x) String.Equals(x.Name, If(v, "").ToString(), StringComparison.OrdinalIgnoreCase))
+            CType(e, Activities.Activity).Priority = p
+        End Sub
         Private Shared Function Pick(name As String, limit As Boolean) As Attribute()
             Return {New PickListAttribute(name, limit)}
         End Function
@@ -232,23 +274,12 @@ Namespace Act.Framework
                 "FROM TBL_OPPORTUNITY X LEFT JOIN TBL_STAGE S ON S.STAGEID = X.STAGEID LEFT JOIN TBL_PROCESS PR ON PR.PROCESSID = S.PROCESSID" & UserJoin,
                 GetType(Opportunities.Opportunity), Function() New Opportunities.Opportunity())
             k.Add(New DBFieldDescriptor("Name", "Opportunity Name", NoAttr), "NAME", FieldDataType.Character, False)
-            k.Add(New DBFieldDescriptor("VWT_OPPORTUNITY_STAGE_PROCESS.STAGE", "Stage", NoAttr), "STAGENAME", FieldDataType.Character, True).Setter =
-                Sub(e, v)
-                    Dim opp = CType(e, Opportunities.Opportunity)
-                    Dim name = If(v, "").ToString()
-                    Dim st = e.Fw.StageManager.Processes.OrderBy(Function(p) If(p.Name = CStr(If(e.V("PROCESSNAME"), "")), 0, 1)).SelectMany(Function(p) p.Stages).FirstOrDefault(Function(s) String.Equals(s.Name, name, StringComparison.OrdinalIgnoreCase))
-                    If st Is Nothing Then Throw New ArgumentException("Unknown stage: " & name)
-                    opp.Stage = st
-                End Sub
+            k.Add(New DBFieldDescriptor("VWT_OPPORTUNITY_STAGE_PROCESS.STAGE", "Stage", NoAttr), "STAGENAME", FieldDataType.Character, True).Setter = AddressOf SetStage
             k.Add(New DBFieldDescriptor("ProcessName", "Process", NoAttr), "PROCESSNAME", FieldDataType.Character, True)
             Dim status = k.Add(New DBFieldDescriptor("Status", "Status", NoAttr), "STATUSNUM", FieldDataType.Integer, False)
             status.PType = GetType(Opportunities.OpportunityStatus)
             status.Getter = Function(e) CType(e, Opportunities.Opportunity).Status
-            status.Setter = Sub(e, v)
-                                Dim st As Opportunities.OpportunityStatus
-                                If TypeOf v Is String AndAlso Not IsNumeric(v) AndAlso [Enum].TryParse(CStr(v), True, st) Then v = st
-                                CType(e, Opportunities.Opportunity).Status = CType(CInt(v), Opportunities.OpportunityStatus)
-                            End Sub
+            status.Setter = AddressOf SetStatus
             k.Add(New DBFieldDescriptor("Probability", "Probability", NoAttr), "PROBABILITY", FieldDataType.Integer, False)
             k.Add(New DBFieldDescriptor("TBL_OPPORTUNITY.TOTALEXTENDEDAMT", "Total", Money), "PRODUCTTOTAL", FieldDataType.Decimal, True)
             k.Add(New DBFieldDescriptor("WeightedTotal", "Weighted Total", Money), "WEIGHTEDTOTAL", FieldDataType.Decimal, True)
@@ -298,11 +329,7 @@ Namespace Act.Framework
             A("StartTime", "Start Time", "STARTTIME", FieldDataType.DateTime, False)
             A("EndTime", "End Time", "ENDTIME", FieldDataType.DateTime, False)
             A("Duration", "Duration", "ENDTIME", FieldDataType.Character, True).Getter = AddressOf DurationText
-            A("Priority", "Priority", "PRIORITYNAME", FieldDataType.Character, False).Setter =
-                Sub(e, v)
-                    Dim p = e.Fw.Activities.GetActivityPriorities(True).FirstOrDefault(Function(x) String.Equals(x.Name, If(v, "").ToString(), StringComparison.OrdinalIgnoreCase))
-                    CType(e, Activities.Activity).Priority = p
-                End Sub
+            A("Priority", "Priority", "PRIORITYNAME", FieldDataType.Character, False).Setter = AddressOf SetPriority
             A("Location", "Location", "LOCATION", FieldDataType.Character, False)
             A("IsTimeless", "Timeless", "ISTIMELESS", FieldDataType.Boolean, False)
             A("IsCleared", "Cleared", "ISCLEARED", FieldDataType.Boolean, False)
@@ -345,40 +372,43 @@ Namespace Act.Framework
             Return k
         End Function
 
-        Private Shared Function MakeEquipment() As EntityKind
-            Dim k As New EntityKind("EQUIPMENT", "TBL_EQUIPMENT", "EQUIPMENTID", "NAME",
-                "SELECT X.*, U.DISPLAYNAME AS MANAGERNAME, C.DISPLAYNAME AS CREATORNAME, E.DISPLAYNAME AS EDITORNAME FROM TBL_EQUIPMENT X" & UserJoin &
+        ''' <summary>A custom table's kind (table TBL_name, key nameID), with the names of its record's creator and last editor.</summary>
+        Private Shared Function CustomKind(name As String, titleCol As String) As EntityKind
+            Return New EntityKind(name, "TBL_" & name, name & "ID", titleCol,
+                "SELECT X.*, U.DISPLAYNAME AS MANAGERNAME, C.DISPLAYNAME AS CREATORNAME, E.DISPLAYNAME AS EDITORNAME FROM TBL_" & name & " X" & UserJoin &
                 " LEFT JOIN TBL_USER C ON C.USERID = X.CREATEUSERID LEFT JOIN TBL_USER E ON E.USERID = X.EDITUSERID", GetType(CustomEntities.CustomSubEntity), Function() New CustomEntities.CustomSubEntity())
+        End Function
+
+        ''' <summary>The fields every custom table ends with: record manager, private, creation and last edit.</summary>
+        Private Shared Sub AddCustomSystemFields(k As EntityKind)
+            k.Add(New DBFieldDescriptor(k.Table & ".MANAGERUSERNAME", "Record Manager", NoAttr), "MANAGERNAME", FieldDataType.Character, False).Setter = AddressOf SetManager
+            k.Add(New DBFieldDescriptor(k.Table & ".ISPRIVATE", "Private", NoAttr), "ISPRIVATE", FieldDataType.Boolean, False)
+            k.Add(New DBFieldDescriptor(k.Table & ".CREATEDATE", "Create Date", NoAttr), "CREATEDATE", FieldDataType.DateTime, True)
+            k.Add(New DBFieldDescriptor(k.Table & ".CREATEUSERNAME", "Record Creator", NoAttr), "CREATORNAME", FieldDataType.Character, True)
+            k.Add(New DBFieldDescriptor(k.Table & ".EDITDATE", "Edit Date", NoAttr), "EDITDATE", FieldDataType.DateTime, True)
+            k.Add(New DBFieldDescriptor(k.Table & ".EDITUSERNAME", "Last Edited By", NoAttr), "EDITORNAME", FieldDataType.Character, True)
+        End Sub
+
+        Private Shared Function MakeEquipment() As EntityKind
+            Dim k = CustomKind("EQUIPMENT", "NAME")
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.NAME", "Equipment Name", NoAttr), "NAME", FieldDataType.Character, False)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.SERIALNUMBER", "Serial Number", NoAttr), "SERIALNUMBER", FieldDataType.Character, False)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.PURCHASEDATE", "Purchase Date", NoAttr), "PURCHASEDATE", FieldDataType.Date, False)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.VALUE", "Value", Money), "VALUE", FieldDataType.Decimal, False)
             k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.WARRANTYYEARS", "Warranty Years", NoAttr), "WARRANTYYEARS", FieldDataType.Integer, False)
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.MANAGERUSERNAME", "Record Manager", NoAttr), "MANAGERNAME", FieldDataType.Character, False).Setter = AddressOf SetManager
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.ISPRIVATE", "Private", NoAttr), "ISPRIVATE", FieldDataType.Boolean, False)
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.CREATEDATE", "Create Date", NoAttr), "CREATEDATE", FieldDataType.DateTime, True)
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.CREATEUSERNAME", "Record Creator", NoAttr), "CREATORNAME", FieldDataType.Character, True)
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.EDITDATE", "Edit Date", NoAttr), "EDITDATE", FieldDataType.DateTime, True)
-            k.Add(New DBFieldDescriptor("TBL_EQUIPMENT.EDITUSERNAME", "Last Edited By", NoAttr), "EDITORNAME", FieldDataType.Character, True)
+            AddCustomSystemFields(k)
             Return k
         End Function
 
         ''' <summary>Service visits: each may look up the Equipment record serviced (EQUIPMENT holds its EQUIPMENTID).</summary>
         Private Shared Function MakeServiceVisit() As EntityKind
-            Dim k As New EntityKind("SERVICEVISIT", "TBL_SERVICEVISIT", "SERVICEVISITID", "WORKDONE",
-                "SELECT X.*, U.DISPLAYNAME AS MANAGERNAME, C.DISPLAYNAME AS CREATORNAME, E.DISPLAYNAME AS EDITORNAME FROM TBL_SERVICEVISIT X" & UserJoin &
-                " LEFT JOIN TBL_USER C ON C.USERID = X.CREATEUSERID LEFT JOIN TBL_USER E ON E.USERID = X.EDITUSERID", GetType(CustomEntities.CustomSubEntity), Function() New CustomEntities.CustomSubEntity())
+            Dim k = CustomKind("SERVICEVISIT", "WORKDONE")
             k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.VISITDATE", "Visit Date", NoAttr), "VISITDATE", FieldDataType.Date, False)
             k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.WORKDONE", "Work Done", NoAttr), "WORKDONE", FieldDataType.Character, False)
             k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.TECHNICIAN", "Technician", NoAttr), "TECHNICIAN", FieldDataType.Character, False)
             k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.COST", "Cost", Money), "COST", FieldDataType.Decimal, False)
             k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EQUIPMENT", "Equipment", NoAttr), "EQUIPMENT", FieldDataType.Character, False)
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.MANAGERUSERNAME", "Record Manager", NoAttr), "MANAGERNAME", FieldDataType.Character, False).Setter = AddressOf SetManager
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.ISPRIVATE", "Private", NoAttr), "ISPRIVATE", FieldDataType.Boolean, False)
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.CREATEDATE", "Create Date", NoAttr), "CREATEDATE", FieldDataType.DateTime, True)
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.CREATEUSERNAME", "Record Creator", NoAttr), "CREATORNAME", FieldDataType.Character, True)
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EDITDATE", "Edit Date", NoAttr), "EDITDATE", FieldDataType.DateTime, True)
-            k.Add(New DBFieldDescriptor("TBL_SERVICEVISIT.EDITUSERNAME", "Last Edited By", NoAttr), "EDITORNAME", FieldDataType.Character, True)
+            AddCustomSystemFields(k)
             Return k
         End Function
     End Class
@@ -388,7 +418,8 @@ Namespace Act.Framework
         Friend ReadOnly Fw As ActFramework
         Friend ReadOnly Kind As EntityKind
         Friend Sub New(fw As ActFramework, kind As EntityKind)
-            Me.Fw = fw : Me.Kind = kind
+            Me.Fw = fw
+            Me.Kind = kind
         End Sub
         Friend Function ByIds(ids As IEnumerable(Of Guid)) As L
             Return MutableEntityList(Of T).From(Of L)(Kind.Load(Fw, ids))
@@ -406,6 +437,20 @@ Namespace Act.Framework
         Friend Sub DeleteOne(e As T)
             Kind.Delete(e)
         End Sub
+    End Class
+
+    ''' <summary>Shared part of the record access classes the add-in reaches through reflection (getdata/getdatarange, late-bound).</summary>
+    Public MustInherit Class RecordManagerDB(Of T As MutableEntity, L As {MutableEntityList(Of T), New})
+        Private ReadOnly _manager As RecordManagerBase(Of T, L)
+        Friend Sub New(manager As RecordManagerBase(Of T, L))
+            _manager = manager
+        End Sub
+        Public Function getdata(id As Guid) As T
+            Return _manager.ByIds({id}).FirstOrDefault()
+        End Function
+        Public Function getdatarange(ids As Guid()) As Act.Shared.Collections.IData()
+            Return _manager.ByIds(ids).Cast(Of Act.Shared.Collections.IData)().ToArray()
+        End Function
     End Class
 
 End Namespace
@@ -520,7 +565,10 @@ Namespace Act.Framework.Opportunities
                 For Each r As DataRow In _fw.Data.Query("SELECT P.PROCESSID, P.NAME, S.STAGEID, S.NAME AS STAGENAME, S.NUMBER, S.PROBABILITY FROM TBL_PROCESS P LEFT JOIN TBL_STAGE S ON S.PROCESSID = P.PROCESSID ORDER BY P.NAME, S.NUMBER").Rows
                     Dim pid = CType(r("PROCESSID"), Guid)
                     Dim p = res.FirstOrDefault(Function(x) x.ID = pid)
-                    If p Is Nothing Then p = New Process With {._id = pid, ._name = CStr(r("NAME"))} : res.Add(p)
+                    If p Is Nothing Then
+                        p = New Process With {._id = pid, ._name = CStr(r("NAME"))}
+                        res.Add(p)
+                    End If
                     If r("STAGEID") IsNot DBNull.Value Then p._stages.Add(New Stage With {._id = CType(r("STAGEID"), Guid), ._name = CStr(r("STAGENAME")), ._number = CInt(r("NUMBER")), ._probability = CInt(r("PROBABILITY")), ._process = p})
                 Next
                 Return res.ToArray()
@@ -544,10 +592,19 @@ Namespace Act.Framework.Activities
         Public Function GetActivityPriorities(includeAll As Boolean) As ActivityPriority()
             Return Fw.Data.Query("SELECT PRIORITYID, NAME FROM TBL_ACTIVITYPRIORITY ORDER BY PRIORITYID").Rows.Cast(Of DataRow)().Select(Function(r) New ActivityPriority(CInt(r(0)), CStr(r(1)))).ToArray()
         End Function
-        Public Function GetActivityType(type As StandardActivityType) As ActivityType
+        Public Function GetActivityType(type As StandardActivityType) As ActivityPriority
             Dim t = Fw.Data.Query("SELECT NAME FROM TBL_ACTIVITYTYPE WHERE ACTIVITYTYPEID = @p0", CInt(type))
-            Return New ActivityType(CInt(type), If(t.Rows.Count > 0, CStr(t.Rows(0)(0)), type.ToString()))
+            Return New ActivityPriority(CInt(type), If(t.Rows.Count > 0, CStr(t.Rows(0)(0)), type.ToString()))
         End Function
+        ''' <summary>Writes a new activity of the type, scheduled for the logged-on user with the contacts.</summary>
+        Public Sub ScheduleActivity(type As ActivityPriority, startTime As DateTime, endTime As DateTime, regarding As String, contacts As Contacts.ContactList)
+            Dim id = Guid.NewGuid()
+            Fw.Data.Exec("INSERT INTO TBL_ACTIVITY (ACTIVITYID, ACTIVITYTYPEID, REGARDING, STARTTIME, ENDTIME, ISTIMELESS, ISCLEARED, ACCESSORID, CREATEDATE, EDITDATE) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5, @p6, @p7, @p7)",
+                         id, type.ID, regarding, startTime, endTime, False, Fw.CurrentUser.ID, DateTime.Now)
+            For Each c As Contacts.Contact In contacts
+                Fw.Data.Exec("INSERT INTO TBL_LINK VALUES ('CONTACT', @p0, 'ACTIVITY', @p1)", c.ID, id)
+            Next
+        End Sub
     End Class
 End Namespace
 
@@ -614,18 +671,13 @@ End Namespace
 
 Namespace Act.Framework.PickLists
     Public Class PickListItem
-        Private ReadOnly _value, _desc As String
-        Friend Sub New(value As String, description As String)
-            _value = value : _desc = description
+        Private ReadOnly _value As String
+        Friend Sub New(value As String)
+            _value = value
         End Sub
         Public ReadOnly Property Value As String
             Get
                 Return _value
-            End Get
-        End Property
-        Public ReadOnly Property Description As String
-            Get
-                Return _desc
             End Get
         End Property
         Public Overrides Function ToString() As String
@@ -633,20 +685,10 @@ Namespace Act.Framework.PickLists
         End Function
     End Class
     Public Class PickList
-        Private ReadOnly _name As String, _limit As Boolean, _items As PickListItem()
-        Friend Sub New(name As String, limit As Boolean, items As PickListItem())
-            _name = name : _limit = limit : _items = items
+        Private ReadOnly _items As PickListItem()
+        Friend Sub New(items As PickListItem())
+            _items = items
         End Sub
-        Public ReadOnly Property Name As String
-            Get
-                Return _name
-            End Get
-        End Property
-        Public ReadOnly Property LimitToList As Boolean
-            Get
-                Return _limit
-            End Get
-        End Property
         Public ReadOnly Property Items As PickListItem()
             Get
                 Return _items
@@ -660,10 +702,10 @@ Namespace Act.Framework.PickLists
         End Sub
         ''' <summary>The pick list of that name, Nothing if there is none.</summary>
         Public Function GetPickList(name As String) As PickList
-            Dim t = _fw.Data.Query("SELECT PICKLISTID, NAME, LIMITTOLIST FROM TBL_PICKLIST WHERE NAME = @p0", name)
+            Dim t = _fw.Data.Query("SELECT PICKLISTID FROM TBL_PICKLIST WHERE NAME = @p0", name)
             If t.Rows.Count = 0 Then Return Nothing
-            Dim items = _fw.Data.Query("SELECT VALUE, DESCRIPTION FROM TBL_PICKLISTITEM WHERE PICKLISTID = @p0 ORDER BY rowid", t.Rows(0)(0)).Rows.Cast(Of DataRow)().Select(Function(r) New PickListItem(CStr(r(0)), If(TryCast(r(1), String), ""))).ToArray()
-            Return New PickList(CStr(t.Rows(0)(1)), CBool(t.Rows(0)(2)), items)
+            Dim items = _fw.Data.Query("SELECT VALUE FROM TBL_PICKLISTITEM WHERE PICKLISTID = @p0 ORDER BY rowid", t.Rows(0)(0)).Rows.Cast(Of DataRow)().Select(Function(r) New PickListItem(CStr(r(0)))).ToArray()
+            Return New PickList(items)
         End Function
         ''' <summary>The pick list named by the field's PickListAttribute, Nothing if it has none.</summary>
         Public Function GetPickList(field As DBFieldDescriptor) As PickList
@@ -697,7 +739,8 @@ Namespace Act.Framework.Database
     Public Class ColumnInfo
         Private ReadOnly _table, _column As String
         Friend Sub New(table As String, column As String)
-            _table = table : _column = column
+            _table = table
+            _column = column
         End Sub
         Public ReadOnly Property TableName As String
             Get
@@ -743,8 +786,8 @@ Namespace Act.Framework.Synchronization
             _fw = fw
         End Sub
         Public Function GetSyncDBs() As SyncDB()
-            Return _fw.Data.Query("SELECT D.SYNCDBID, D.DBNAME, D.CREATEDATE, (SELECT MAX(LOGDATE) FROM TBL_SYNCLOG L WHERE L.DBNAME = D.DBNAME AND L.COMPLETED = 'True') AS LASTOK FROM TBL_SYNCDB D ORDER BY D.DBNAME").Rows.Cast(Of DataRow)().Select(
-                Function(r) New SyncDB With {._id = CType(r(0), Guid), ._name = CStr(r(1)), ._created = CDate(r(2)), ._lastSuccess = If(r(3) Is DBNull.Value, DateTime.MinValue, DateTime.Parse(r(3).ToString(), Globalization.CultureInfo.InvariantCulture)), ._status = Utils.SyncDBStatus.Active}).ToArray()
+            Return _fw.Data.Query("SELECT D.SYNCDBID, D.DBNAME, (SELECT MAX(LOGDATE) FROM TBL_SYNCLOG L WHERE L.DBNAME = D.DBNAME AND L.COMPLETED = 'True') AS LASTOK FROM TBL_SYNCDB D ORDER BY D.DBNAME").Rows.Cast(Of DataRow)().Select(
+                Function(r) New SyncDB With {._id = CType(r(0), Guid), ._name = CStr(r(1)), ._lastSuccess = If(r(2) Is DBNull.Value, DateTime.MinValue, DateTime.Parse(r(2).ToString(), Globalization.CultureInfo.InvariantCulture)), ._status = Utils.SyncDBStatus.Active}).ToArray()
         End Function
         ''' <summary>The synchronization event log: per session a "========" header " SYNC SESSION - date" and a body.</summary>
         Public ReadOnly Property EventLog As String

@@ -1,7 +1,5 @@
 ' Stand-in for the ACT! 12 SDK object-model base: entities over rows of the demo database, field descriptors
 ' (PropertyDescriptor), filter and sort criteria, entity lists (non-generic ICollection).
-Imports System.ComponentModel
-Imports System.Globalization
 
 Namespace Act.Shared.Collections
     Public Interface IData
@@ -10,7 +8,8 @@ Namespace Act.Shared.Collections
         Friend ReadOnly Field As Act.Framework.ComponentModel.DBFieldDescriptor
         Friend ReadOnly Direction As ListSortDirection
         Public Sub New(field As Act.Framework.ComponentModel.DBFieldDescriptor, direction As ListSortDirection)
-            Me.Field = field : Me.Direction = direction
+            Me.Field = field
+            Me.Direction = direction
         End Sub
     End Class
 End Namespace
@@ -43,7 +42,8 @@ Namespace Act.Framework.Database
         Friend ReadOnly ListName As String
         Private ReadOnly _limit As Boolean
         Public Sub New(listName As String, limitToList As Boolean)
-            Me.ListName = listName : _limit = limitToList
+            Me.ListName = listName
+            _limit = limitToList
         End Sub
         Public ReadOnly Property IsLimitToList As Boolean
             Get
@@ -58,7 +58,8 @@ Namespace Act.Framework.MutableEntities
         Inherits Attribute
         Private ReadOnly _l, _r As Integer
         Public Sub New(left As Integer, right As Integer)
-            _l = left : _r = right
+            _l = left
+            _r = right
         End Sub
         Public ReadOnly Property Left As Integer
             Get
@@ -218,7 +219,10 @@ Namespace Act.Framework.ComponentModel
             _display = display
         End Sub
         Friend Sub Init(kind As EntityKind, column As String, ftype As Database.FieldDataType, ro As Boolean)
-            Me.Kind = kind : Me.Column = column : Me.FType = ftype : Me.RO = ro
+            Me.Kind = kind
+            Me.Column = column
+            Me.FType = ftype
+            Me.RO = ro
             Select Case ftype
                 Case Database.FieldDataType.Date, Database.FieldDataType.DateTime, Database.FieldDataType.Time, Database.FieldDataType.AnnualEvent : PType = GetType(DateTime)
                 Case Database.FieldDataType.Integer : PType = GetType(Integer)
@@ -231,7 +235,9 @@ Namespace Act.Framework.ComponentModel
         End Sub
         Friend Sub CopyFrom(o As DBFieldDescriptor)
             Init(o.Kind, o.Column, o.FType, o.RO)
-            PType = o.PType : Getter = o.Getter : Setter = o.Setter
+            PType = o.PType
+            Getter = o.Getter
+            Setter = o.Setter
         End Sub
 
         Public Overrides ReadOnly Property DisplayName As String
@@ -277,7 +283,10 @@ Namespace Act.Framework.ComponentModel
         End Function
         Public Overrides Sub SetValue(component As Object, value As Object)
             Dim e = Entity(component)
-            If Setter IsNot Nothing Then Setter(e, value) : Return
+            If Setter IsNot Nothing Then
+                Setter(e, value)
+                Return
+            End If
             If RO Then Throw New InvalidOperationException("The field " & Name & " is read-only.")
             If value Is Nothing OrElse value Is DBNull.Value OrElse (TypeOf value Is String AndAlso CStr(value) = "" AndAlso PType IsNot GetType(String)) Then
                 e.SetV(Column, Nothing)
@@ -364,7 +373,9 @@ Namespace Act.Framework
         Friend ReadOnly Op As Operation
         Friend ReadOnly Value As Object
         Public Sub New(field As ComponentModel.DBFieldDescriptor, op As Operation, value As Object)
-            Me.Field = field : Me.Op = op : Me.Value = value
+            Me.Field = field
+            Me.Op = op
+            Me.Value = value
         End Sub
         Friend Overrides Function Matches(e As MutableEntities.MutableEntity) As Boolean
             Dim v = Field.GetValue(e)
@@ -443,7 +454,13 @@ Namespace Act.Framework
         Private _tableCols As HashSet(Of String)
 
         Friend Sub New(name As String, table As String, idCol As String, titleCol As String, selectSql As String, entityType As Type, factory As Func(Of MutableEntities.MutableEntity))
-            Me.Name = name : Me.Table = table : Me.IdCol = idCol : Me.TitleCol = titleCol : Me.SelectSql = selectSql : Me.EntityType = entityType : Me.Factory = factory
+            Me.Name = name
+            Me.Table = table
+            Me.IdCol = idCol
+            Me.TitleCol = titleCol
+            Me.SelectSql = selectSql
+            Me.EntityType = entityType
+            Me.Factory = factory
         End Sub
 
         Friend Function Add(Of TD As ComponentModel.DBFieldDescriptor)(fd As TD, column As String, ftype As Database.FieldDataType, ro As Boolean) As TD
@@ -464,7 +481,8 @@ Namespace Act.Framework
             Dim all As New List(Of MutableEntities.MutableEntity)
             For Each r As DataRow In t.Rows
                 Dim e = Factory()
-                e.Fw = fw : e.Kind = Me
+                e.Fw = fw
+                e.Kind = Me
                 For Each c As DataColumn In t.Columns
                     e.Values(c.ColumnName) = r(c)
                 Next
@@ -523,14 +541,24 @@ Namespace Act.Framework
             Return _tableCols
         End Function
 
-        ''' <summary>Writes the changed table columns (and EDITDATE), then reloads the computed values.</summary>
+        ''' <summary>Writes the changed table columns (and EDITDATE, and EDITUSERID as the logged-on user), then reloads the computed values.</summary>
         Friend Sub Save(e As MutableEntities.MutableEntity)
             Dim cols = TableColumns(e.Fw)
             Dim sets As New List(Of String), args As New List(Of Object)
             For Each c In e.Dirty
-                If cols.Contains(c) Then sets.Add(c & " = @p" & args.Count) : args.Add(e.V(c))
+                If cols.Contains(c) Then
+                    sets.Add(c & " = @p" & args.Count)
+                    args.Add(e.V(c))
+                End If
             Next
-            If sets.Count > 0 AndAlso cols.Contains("EDITDATE") AndAlso Not e.Dirty.Contains("EDITDATE") Then sets.Add("EDITDATE = @p" & args.Count) : args.Add(DateTime.Now)
+            If sets.Count > 0 AndAlso cols.Contains("EDITDATE") AndAlso Not e.Dirty.Contains("EDITDATE") Then
+                sets.Add("EDITDATE = @p" & args.Count)
+                args.Add(DateTime.Now)
+            End If
+            If sets.Count > 0 AndAlso cols.Contains("EDITUSERID") Then
+                sets.Add("EDITUSERID = @p" & args.Count)
+                args.Add(e.Fw.CurrentUser.ID)
+            End If
             e.Dirty.Clear()
             If sets.Count = 0 Then Return
             args.Add(e.ID)

@@ -3,9 +3,6 @@
 ' Logs the user on to the demo database, creates the main window, loads every public non-abstract Act.UI.IPlugin class
 ' found in the *.dll files of its own folder, calls OnLoad, raises AfterLogon, shows the window and, when an argument
 ' names a registered command, runs it once. Closing the window raises BeforeLogoff, then OnUnLoad.
-Imports System.IO
-Imports System.Reflection
-Imports System.Windows.Forms
 Imports Act.Framework
 Imports Act.UI
 
@@ -13,11 +10,12 @@ Namespace ActHost
     Public Module Program
         ''' <summary>The first user of the demo database (stubs/Act/Framework/ActDemo.sql), used when no user= is given.</summary>
         Private Const DemoUser As String = "Chris Huffman"
+        Private startCommand As String
 
         <STAThread>
         Public Function Main(args As String()) As Integer
             Dim folder = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
-            Dim db = Path.Combine(folder, "ActDemo.db"), user As String = Nothing, password = "", command As String = Nothing
+            Dim db = Path.Combine(folder, "ActDemo.db"), user As String = Nothing, password = ""
             For Each a In args
                 Dim eq = a.IndexOf("="c)
                 Dim name = If(eq > 0, a.Substring(0, eq).ToLowerInvariant(), "")
@@ -25,16 +23,13 @@ Namespace ActHost
                     Case "db" : db = Path.GetFullPath(a.Substring(eq + 1))
                     Case "user" : user = a.Substring(eq + 1)
                     Case "password" : password = a.Substring(eq + 1)
-                    Case "" : command = a
+                    Case "" : startCommand = a
                 End Select
             Next
 
             Application.EnableVisualStyles()
             ' Like the real host, an error in an add-in's window event is reported instead of ending the program.
-            AddHandler Application.ThreadException, Sub(sender, e)
-                                                        Console.Error.WriteLine("ActHost: " & e.Exception.ToString())
-                                                        MessageBox.Show(e.Exception.Message, "ACT!", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                                    End Sub
+            AddHandler Application.ThreadException, AddressOf ReportThreadException
             Dim framework As New ActFramework()
             Try
                 framework.LogOn(db, If(user, DemoUser), password)
@@ -65,10 +60,8 @@ Namespace ActHost
             Next
             app.OnAfterLogon()
 
-            If command IsNot Nothing Then
-                AddHandler app.Shown, Sub(s, e)
-                                          If Not app.ExecuteCommand(command) Then Console.Error.WriteLine("ActHost: no registered command " & command)
-                                      End Sub
+            If startCommand IsNot Nothing Then
+                AddHandler app.Shown, AddressOf RunStartCommand
             End If
             Application.Run(app)
 
@@ -82,6 +75,16 @@ Namespace ActHost
             If framework.IsLoggedOn Then framework.LogOff()
             Return 0
         End Function
+
+        Private Sub ReportThreadException(sender As Object, e As Threading.ThreadExceptionEventArgs)
+            Console.Error.WriteLine("ActHost: " & e.Exception.ToString())
+            MessageBox.Show(e.Exception.Message, "ACT!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Sub
+
+        ''' <summary>Runs the command named on the command line once the window is shown.</summary>
+        Private Sub RunStartCommand(sender As Object, e As EventArgs)
+            If Not CType(sender, ActApplication).ExecuteCommand(startCommand) Then Console.Error.WriteLine("ActHost: no registered command " & startCommand)
+        End Sub
 
         ''' <summary>The public non-abstract classes of the file that implement IPlugin (none if it is no .NET assembly).</summary>
         Private Function PluginTypes(file As String) As IEnumerable(Of Type)

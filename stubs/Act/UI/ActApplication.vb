@@ -58,9 +58,12 @@ Namespace Act.UI
             _framework = framework
             _explorer = New Explorer(Me)
             _agent = New ViewAgent(Me)
-            _contacts = New UIContactManager(Me) : _companies = New UICompanyManager(Me)
-            _groups = New UIGroupManager(Me) : _opportunities = New UIOpportunityManager(Me)
-            _activities = New UIActivityManager(Me) : _layouts = New UILayoutDesignerManager
+            _contacts = New UIContactManager(Me)
+            _companies = New UICompanyManager(Me)
+            _groups = New UIGroupManager(Me)
+            _opportunities = New UIOpportunityManager(Me)
+            _activities = New UIActivityManager(Me)
+            _layouts = New UILayoutDesignerManager
             Text = "ACT! (stand-in)"
             Size = New Size(1200, 850)
             StartPosition = FormStartPosition.CenterScreen
@@ -86,7 +89,8 @@ Namespace Act.UI
                 Dim detail As New LinkLabel With {.Text = kind.TrimEnd("s"c).Replace("Companie", "Company") & " Detail", .Dock = DockStyle.Top, .Height = 24}
                 AddHandler list.LinkClicked, Sub(s, e) manager.ShowListView()
                 AddHandler detail.LinkClicked, Sub(s, e) manager.ShowDetailView()
-                container.Controls.Add(detail) : container.Controls.Add(list)
+                container.Controls.Add(detail)
+                container.Controls.Add(list)
                 Dim group As New UltraExplorerBarGroup(kind) With {.Text = kind}
                 _explorerBar.Groups.Add(group)
                 group.Container = container

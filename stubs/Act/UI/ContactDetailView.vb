@@ -1,6 +1,7 @@
 ' Stand-in for ACT!'s contact detail view (the control named "ContactDetailView" in the ACT! window that add-ins host
 ' elsewhere): the contact's fields (editable, written back by Save) above a splitter "Split", and the tabs "Tabs" with
-' the contact's activities, opportunities and groups. A layout (Layouts\<name>.cly: one field name a line) picks the fields.
+' the contact's activities, opportunities and groups. A layout (Layouts\<name>.cly: one field name a line) picks the
+' fields; a line that names no field, as the file's header does, picks none.
 Imports Act.Framework.Contacts
 
 Namespace Act.UI
@@ -24,15 +25,21 @@ Namespace Act.UI
         Private _layout As String()
 
         Public Sub New(app As ActApplication, home As Control)
-            _app = app : _home = home
-            Name = ViewName : Dock = DockStyle.Fill : Visible = False
-            _fields.Columns.Add("Field", "Field") : _fields.Columns.Add("Value", "Value")
+            _app = app
+            _home = home
+            Name = ViewName
+            Dock = DockStyle.Fill
+            Visible = False
+            _fields.Columns.Add("Field", "Field")
+            _fields.Columns.Add("Value", "Value")
             _fields.Columns(0).ReadOnly = True
             For Each t In {"activities", "opportunities", "groups"}
                 _tabs.TabPages.Add(t & "Tab", Char.ToUpper(t(0)) & t.Substring(1))
                 _tabs.TabPages(t & "Tab").Controls.Add(New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False})
             Next
-            Controls.Add(_tabs) : Controls.Add(_split) : Controls.Add(_fields)
+            Controls.Add(_tabs)
+            Controls.Add(_split)
+            Controls.Add(_fields)
         End Sub
 
         ''' <summary>Out of the ACT! window the view shows; in it, it stays hidden behind ACT!'s own views.</summary>
@@ -71,7 +78,8 @@ Namespace Act.UI
                 Dim pd = TryCast(r.Tag, System.ComponentModel.PropertyDescriptor)
                 Dim text = If(r.Cells(1).Value, "").ToString()
                 If pd Is Nothing OrElse pd.IsReadOnly OrElse text = RecordText.Value(pd, _contact) Then Continue For
-                pd.SetValue(_contact, text) : changed = True
+                pd.SetValue(_contact, text)
+                changed = True
             Next
             If changed Then _contact.Update()
         End Sub

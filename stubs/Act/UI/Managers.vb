@@ -1,6 +1,6 @@
 ' Stand-in for ACT!'s UI state and UI managers (Act.UI: current lookups, "Go To" list/detail views, activity
 ' scheduling/editing), the history and note dialogs (Act.UI.History, Act.UI.Notes) and the layout list
-' (Act.UI.LayoutDesigner). Each shows the records it is given in the main window or in a plain dialog.
+' (Act.UI.LayoutDesigner). Each shows the records it is given in the main window or in a plain dialog; the schedule dialog writes the activity.
 Imports Act.Framework.Contacts
 Imports Act.Framework.Companies
 Imports Act.Framework.Groups
@@ -79,7 +79,8 @@ Namespace Act.UI
         Private ReadOnly _kind As String
 
         Friend Sub New(app As ActApplication, kind As String)
-            Me.App = app : _kind = kind
+            Me.App = app
+            _kind = kind
         End Sub
 
         Public Sub ShowListView()
@@ -140,14 +141,12 @@ Namespace Act.UI
             _app = app
         End Sub
 
-        ''' <summary>Opens the schedule dialog filled with the type, times and contacts given.</summary>
-        Public Sub ScheduleNewActivity(activityType As Object, startTime As DateTime, endTime As DateTime, contacts As ContactList)
-            Using dlg As New RecordDialog(_app, "Schedule Activity")
-                dlg.AddRow("Activity Type", RecordText.Caption(activityType))
-                dlg.AddRow("Start", startTime.ToString("g"))
-                dlg.AddRow("End", endTime.ToString("g"))
-                If contacts IsNot Nothing Then dlg.AddRow("With", String.Join("; ", CType(contacts, IEnumerable).Cast(Of Object)().Select(Function(c) RecordText.Caption(c))))
-                dlg.ShowDialog(_app)
+        ''' <summary>Opens the schedule dialog filled with the type, start and contacts given; OK writes the activity with the
+        ''' type, start and regarding chosen (as long as the times given), scheduled with the contacts.</summary>
+        Public Sub ScheduleNewActivity(activityType As ActivityPriority, startTime As DateTime, endTime As DateTime, contacts As ContactList)
+            Using dlg As New ScheduleActivityDialog(_app, activityType, startTime, contacts)
+                If dlg.ShowDialog(_app) <> DialogResult.OK Then Return
+                _app.ActFramework.Activities.ScheduleActivity(dlg.ActivityType, dlg.StartTime, dlg.StartTime + (endTime - startTime), dlg.Regarding, contacts)
             End Using
         End Sub
 
@@ -171,13 +170,17 @@ Namespace Act.UI
             Text = title
             Size = New Size(560, 440)
             StartPosition = FormStartPosition.CenterParent
-            _grid.Columns.Add("Field", 180) : _grid.Columns.Add("Value", 340)
+            _grid.Columns.Add("Field", 180)
+            _grid.Columns.Add("Value", 340)
             Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
             Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
             Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
-            buttons.Controls.Add(cancel) : buttons.Controls.Add(ok)
-            AcceptButton = ok : CancelButton = cancel
-            Controls.Add(_grid) : Controls.Add(buttons)
+            buttons.Controls.Add(cancel)
+            buttons.Controls.Add(ok)
+            AcceptButton = ok
+            CancelButton = cancel
+            Controls.Add(_grid)
+            Controls.Add(buttons)
         End Sub
 
         Friend Sub AddRow(name As String, value As String)
@@ -190,6 +193,53 @@ Namespace Act.UI
                 AddRow(pd.DisplayName, RecordText.Value(pd, record))
             Next
         End Sub
+    End Class
+
+    ''' <summary>The schedule-activity dialog: the type, date/time and regarding to keep or change, and the contacts it is with.</summary>
+    Friend Class ScheduleActivityDialog
+        Inherits RecordDialog
+        Private ReadOnly _type As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 340}
+        Private ReadOnly _start As New DateTimePicker With {.Format = DateTimePickerFormat.Custom, .Width = 340}
+        Private ReadOnly _regarding As New TextBox With {.Width = 340}
+
+        Friend Sub New(app As ActApplication, activityType As ActivityPriority, startTime As DateTime, contacts As ContactList)
+            MyBase.New(app, "Schedule Activity")
+            For Each t As StandardActivityType In [Enum].GetValues(GetType(StandardActivityType))
+                Dim item = app.ActFramework.Activities.GetActivityType(t)
+                _type.Items.Add(item)
+                If item.ID = activityType.ID Then _type.SelectedItem = item
+            Next
+            Dim format = Globalization.CultureInfo.CurrentCulture.DateTimeFormat
+            _start.CustomFormat = format.ShortDatePattern & " " & format.ShortTimePattern
+            _start.Value = startTime
+            Dim fields As New TableLayoutPanel With {.Dock = DockStyle.Top, .Height = 96, .ColumnCount = 2}
+            fields.Controls.Add(New Label With {.Text = "Activity Type", .AutoSize = True})
+            fields.Controls.Add(_type)
+            fields.Controls.Add(New Label With {.Text = "Date/Time", .AutoSize = True})
+            fields.Controls.Add(_start)
+            fields.Controls.Add(New Label With {.Text = "Regarding", .AutoSize = True})
+            fields.Controls.Add(_regarding)
+            Controls.Add(fields)
+            AddRow("With", String.Join("; ", contacts.Select(Function(c) c.FullName)))
+        End Sub
+
+        Friend ReadOnly Property ActivityType As ActivityPriority
+            Get
+                Return CType(_type.SelectedItem, ActivityPriority)
+            End Get
+        End Property
+
+        Friend ReadOnly Property StartTime As DateTime
+            Get
+                Return _start.Value
+            End Get
+        End Property
+
+        Friend ReadOnly Property Regarding As String
+            Get
+                Return _regarding.Text
+            End Get
+        End Property
     End Class
 
 End Namespace
@@ -225,11 +275,9 @@ Namespace Act.UI.LayoutDesigner
 
     Public Class LayoutFileInfo
         Friend Sub New(file As String)
-            FileName = file
             layoutName = IO.Path.GetFileNameWithoutExtension(file)
         End Sub
         Public ReadOnly Property layoutName As String
-        Public ReadOnly Property FileName As String
     End Class
 
     ''' <summary>Lists the layout files of a kind found in the Layouts folder beside the host (contact layouts: *.cly).</summary>

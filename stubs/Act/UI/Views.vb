@@ -1,6 +1,5 @@
 ' Stand-in for ACT!'s view machinery (view agent, view packets, view manager, navigation manager) and a plain
 ' record view that lists records or shows one record's fields through the framework's field descriptors.
-Imports System.ComponentModel
 Imports Act.UI.Core
 
 Namespace Act.UI
@@ -18,15 +17,16 @@ Namespace Act.UI
         End Property
     End Class
 
-    ''' <summary>A view the main window can load: its control, names, agent and command bars.</summary>
+    ''' <summary>A view the main window can load: its control, name and command bars (made with the view agent).</summary>
     Public Class ViewPacket
         Private ReadOnly _view As Object
         Private ReadOnly _name, _displayName As String
-        Private ReadOnly _agent As ViewAgent
         Private ReadOnly _bars As CommandBarCollection
 
         Friend Sub New(view As Object, name As String, agent As ViewAgent, commandBars As Object, displayName As String)
-            _view = view : _name = name : _agent = agent : _displayName = displayName
+            _view = view
+            _name = name
+            _displayName = displayName
             _bars = If(TryCast(commandBars, CommandBarCollection), New CommandBarCollection)
         End Sub
 
@@ -35,19 +35,9 @@ Namespace Act.UI
                 Return _view
             End Get
         End Property
-        Public ReadOnly Property Name As String
-            Get
-                Return _name
-            End Get
-        End Property
         Public ReadOnly Property DisplayName As String
             Get
                 Return If(String.IsNullOrEmpty(_displayName), _name, _displayName)
-            End Get
-        End Property
-        Public ReadOnly Property Agent As ViewAgent
-            Get
-                Return _agent
             End Get
         End Property
         Public Function GetCommandBarCollection() As CommandBarCollection
@@ -159,13 +149,15 @@ Namespace Act.UI
 
         Friend Sub Fill(records As IEnumerable, detail As Boolean)
             BeginUpdate()
-            Items.Clear() : Columns.Clear()
+            Items.Clear()
+            Columns.Clear()
             Dim list = If(records Is Nothing, New List(Of Object), records.Cast(Of Object)().Where(Function(r) r IsNot Nothing).ToList())
             If list.Count = 0 Then
                 Columns.Add("", 400)
                 Items.Add("(no record in the current lookup)")
             ElseIf detail Then
-                Columns.Add("Field", 220) : Columns.Add(RecordText.Caption(list(0)), 500)
+                Columns.Add("Field", 220)
+                Columns.Add(RecordText.Caption(list(0)), 500)
                 For Each pd In RecordText.Fields(_app, list(0))
                     Items.Add(New ListViewItem({pd.DisplayName, RecordText.Value(pd, list(0))}))
                 Next
