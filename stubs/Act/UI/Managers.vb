@@ -1,6 +1,7 @@
 ' Stand-in for ACT!'s UI state and UI managers (Act.UI: current lookups, "Go To" list/detail views, activity
 ' scheduling/editing), the history and note dialogs (Act.UI.History, Act.UI.Notes) and the layout list
-' (Act.UI.LayoutDesigner). Each shows the records it is given in the main window or in a plain dialog; the schedule dialog writes the activity.
+' (Act.UI.LayoutDesigner). Each shows the records it is given in the main window or in a plain dialog; the schedule
+' dialog also writes the activity.
 Imports Act.Framework.Contacts
 Imports Act.Framework.Companies
 Imports Act.Framework.Groups
