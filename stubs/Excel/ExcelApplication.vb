@@ -25,22 +25,11 @@ Namespace ExcelStandIn
             Items.Add(book)
             Return book
         End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(index As Integer) As Workbook
-            Get
-                Return Items(index - 1)
-            End Get
-        End Property
     End Class
 
     Public Class Workbook
         Private ReadOnly _owner As Workbooks
         Public ReadOnly Property Worksheets As New Sheets
-        Public Property Saved As Boolean
 
         Friend Sub New(owner As Workbooks)
             _owner = owner
@@ -79,7 +68,6 @@ Namespace ExcelStandIn
             Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
                 book.Write(fs)
             End Using
-            Saved = True
         End Sub
 
         Public Sub Close(Optional saveChanges As Object = Nothing)
@@ -94,16 +82,10 @@ Namespace ExcelStandIn
             Items.Add(ws)
             Return ws
         End Function
-        Public ReadOnly Property Count As Integer
+        ''' <summary>A sheet by 1-based number.</summary>
+        Default Public ReadOnly Property Item(index As Integer) As Worksheet
             Get
-                Return Items.Count
-            End Get
-        End Property
-        ''' <summary>A sheet by 1-based number or by name.</summary>
-        Default Public ReadOnly Property Item(index As Object) As Worksheet
-            Get
-                If TypeOf index Is String Then Return Items.Find(Function(w) w.Name = CStr(index))
-                Return Items(CInt(index) - 1)
+                Return Items(index - 1)
             End Get
         End Property
     End Class

@@ -7,10 +7,6 @@ Namespace Infragistics.Win.UltraWinExplorerBar
 
     Public Enum GroupStyle
         [Default] = 0
-        ListView = 1
-        SmallImagesWithText = 2
-        LargeImages = 3
-        ControlContainer = 4
         OutlookNavigationPaneContent = 5
     End Enum
 

@@ -32,7 +32,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Private _entries As New List(Of GridLine)
         Private _shownColumns As New List(Of UltraGridColumn)
         Private _refreshPending, _building, _initializing, _userAction As Boolean
-        Private _activeRow As UltraGridRow
 
         Public Event AfterSortChange As EventHandler(Of BandEventArgs)
         Public Event AfterColPosChanged As EventHandler(Of AfterColPosChangedEventArgs)
@@ -119,7 +118,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 bands.Clear()
                 bands.Add(New UltraGridBand(DisplayLayout, ""))
                 _selected.Rows.List.Clear()
-                _activeRow = Nothing
                 InvalidateRows()
                 Return
             End If
@@ -149,7 +147,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 band.DataRows.Add(New UltraGridRow(band, list(i)))
             Next
             _selected.Rows.List.Clear()
-            _activeRow = Nothing
             InvalidateRows()
         End Sub
 #End Region
@@ -162,15 +159,6 @@ Namespace Infragistics.Win.UltraWinGrid
         End Property
 
         Public ReadOnly Property Selected As New Selected
-
-        Public Property ActiveRow As UltraGridRow
-            Get
-                Return _activeRow
-            End Get
-            Set(value As UltraGridRow)
-                _activeRow = value
-            End Set
-        End Property
 
         Friend Overrides Function GetRows() As RowsCollection
             If _rows Is Nothing Then _rows = BuildRows()
@@ -472,8 +460,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 Select(Function(en) en.Row).ToList()
             _selected.Rows.List.Clear()
             _selected.Rows.List.AddRange(rows)
-            Dim cur = If(_view.CurrentCell Is Nothing, Nothing, EntryAt(_view.CurrentCell.RowIndex))
-            _activeRow = If(cur IsNot Nothing AndAlso cur.Kind = GridLineKind.Data, cur.Row, Nothing)
             RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs(GetType(UltraGridRow)))
         End Sub
 
@@ -603,11 +589,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             _initializing = False
             RefreshLook()
-        End Sub
-
-        ''' <summary>Raises CellDataError (kept for the handlers that subscribe; the read-only grid has no editing errors).</summary>
-        Protected Overridable Sub OnCellDataError(e As CellDataErrorEventArgs)
-            RaiseEvent CellDataError(Me, e)
         End Sub
     End Class
 

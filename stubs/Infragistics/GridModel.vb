@@ -10,16 +10,13 @@ Namespace Infragistics.Win.UltraWinGrid
         None = 0
         Ascending = 1
         Descending = 2
-        Disabled = 3
     End Enum
     Public Enum ViewStyleBand
         Vertical = 0
-        Horizontal = 1
         OutlookGroupBy = 2
     End Enum
     Public Enum ColumnStyle
         [Default] = 0
-        Edit = 1
         CheckBox = 2
         [Date] = 3
         DateTime = 4
@@ -39,9 +36,7 @@ Namespace Infragistics.Win.UltraWinGrid
     End Enum
     Public Enum PosChanged
         Moved = 0
-        Swapped = 1
         Sized = 2
-        HiddenStateChanged = 3
     End Enum
     Public Enum FilterLogicalOperator
         [And] = 0
@@ -58,7 +53,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Match = 7
         NotLike = 8
         DoesNotMatch = 9
-        Custom = 10
         StartsWith = 11
         DoesNotStartWith = 12
         EndsWith = 13
@@ -83,14 +77,11 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Enum AllowRowSummaries
         [Default] = 0
         [False] = 1
-        [True] = 2
         BasedOnDataType = 3
     End Enum
     Public Enum CellClickAction
         [Default] = 0
-        Edit = 1
         RowSelect = 2
-        CellSelect = 3
     End Enum
     Public Enum HeaderClickAction
         [Default] = 0
@@ -100,8 +91,6 @@ Namespace Infragistics.Win.UltraWinGrid
     End Enum
     Public Enum RowSizing
         [Default] = 0
-        Fixed = 1
-        Free = 2
         AutoFixed = 3
         AutoFree = 4
     End Enum
@@ -114,22 +103,17 @@ Namespace Infragistics.Win.UltraWinGrid
     <Flags>
     Public Enum SummaryDisplayAreas
         None = 0
-        Top = 1
-        TopFixed = 2
         Bottom = 4
         BottomFixed = 8
         GroupByRowsFooter = 16
-        InGroupByRows = 32
         HideDataRowFooters = 64
     End Enum
     Public Enum ScrollBounds
         ScrollToLastItem = 0
-        ScrollToFill = 1
     End Enum
     Public Enum ScrollStyle
         [Default] = 0
         Immediate = 1
-        Deferred = 2
     End Enum
 #End Region
 
@@ -343,11 +327,6 @@ Namespace Infragistics.Win.UltraWinGrid
             _filters = New ColumnFiltersCollection(Me)
         End Sub
         Public ReadOnly Property Key As String
-        Public ReadOnly Property Index As Integer
-            Get
-                Return 0
-            End Get
-        End Property
         Public ReadOnly Property Layout As UltraGridLayout
         Public ReadOnly Property Columns As ColumnsCollection
         Public ReadOnly Property SortedColumns As SortedColumnsCollection
@@ -753,11 +732,6 @@ Namespace Infragistics.Win.UltraWinGrid
                     _filters(column) = f
                 End If
                 Return f
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _band.Columns.Count
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -174,7 +174,6 @@ Namespace Infragistics.Documents.Report
     End Enum
     Public Enum FileFormat
         PDF = 0
-        XPS = 1
     End Enum
     Public Enum Alignment
         Left = 0

@@ -4,12 +4,6 @@ Imports System.Drawing
 Namespace Infragistics.Win
 
     Public Class Appearance
-        Public Sub New()
-        End Sub
-        Public Sub New(key As String)
-            Me.Key = key
-        End Sub
-        Public Property Key As String
         Public Property BackColor As Color = Color.Empty
         Public Property BackColor2 As Color = Color.Empty
         Public Property ForeColor As Color = Color.Empty
@@ -39,10 +33,7 @@ Namespace Infragistics.Win
         [Default] = 0
         None = 1
         Dotted = 2
-        Dashed = 3
         Solid = 4
-        Inset = 5
-        Raised = 6
     End Enum
 
     Public Enum HAlign
@@ -54,7 +45,6 @@ Namespace Infragistics.Win
 
     Public Enum GradientStyle
         [Default] = 0
-        None = 1
         Vertical = 2
         Horizontal = 3
     End Enum
@@ -62,22 +52,16 @@ Namespace Infragistics.Win
     Public Enum GradientAlignment
         [Default] = 0
         Element = 1
-        Client = 2
-        Form = 3
     End Enum
 
     Public Enum TextTrimming
         [Default] = 0
-        None = 1
-        Character = 2
         Word = 3
         EllipsisCharacter = 4
-        EllipsisWord = 5
     End Enum
 
     Public Enum HeaderStyle
         [Default] = 0
-        Standard = 1
         WindowsXPCommand = 2
         WindowsVista = 3
     End Enum

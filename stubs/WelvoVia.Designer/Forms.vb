@@ -42,24 +42,6 @@ Namespace WelvoVia.Designer
             End If
         End Sub
 
-        ''' <summary>The field chosen in the dialog and the value typed.</summary>
-        Public Property FieldName As String
-            Get
-                Return If(cboField.SelectedItem Is Nothing, Nothing, CType(cboField.SelectedItem, DBFieldDescriptor).Name)
-            End Get
-            Set(value As String)
-                cboField.SelectedItem = cboField.Items.Cast(Of DBFieldDescriptor).FirstOrDefault(Function(f) f.Name = value OrElse f.DisplayName = value)
-            End Set
-        End Property
-        Public Property NewValue As String
-            Get
-                Return txtValue.Text
-            End Get
-            Set(value As String)
-                txtValue.Text = value
-            End Set
-        End Property
-
         ''' <summary>Writes the value into the field of every record; returns how many were changed.</summary>
         Public Function Replace(field As DBFieldDescriptor, value As Object) As Integer
             Dim n = 0

@@ -32,22 +32,16 @@ Namespace dotnetCHARTING.WinForms
     End Enum
     Public Enum ImageFormat
         Bmp = 0
-        Png = 1
     End Enum
     Public Enum BoxCorner
         Square = 0
         Cut = 1
-        Round = 2
     End Enum
     Public Enum LegendBoxPosition
         [Default] = 0
-        Top = 1
-        Bottom = 2
     End Enum
     Public Enum ShadingEffectMode
         None = 0
-        One = 1
-        Two = 2
         Three = 3
     End Enum
 
