@@ -11,7 +11,10 @@ Namespace Ascend
         Public Property BottomLeft As Integer
         Public Property BottomRight As Integer
         Public Sub New(radius As Integer)
-            TopLeft = radius : TopRight = radius : BottomLeft = radius : BottomRight = radius
+            TopLeft = radius
+            TopRight = radius
+            BottomLeft = radius
+            BottomRight = radius
         End Sub
     End Structure
 End Namespace
@@ -46,7 +49,8 @@ Namespace Ascend.Windows.Forms
                 Return _radius
             End Get
             Set(value As Ascend.CornerRadius)
-                _radius = value : Invalidate()
+                _radius = value
+                Invalidate()
             End Set
         End Property
 
@@ -55,11 +59,15 @@ Namespace Ascend.Windows.Forms
         End Sub
 
         Protected Overrides Sub OnMouseEnter(e As EventArgs)
-            _hover = True : Invalidate() : MyBase.OnMouseEnter(e)
+            _hover = True
+            Invalidate()
+            MyBase.OnMouseEnter(e)
         End Sub
 
         Protected Overrides Sub OnMouseLeave(e As EventArgs)
-            _hover = False : Invalidate() : MyBase.OnMouseLeave(e)
+            _hover = False
+            Invalidate()
+            MyBase.OnMouseLeave(e)
         End Sub
 
         ''' <summary>A Button raises MouseClick for the left button only; this button raises it for the right one too.</summary>
@@ -69,7 +77,9 @@ Namespace Ascend.Windows.Forms
         End Sub
 
         Protected Overrides Sub OnClick(e As EventArgs)
-            _active = StayActiveAfterClick : Invalidate() : MyBase.OnClick(e)
+            _active = StayActiveAfterClick
+            Invalidate()
+            MyBase.OnClick(e)
         End Sub
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)

@@ -102,7 +102,10 @@ Namespace ExcelStandIn
             Get
                 Dim key = Tuple.Create(row, column)
                 Dim r As Range = Nothing
-                If Not Items.TryGetValue(key, r) Then r = New Range : Items(key) = r
+                If Not Items.TryGetValue(key, r) Then
+                    r = New Range
+                    Items(key) = r
+                End If
                 Return r
             End Get
         End Property

@@ -54,7 +54,8 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Sub New()
         End Sub
         Public Sub New(key As String)
-            Me.Key = key : _text = key
+            Me.Key = key
+            _text = key
         End Sub
         Public Property Key As String
         Public Property Text As String
@@ -120,7 +121,8 @@ Namespace Infragistics.Win.UltraWinExplorerBar
 
         Friend Sub RefreshLayout()
             For Each b In _buttons
-                Controls.Remove(b) : b.Dispose()
+                Controls.Remove(b)
+                b.Dispose()
             Next
             _buttons.Clear()
             If _selected Is Nothing OrElse Not _groups.Contains(_selected) Then _selected = _groups.FirstOrDefault()

@@ -67,7 +67,8 @@ Namespace Infragistics.Win.UltraWinGrid.DocumentExport
                             Dim r As New TableBlock.TableRow With {.Align = align, .Indent = l.Level * 10}
                             If l.Kind = GridLineKind.Group Then
                                 r.Cells = {CType(l.Row, UltraGridGroupByRow).Description}
-                                r.Span = True : r.Bold = True
+                                r.Span = True
+                                r.Bold = True
                                 r.Back = If(a.BackColor <> SD.Color.Empty, a.BackColor, SD.Color.FromArgb(230, 230, 230))
                             Else
                                 r.Cells = cols.Select(Function(c) l.Row.Cells(c).Text).ToArray()
@@ -151,7 +152,8 @@ Namespace Infragistics.Win.UltraWinGrid.ExcelExport
                 Next
                 Dim n = 1
                 For Each l In lines
-                    row = sheet.CreateRow(n) : n += 1
+                    row = sheet.CreateRow(n)
+                    n += 1
                     Select Case l.Kind
                         Case GridLineKind.Group
                             Dim c = row.CreateCell(0)

@@ -31,6 +31,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _view As GridView
         Private _entries As New List(Of GridLine)
         Private _shownColumns As New List(Of UltraGridColumn)
+        Private _menuColumn As UltraGridColumn
         Private _refreshPending, _building, _initializing, _userAction As Boolean
 
         Public Event AfterSortChange As EventHandler(Of BandEventArgs)
@@ -57,16 +58,9 @@ Namespace Infragistics.Win.UltraWinGrid
             AddHandler _view.CellDoubleClick, AddressOf View_CellDoubleClick
             AddHandler _view.SelectionChanged, AddressOf View_SelectionChanged
             AddHandler _view.CellMouseDown, AddressOf View_CellMouseDown
-            AddHandler _view.DoubleClick, Sub(s, e)
-                                              If Not OnHeader() Then OnDoubleClick(e)
-                                          End Sub
-            AddHandler _view.MouseClick, Sub(s, e)
-                                             If Not OnHeader() Then OnMouseClick(e)
-                                         End Sub
-            AddHandler _view.MouseDown, Sub(s, e)
-                                            _userAction = True
-                                            OnMouseDown(e)
-                                        End Sub
+            AddHandler _view.DoubleClick, AddressOf View_DoubleClick
+            AddHandler _view.MouseClick, AddressOf View_MouseClick
+            AddHandler _view.MouseDown, AddressOf View_MouseDown
             AddHandler _view.KeyDown, Sub(s, e) _userAction = True
             AddHandler _view.BindingContextChanged, Sub(s, e) _userAction = False
             AddHandler _view.LostFocus, Sub(s, e) OnLostFocus(e)
@@ -437,6 +431,19 @@ Namespace Infragistics.Win.UltraWinGrid
             RaiseEvent DoubleClickCell(Me, New DoubleClickCellEventArgs(en.Row.Cells(_shownColumns(e.ColumnIndex))))
         End Sub
 
+        Private Sub View_DoubleClick(sender As Object, e As EventArgs)
+            If Not OnHeader() Then OnDoubleClick(e)
+        End Sub
+
+        Private Sub View_MouseClick(sender As Object, e As MouseEventArgs)
+            If Not OnHeader() Then OnMouseClick(e)
+        End Sub
+
+        Private Sub View_MouseDown(sender As Object, e As MouseEventArgs)
+            _userAction = True
+            OnMouseDown(e)
+        End Sub
+
         Private Sub View_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs)
             _userAction = True
             If e.Button <> MouseButtons.Right OrElse e.RowIndex < 0 Then Return
@@ -519,6 +526,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private Sub ShowColumnMenu(col As UltraGridColumn, at As Point)
             Dim menu As New ContextMenuStrip
             Dim band = col.Band
+            _menuColumn = col
             If DisplayLayout.Override.AllowRowFiltering <> DefaultableBoolean.False Then
                 Dim filterItem As New ToolStripMenuItem("Filter")
                 filterItem.DropDownItems.Add("(All)", Nothing, Sub() SetFilter(col, Nothing, False))
@@ -545,18 +553,22 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             If DisplayLayout.ViewStyleBand = ViewStyleBand.OutlookGroupBy Then
                 If col.IsGroupByColumn Then
-                    menu.Items.Add("Ungroup", Nothing, Sub()
-                                                           band.SortedColumns.Remove(col)
-                                                           RaiseEvent AfterSortChange(Me, New BandEventArgs(band))
-                                                       End Sub)
+                    menu.Items.Add("Ungroup", Nothing, AddressOf Ungroup_Click)
                 Else
-                    menu.Items.Add("Group By This Column", Nothing, Sub()
-                                                                        band.SortedColumns.Add(col, False, True)
-                                                                        RaiseEvent AfterSortChange(Me, New BandEventArgs(band))
-                                                                    End Sub)
+                    menu.Items.Add("Group By This Column", Nothing, AddressOf GroupBy_Click)
                 End If
             End If
             menu.Show(_view, at)
+        End Sub
+
+        Private Sub Ungroup_Click(sender As Object, e As EventArgs)
+            _menuColumn.Band.SortedColumns.Remove(_menuColumn)
+            RaiseEvent AfterSortChange(Me, New BandEventArgs(_menuColumn.Band))
+        End Sub
+
+        Private Sub GroupBy_Click(sender As Object, e As EventArgs)
+            _menuColumn.Band.SortedColumns.Add(_menuColumn, False, True)
+            RaiseEvent AfterSortChange(Me, New BandEventArgs(_menuColumn.Band))
         End Sub
 
         Private Sub SetFilter(col As UltraGridColumn, value As Object, add As Boolean)
@@ -575,7 +587,8 @@ Namespace Infragistics.Win.UltraWinGrid
                 Dim key = col.Key & t.ToString()
                 Dim n = 1
                 While band.Summaries.List.Any(Function(s) s.Key = key)
-                    n += 1 : key = col.Key & t.ToString() & n
+                    n += 1
+                    key = col.Key & t.ToString() & n
                 End While
                 band.Summaries.Add(key, t, col)
             End If

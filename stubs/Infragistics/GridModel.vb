@@ -619,7 +619,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _band As UltraGridBand
         Private _format As String
         Friend Sub New(band As UltraGridBand, key As String, type As SummaryType, column As UltraGridColumn)
-            _band = band : Me.Key = key : SummaryType = type : SourceColumn = column
+            _band = band
+            Me.Key = key
+            SummaryType = type
+            SourceColumn = column
             _format = type.ToString() & " = {0}"
         End Sub
         Public ReadOnly Property Key As String
@@ -659,7 +662,8 @@ Namespace Infragistics.Win.UltraWinGrid
                         ElseIf Not Decimal.TryParse(Convert.ToString(v, CultureInfo.CurrentCulture), NumberStyles.Any, CultureInfo.CurrentCulture, d) Then
                             Continue For
                         End If
-                        sum += d : n += 1
+                        sum += d
+                        n += 1
                     Next
                     If SummaryType = SummaryType.Sum Then Return sum
                     Return If(n = 0, 0D, sum / n)
@@ -672,7 +676,8 @@ Namespace Infragistics.Win.UltraWinGrid
             If a.GetType() Is b.GetType() AndAlso TypeOf a Is IComparable Then Return CType(a, IComparable).CompareTo(b)
             Dim da, db As Double
             If IsNumericValue(a) AndAlso IsNumericValue(b) Then
-                da = Convert.ToDouble(a) : db = Convert.ToDouble(b)
+                da = Convert.ToDouble(a)
+                db = Convert.ToDouble(b)
                 Return da.CompareTo(db)
             End If
             Return String.Compare(a.ToString(), b.ToString(), StringComparison.CurrentCultureIgnoreCase)
@@ -696,7 +701,8 @@ Namespace Infragistics.Win.UltraWinGrid
 
     Public Class SummaryValue
         Friend Sub New(settings As SummarySettings, value As Object)
-            SummarySettings = settings : Me.Value = value
+            SummarySettings = settings
+            Me.Value = value
         End Sub
         Public ReadOnly Property SummarySettings As SummarySettings
         Public ReadOnly Property Value As Object
@@ -880,7 +886,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _band As UltraGridBand
         Private _summaries As SummaryValuesCollection
         Friend Sub New(band As UltraGridBand, parentRow As UltraGridGroupByRow)
-            _band = band : ParentRowValue = parentRow
+            _band = band
+            ParentRowValue = parentRow
         End Sub
         Friend ParentRowValue As UltraGridRow
         Public ReadOnly Property ParentRow As UltraGridRow
@@ -969,7 +976,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private _cells As CellsCollection
         Private _appearance As Appearance
         Friend Sub New(band As UltraGridBand, listObject As Object)
-            _band = band : _listObject = listObject
+            _band = band
+            _listObject = listObject
         End Sub
         Public ReadOnly Property Band As UltraGridBand
             Get
@@ -1019,7 +1027,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private _expanded As Boolean
         Friend Sub New(band As UltraGridBand, column As UltraGridColumn, text As String, rows As RowsCollection, path As String)
             MyBase.New(band, Nothing)
-            Me.Column = column : ValueAsDisplayText = text : Me.Rows = rows : Me.Path = path
+            Me.Column = column
+            ValueAsDisplayText = text
+            Me.Rows = rows
+            Me.Path = path
         End Sub
         Friend ReadOnly Path As String
         Public ReadOnly Property Column As UltraGridColumn
@@ -1087,7 +1098,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _row As UltraGridRow
         Private ReadOnly _column As UltraGridColumn
         Friend Sub New(row As UltraGridRow, column As UltraGridColumn)
-            _row = row : _column = column
+            _row = row
+            _column = column
         End Sub
         Public ReadOnly Property Row As UltraGridRow
             Get
@@ -1189,7 +1201,8 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class AfterColPosChangedEventArgs
         Inherits EventArgs
         Public Sub New(posChanged As PosChanged, columnHeaders As ColumnHeader())
-            Me.PosChanged = posChanged : Me.ColumnHeaders = columnHeaders
+            Me.PosChanged = posChanged
+            Me.ColumnHeaders = columnHeaders
         End Sub
         Public ReadOnly Property PosChanged As PosChanged
         Public ReadOnly Property ColumnHeaders As ColumnHeader()
@@ -1197,7 +1210,8 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class AfterRowFilterChangedEventArgs
         Inherits EventArgs
         Public Sub New(column As UltraGridColumn, newColumnFilter As ColumnFilter)
-            Me.Column = column : Me.NewColumnFilter = newColumnFilter
+            Me.Column = column
+            Me.NewColumnFilter = newColumnFilter
         End Sub
         Public ReadOnly Property Column As UltraGridColumn
         Public ReadOnly Property NewColumnFilter As ColumnFilter

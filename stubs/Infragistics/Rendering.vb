@@ -241,7 +241,8 @@ Namespace Infragistics.Documents.Rendering
         Public ReadOnly Ops As New List(Of Action(Of Painter))
         Private ReadOnly _w, _h As Single
         Public Sub New(w As Single, h As Single)
-            _w = w : _h = h
+            _w = w
+            _h = h
         End Sub
         Public ReadOnly Property Width As Single Implements Infragistics.Documents.Report.Projection.IProjectionPage.Width
             Get
@@ -293,7 +294,8 @@ Namespace Infragistics.Documents.Rendering
         Private ReadOnly _content As New System.Text.StringBuilder
         Private _style As Infragistics.Documents.Report.Text.Style
         Public Sub New(x As Single, y As Single)
-            Me.X = x : Me.Y = y
+            Me.X = x
+            Me.Y = y
         End Sub
         Public ReadOnly Property Alignment As TextAlignment = New TextAlignment Implements Infragistics.Documents.Report.Text.IText.Alignment
         Public Property Style As Infragistics.Documents.Report.Text.Style Implements Infragistics.Documents.Report.Text.IText.Style
@@ -374,8 +376,16 @@ Namespace Infragistics.Documents.Rendering
 
     Friend Class PageSink
         Public Body As SD.RectangleF
-        Public NewPage As Func(Of ProjectionPage)
+        Public PageSize As SD.SizeF
+        Public Pages As List(Of ProjectionPage)
         Public Current As ProjectionPage
+
+        ''' <summary>Adds a page of PageSize to Pages and returns it.</summary>
+        Public Function NewPage() As ProjectionPage
+            Dim pg As New ProjectionPage(PageSize.Width, PageSize.Height)
+            Pages.Add(pg)
+            Return pg
+        End Function
     End Class
 
     Friend Class ImageBlock
@@ -389,7 +399,8 @@ Namespace Infragistics.Documents.Rendering
             Dim scale = Math.Min(b.Width / _image.Width, b.Height / _image.Height)
             Dim w = CSng(_image.Width * scale), h = CSng(_image.Height * scale)
             If y + h > b.Bottom + 0.5 AndAlso y > b.Top Then
-                pages.Current = pages.NewPage() : y = b.Top
+                pages.Current = pages.NewPage()
+                y = b.Top
             End If
             Dim r As New SD.RectangleF(b.Left + (b.Width - w) / 2, y, w, h)
             Dim img = _image
@@ -435,7 +446,8 @@ Namespace Infragistics.Documents.Rendering
         Public Overrides Function Place(pages As PageSink, y As Single) As Single
             Dim b = pages.Body
             If y + Header.Height + If(Rows.Count > 0, Rows(0).Height, 0) > b.Bottom AndAlso y > b.Top Then
-                pages.Current = pages.NewPage() : y = b.Top
+                pages.Current = pages.NewPage()
+                y = b.Top
             End If
             y = PlaceRow(pages.Current, Header, b.Left, y)
             For Each r In Rows
@@ -449,27 +461,38 @@ Namespace Infragistics.Documents.Rendering
         End Function
 
         Private Function PlaceRow(page As ProjectionPage, r As TableRow, left As Single, y As Single) As Single
-            Dim ws = Me.Widths, f = If(r.Bold, New SD.Font(Me.Font, SD.FontStyle.Bold), Me.Font), ml = If(r Is Header, 0, Me.MaxLines)
-            Dim top = y
-            page.Ops.Add(Sub(p)
-                             Dim x = left
-                             Dim total = ws.Sum()
-                             If r.Back <> SD.Color.Empty Then p.FillRect(r.Back, New SD.RectangleF(left, top, total, r.Height))
-                             If r.Span Then
-                                 Dim box As New SD.RectangleF(left + 2 + r.Indent, top + 2, total - 4 - r.Indent, r.Height - 4)
-                                 p.DrawText(r.Cells(0), f, SD.Color.Black, box, 0, 0, ml)
-                                 If r.Border.A > 0 Then p.StrokeRect(r.Border, New SD.RectangleF(left, top, total, r.Height))
-                                 Return
-                             End If
-                             For i = 0 To ws.Length - 1
-                                 Dim cell As New SD.RectangleF(x, top, ws(i), r.Height)
-                                 p.DrawText(r.Cells(i), f, SD.Color.Black, New SD.RectangleF(x + 2, top + 2, ws(i) - 4, r.Height - 4), r.Align(i), 0, ml)
-                                 If r.Border.A > 0 Then p.StrokeRect(r.Border, cell)
-                                 x += ws(i)
-                             Next
-                         End Sub)
+            Dim placed As New PlacedRow With {.Row = r, .Widths = Me.Widths, .Font = If(r.Bold, New SD.Font(Me.Font, SD.FontStyle.Bold), Me.Font), .MaxLines = If(r Is Header, 0, Me.MaxLines), .Left = left, .Top = y}
+            page.Ops.Add(AddressOf placed.Paint)
             Return y + r.Height
         End Function
+
+        ''' <summary>A row placed on a page at (Left, Top), with the widths, font and line limit it was placed with.</summary>
+        Private Class PlacedRow
+            Public Row As TableRow
+            Public Widths As Single()
+            Public Font As SD.Font
+            Public MaxLines As Integer
+            Public Left, Top As Single
+
+            Public Sub Paint(p As Painter)
+                Dim r = Row
+                Dim x = Left
+                Dim total = Widths.Sum()
+                If r.Back <> SD.Color.Empty Then p.FillRect(r.Back, New SD.RectangleF(Left, Top, total, r.Height))
+                If r.Span Then
+                    Dim box As New SD.RectangleF(Left + 2 + r.Indent, Top + 2, total - 4 - r.Indent, r.Height - 4)
+                    p.DrawText(r.Cells(0), Font, SD.Color.Black, box, 0, 0, MaxLines)
+                    If r.Border.A > 0 Then p.StrokeRect(r.Border, New SD.RectangleF(Left, Top, total, r.Height))
+                    Return
+                End If
+                For i = 0 To Widths.Length - 1
+                    Dim cell As New SD.RectangleF(x, Top, Widths(i), r.Height)
+                    p.DrawText(r.Cells(i), Font, SD.Color.Black, New SD.RectangleF(x + 2, Top + 2, Widths(i) - 4, r.Height - 4), r.Align(i), 0, MaxLines)
+                    If r.Border.A > 0 Then p.StrokeRect(r.Border, cell)
+                    x += Widths(i)
+                Next
+            End Sub
+        End Class
     End Class
 
     Friend Class SectionImpl
@@ -527,12 +550,7 @@ Namespace Infragistics.Documents.Rendering
             Dim headerH = If(Header Is Nothing, 0, Header.Height), footerH = If(Footer Is Nothing, 0, Footer.Height)
             Dim pages As New List(Of ProjectionPage)
             Dim content As New SD.RectangleF(m.Left, m.Top, dims.Width - m.Left - m.Right, dims.Height - m.Top - m.Bottom)
-            Dim sink As New PageSink With {.Body = New SD.RectangleF(content.Left, content.Top + headerH, content.Width, content.Height - headerH - footerH)}
-            sink.NewPage = Function()
-                               Dim pg As New ProjectionPage(dims.Width, dims.Height)
-                               pages.Add(pg)
-                               Return pg
-                           End Function
+            Dim sink As New PageSink With {.Body = New SD.RectangleF(content.Left, content.Top + headerH, content.Width, content.Height - headerH - footerH), .PageSize = dims, .Pages = pages}
             sink.Current = sink.NewPage()
             Dim y = sink.Body.Top
             For Each b In Blocks

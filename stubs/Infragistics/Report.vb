@@ -109,7 +109,8 @@ End Namespace
 Namespace Infragistics.Documents.Report.Text
     Public Class Style
         Public Sub New(font As Infragistics.Documents.Graphics.Font, brush As Infragistics.Documents.Graphics.Brush)
-            Me.Font = font : Me.Brush = brush
+            Me.Font = font
+            Me.Brush = brush
         End Sub
         Public Property Font As Infragistics.Documents.Graphics.Font
         Public Property Brush As Infragistics.Documents.Graphics.Brush
@@ -151,7 +152,10 @@ Namespace Infragistics.Documents.Report.Section
         Public Property Bottom As Single = 18
         Public WriteOnly Property All As Single
             Set(value As Single)
-                Left = value : Right = value : Top = value : Bottom = value
+                Left = value
+                Right = value
+                Top = value
+                Bottom = value
             End Set
         End Property
     End Class
@@ -190,7 +194,8 @@ Namespace Infragistics.Documents.Report
     ''' <summary>Page size in points.</summary>
     Public Class PageSize
         Public Sub New(width As Single, height As Single)
-            Me.Width = width : Me.Height = height
+            Me.Width = width
+            Me.Height = height
         End Sub
         Public ReadOnly Property Width As Single
         Public ReadOnly Property Height As Single

@@ -82,7 +82,8 @@ Namespace PDFCreatorPilot3Lib
                 Return _size
             End Get
             Set(value As TxPDFPageSize)
-                _size = value : ApplySize()
+                _size = value
+                ApplySize()
             End Set
         End Property
 
@@ -91,7 +92,8 @@ Namespace PDFCreatorPilot3Lib
                 Return _orientation
             End Get
             Set(value As TxPDFPageOrientation)
-                _orientation = value : ApplySize()
+                _orientation = value
+                ApplySize()
             End Set
         End Property
 
@@ -124,9 +126,11 @@ Namespace PDFCreatorPilot3Lib
             If _page Is Nothing Then Return
             Dim w = 612.0, h = 792.0 ' Letter, 8.5 x 11 in
             If _orientation = TxPDFPageOrientation.txPDFPOLandscape Then
-                _page.Width = XUnit.FromPoint(h) : _page.Height = XUnit.FromPoint(w)
+                _page.Width = XUnit.FromPoint(h)
+                _page.Height = XUnit.FromPoint(w)
             Else
-                _page.Width = XUnit.FromPoint(w) : _page.Height = XUnit.FromPoint(h)
+                _page.Width = XUnit.FromPoint(w)
+                _page.Height = XUnit.FromPoint(h)
             End If
         End Sub
     End Class

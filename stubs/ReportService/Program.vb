@@ -71,7 +71,10 @@ Namespace ReportServiceStandIn
                 If file Is Nothing OrElse Not IO.File.Exists(file) Then NotFound(ctx) Else Send(ctx, 200, "image/png", IO.File.ReadAllBytes(file))
             ElseIf req.HttpMethod = "GET" AndAlso urlPath.StartsWith("/page/", StringComparison.OrdinalIgnoreCase) Then
                 Dim folder = PageFolder(urlPath.Substring(6).TrimEnd("/"c))
-                If folder Is Nothing OrElse Not File.Exists(Path.Combine(folder, "page.xml")) Then NotFound(ctx) : Return
+                If folder Is Nothing OrElse Not File.Exists(Path.Combine(folder, "page.xml")) Then
+                    NotFound(ctx)
+                    Return
+                End If
                 Dim p = XElement.Load(Path.Combine(folder, "page.xml"))
                 Dim html = "<!DOCTYPE html>" & vbLf & "<html><head><meta charset=""utf-8"" /><title>" & WebUtility.HtmlEncode(p.<Title>.Value) &
                            "</title>" & vbLf & p.<Styles>.Value & "</head>" & vbLf & "<body>" & vbLf & p.<HTML>.Value & "</body></html>" & vbLf
@@ -181,11 +184,14 @@ Namespace ReportServiceStandIn
             ElseIf user Is Nothing OrElse Not IsActive(user) Then
                 status = "ErrorValidatingUser"
             ElseIf String.IsNullOrEmpty(value("Title")) Then
-                status = "Error" : message = "Report Title cannot be blank"
+                status = "Error"
+                message = "Report Title cannot be blank"
             ElseIf String.IsNullOrEmpty(value("Category")) Then
-                status = "Error" : message = "Category cannot be blank"
+                status = "Error"
+                message = "Category cannot be blank"
             ElseIf Not Guid.TryParse(value("Id"), id) Then
-                status = "Error" : message = "The page id must be a Guid"
+                status = "Error"
+                message = "The page id must be a Guid"
             Else
                 Try
                     Dim folder = Path.Combine(DataFolder, "pages", id.ToString())
@@ -207,7 +213,8 @@ Namespace ReportServiceStandIn
                     End If
                     Console.WriteLine("  page {0} '{1}' stored with {2} image(s)", id, value("Title"), count)
                 Catch ex As Exception
-                    status = "Exception" : message = ex.Message
+                    status = "Exception"
+                    message = ex.Message
                 End Try
             End If
             Return {If(message Is Nothing, Nothing, New XElement(T + "ExceptionMessage", message)), New XElement(T + "Status", status)}

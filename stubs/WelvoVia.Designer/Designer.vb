@@ -53,11 +53,17 @@ Namespace WelvoVia.Designer
                 w.WriteAttributeString("Database", If(_fw Is Nothing, "", _fw.CurrentDatabase))
                 If _fw IsNot Nothing AndAlso _fw.CurrentUser IsNot Nothing Then w.WriteAttributeString("User", _fw.CurrentUser.UserLogOn)
                 For Each kv In Settings
-                    w.WriteStartElement("Setting") : w.WriteAttributeString("Name", kv.Key) : w.WriteAttributeString("Value", kv.Value) : w.WriteEndElement()
+                    w.WriteStartElement("Setting")
+                    w.WriteAttributeString("Name", kv.Key)
+                    w.WriteAttributeString("Value", kv.Value)
+                    w.WriteEndElement()
                 Next
                 If _ctm IsNot Nothing Then
                     For Each t In _ctm.CustomTables
-                        w.WriteStartElement("CustomTable") : w.WriteAttributeString("Name", t.Name) : w.WriteAttributeString("DisplayName", t.DisplayName) : w.WriteEndElement()
+                        w.WriteStartElement("CustomTable")
+                        w.WriteAttributeString("Name", t.Name)
+                        w.WriteAttributeString("DisplayName", t.DisplayName)
+                        w.WriteEndElement()
                     Next
                 End If
                 w.WriteEndElement()
@@ -182,7 +188,9 @@ Namespace WelvoVia.Designer
         Friend ReadOnly Parents As ParentEntity
 
         Friend Sub New(desc As CustomEntityDescriptor, manager As CustomSubEntityManager(Of CustomSubEntity), parents As ParentEntity)
-            _desc = desc : _manager = manager : Me.Parents = parents
+            _desc = desc
+            _manager = manager
+            Me.Parents = parents
             Screens.Add(New Screen(Me))
         End Sub
         Public ReadOnly Property Name As String

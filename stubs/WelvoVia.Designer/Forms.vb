@@ -19,7 +19,9 @@ Namespace WelvoVia.Designer
         Public Sub New(designer As Designer)
             _designer = designer
             Text = "Replace Field Values"
-            FormBorderStyle = FormBorderStyle.FixedDialog : MaximizeBox = False : MinimizeBox = False
+            FormBorderStyle = FormBorderStyle.FixedDialog
+            MaximizeBox = False
+            MinimizeBox = False
             StartPosition = FormStartPosition.CenterParent
             ClientSize = New Size(375, 115)
             Dim ok As New Button With {.Text = "OK", .Left = 200, .Top = 80, .Width = 75}
@@ -27,7 +29,8 @@ Namespace WelvoVia.Designer
             AddHandler ok.Click, AddressOf OK_Click
             Controls.AddRange(New Control() {New Label With {.Text = "Field:", .Left = 10, .Top = 15, .Width = 95}, cboField,
                                              New Label With {.Text = "New value:", .Left = 10, .Top = 47, .Width = 95}, txtValue, ok, cancel})
-            AcceptButton = ok : CancelButton = cancel
+            AcceptButton = ok
+            CancelButton = cancel
         End Sub
 
         Protected Overrides Sub OnLoad(e As EventArgs)
@@ -54,7 +57,10 @@ Namespace WelvoVia.Designer
         End Function
 
         Private Sub OK_Click(sender As Object, e As EventArgs)
-            If cboField.SelectedItem Is Nothing OrElse Entities Is Nothing Then DialogResult = DialogResult.Cancel : Return
+            If cboField.SelectedItem Is Nothing OrElse Entities Is Nothing Then
+                DialogResult = DialogResult.Cancel
+                Return
+            End If
             Try
                 Replace(CType(cboField.SelectedItem, DBFieldDescriptor), txtValue.Text)
                 DialogResult = DialogResult.OK
@@ -77,7 +83,8 @@ Namespace WelvoVia.Designer
             _table = table
             Text = table.DisplayName
             ClientSize = New Size(460, 380)
-            grid.Columns.Add("Field", "Field") : grid.Columns.Add("Value", "Value")
+            grid.Columns.Add("Field", "Field")
+            grid.Columns.Add("Value", "Value")
             grid.Columns(0).ReadOnly = True
             Dim bar As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34, .FlowDirection = FlowDirection.RightToLeft}
             Dim close As New Button With {.Text = "Close"}, save As New Button With {.Text = "Save"}
@@ -87,7 +94,9 @@ Namespace WelvoVia.Designer
             AddHandler nextB.Click, Sub() Move(1)
             AddHandler prevB.Click, Sub() Move(-1)
             bar.Controls.AddRange(New Control() {close, save, nextB, prevB})
-            Controls.Add(grid) : Controls.Add(lblLinks) : Controls.Add(bar)
+            Controls.Add(grid)
+            Controls.Add(lblLinks)
+            Controls.Add(bar)
         End Sub
 
         ''' <summary>The list the record belongs to (previous/next move through it).</summary>

@@ -55,7 +55,8 @@ Namespace dotnetCHARTING.WinForms
                 Return _type
             End Get
             Set(value As ChartType)
-                _type = value : RefreshChart()
+                _type = value
+                RefreshChart()
             End Set
         End Property
 
@@ -272,7 +273,10 @@ Namespace dotnetCHARTING.WinForms
             Dim categories As New List(Of String)
             For Each s In data
                 For Each el As Element In s.Elements
-                    If Not firstOf.ContainsKey(el.Name) Then firstOf(el.Name) = el : categories.Add(el.Name)
+                    If Not firstOf.ContainsKey(el.Name) Then
+                        firstOf(el.Name) = el
+                        categories.Add(el.Name)
+                    End If
                 Next
             Next
             If XAxis.Scale = dotnetCHARTING.WinForms.Scale.Time Then categories = categories.OrderBy(Function(c) firstOf(c).XDateTime).ToList()
@@ -284,14 +288,19 @@ Namespace dotnetCHARTING.WinForms
                 For c = 0 To categories.Count - 1
                     Dim el As Element = Nothing
                     For Each e As Element In s.Elements
-                        If e.Name = categories(c) Then el = e : Exit For
+                        If e.Name = categories(c) Then
+                            el = e
+                            Exit For
+                        End If
                     Next
                     If el Is Nothing Then
                         ' a bar leaves a gap; a line joins its neighbours (it keeps its real X on the text axis)
                         If DefaultSeries.Type = SeriesType.Bar Then points.Add(New PointPair(c + 1, PointPair.Missing))
                     Else
                         points.Add(New PointPair(c + 1, el.YValue) With {.Tag = el})
-                        total += el.YValue : max = Math.Max(max, el.YValue) : min = Math.Min(min, el.YValue)
+                        total += el.YValue
+                        max = Math.Max(max, el.YValue)
+                        min = Math.Min(min, el.YValue)
                     End If
                 Next
                 Dim label = Fill(s.LegendEntry?.Name, s.Name, total)
@@ -312,7 +321,9 @@ Namespace dotnetCHARTING.WinForms
                     For Each p As PointPair In points
                         If p.IsMissing Then Continue For
                         Dim t As New TextObj(Num(p.Y), p.X, p.Y, CoordType.AxisXYScale, AlignH.Center, AlignV.Bottom) With {.ZOrder = ZOrder.A_InFront}
-                        t.FontSpec.Size = 9 : t.FontSpec.Border.IsVisible = False : t.FontSpec.Fill.IsVisible = False
+                        t.FontSpec.Size = 9
+                        t.FontSpec.Border.IsVisible = False
+                        t.FontSpec.Fill.IsVisible = False
                         pane.GraphObjList.Add(t)
                     Next
                 End If
@@ -328,7 +339,10 @@ Namespace dotnetCHARTING.WinForms
                 pane.GraphObjList.Last().Location.CoordinateFrame = CoordType.XChartFractionYScale
                 DirectCast(pane.GraphObjList.Last(), LineObj).Line.Width = 2
                 Dim t As New TextObj(m.Label.Text & " (" & Num(m.Value) & ")", 1, m.Value, CoordType.XChartFractionYScale, AlignH.Right, AlignV.Bottom)
-                t.FontSpec.Size = 9 : t.FontSpec.FontColor = m.Color : t.FontSpec.Border.IsVisible = False : t.FontSpec.Fill.IsVisible = False
+                t.FontSpec.Size = 9
+                t.FontSpec.FontColor = m.Color
+                t.FontSpec.Border.IsVisible = False
+                t.FontSpec.Fill.IsVisible = False
                 pane.GraphObjList.Add(t)
                 max = Math.Max(max, m.Value)
             Next

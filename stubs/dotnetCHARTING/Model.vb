@@ -128,7 +128,9 @@ Namespace dotnetCHARTING.WinForms
         Public Property Color As Color
         Public Property Value As Double
         Public Sub New(label As String, color As Color, value As Object)
-            Me.Label.Text = label : Me.Color = color : Me.Value = CDbl(value)
+            Me.Label.Text = label
+            Me.Color = color
+            Me.Value = CDbl(value)
         End Sub
     End Class
     Public Class AxisMarkerCollection
@@ -192,10 +194,12 @@ Namespace dotnetCHARTING.WinForms
         Inherits Collection(Of Series)
         Friend Changed As Action
         Protected Overrides Sub InsertItem(index As Integer, item As Series)
-            MyBase.InsertItem(index, item) : If Changed IsNot Nothing Then Changed()
+            MyBase.InsertItem(index, item)
+            If Changed IsNot Nothing Then Changed()
         End Sub
         Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : If Changed IsNot Nothing Then Changed()
+            MyBase.ClearItems()
+            If Changed IsNot Nothing Then Changed()
         End Sub
         Public Overloads Sub Add(series As SeriesCollection)
             For Each s As Series In series
