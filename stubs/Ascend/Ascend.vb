@@ -1,8 +1,5 @@
 ' Stand-in for the Ascend controls library: the gradient navigation button of the dashboard's saved-file strip
 ' and the CornerRadius it takes (Ascend.Core / Ascend.Core.Dimensions exist only for the Imports).
-Imports System.Drawing
-Imports System.Drawing.Drawing2D
-Imports System.Windows.Forms
 
 Namespace Ascend
     Public Structure CornerRadius

@@ -1,9 +1,6 @@
 ' Stand-in for Microsoft Excel's automation object ("Excel.Application"): under Mono, VB's CreateObject finds
 ' this class by its ProgId in the run folder. Only the late-bound members the dashboard's Excel wrapper calls
 ' exist; a workbook keeps its cells in memory and SaveAs writes a real .xls or .xlsx with NPOI.
-Imports System.Collections.Generic
-Imports System.IO
-Imports System.Runtime.InteropServices
 Imports NPOI.SS.UserModel
 
 Namespace ExcelStandIn

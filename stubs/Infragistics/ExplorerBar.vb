@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinExplorerBar: a navigation bar whose group headers are buttons; clicking one
 ' shows that group's container control and raises GroupClick.
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Namespace Infragistics.Win.UltraWinExplorerBar
 

@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinGrid.UltraGrid (the control): binds a list through its own property
 ' descriptors, builds the row model (sort, group-by, filters, summaries) and shows it in a DataGridView (virtual mode).
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Namespace Infragistics.Win.UltraWinGrid
 

@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinGrid (object model): layout, bands, columns, sorting, group-by rows, column
 ' filters, summaries, rows and cells, computed from the bound list through the source's own property descriptors.
-Imports System.Drawing
-Imports System.Globalization
 
 Namespace Infragistics.Win.UltraWinGrid
 

@@ -1,5 +1,4 @@
 ' Stand-in for Infragistics.Win (appearance object and shared enums) and Infragistics.Shared (imported only).
-Imports System.Drawing
 
 Namespace Infragistics.Win
 

@@ -1,7 +1,5 @@
 ' Stand-in for the PDFCreatorPilot3 COM library: the PDF document object that PDFPrintProvider fills with one
 ' page image per printed page; the work is handed on to PDFsharp.
-Imports System.Collections.Generic
-Imports System.IO
 Imports PdfSharp.Drawing
 Imports PdfSharp.Pdf
 

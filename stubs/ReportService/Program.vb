@@ -7,8 +7,6 @@
 ' licenses=N is the licence count a newly created account gets (none unless given); no account is made for the
 ' unregistered product's serial "Unregistered". store.xml in the data folder holds accounts (Licenses, optional
 ' Expires = yyyy-MM-dd, Category list) and users (Active) and may be edited while stopped.
-Imports System.Net
-Imports System.Text
 Imports <xmlns:t="http://tempuri.org/">
 Imports <xmlns:soap="http://schemas.xmlsoap.org/soap/envelope/">
 

@@ -1,8 +1,5 @@
 ' Stands in for the maker's separate custom-tables product: its host object (custom table manager, relationships,
 ' personal settings), its custom tables and relationships read from the ACT! stand-in's database, and its add-in entry.
-Imports System.IO
-Imports System.Reflection
-Imports System.Xml
 Imports Act.Framework
 Imports Act.Framework.ComponentModel
 Imports Act.Framework.CustomEntities

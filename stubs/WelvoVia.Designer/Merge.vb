@@ -1,8 +1,5 @@
 ' Stands in for the maker's separate custom-tables product: its mail merge of custom-table records into a Word document
 ' (.docx written with NPOI's XWPF) or into e-mail messages (.eml files, one per record, to the linked contacts).
-Imports System.Globalization
-Imports System.IO
-Imports System.Text
 Imports Act.Framework.ComponentModel
 Imports Act.Framework.CustomEntities
 Imports NPOI.XWPF.UserModel

@@ -1,12 +1,6 @@
 ' Stand-in for the dotnetCHARTING WinForms Chart control: draws combo (bar/line), pie, donut and funnel charts
 ' (one or one per series) with ZedGraph, renders to a bitmap while hidden, and tells which element or legend
 ' entry lies under the mouse.
-Imports System.Collections.Generic
-Imports System.ComponentModel
-Imports System.Drawing
-Imports System.Drawing.Drawing2D
-Imports System.Text.RegularExpressions
-Imports System.Windows.Forms
 Imports ZedGraph
 
 Namespace dotnetCHARTING.WinForms

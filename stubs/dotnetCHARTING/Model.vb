@@ -1,8 +1,5 @@
 ' Stand-in for the dotnetCHARTING WinForms charting library: the chart's data model (series, elements, axes,
 ' legend) and the appearance settings its designer file assigns. Drawing is in Chart.vb.
-Imports System.Collections
-Imports System.Collections.ObjectModel
-Imports System.Drawing
 
 Namespace dotnetCHARTING.WinForms
     Public Enum ChartType
