@@ -1,9 +1,6 @@
 ' Stand-in for Microsoft Excel's automation object ("Excel.Application"): under Mono, VB's CreateObject finds
 ' this class by its ProgId in the run folder. Only the late-bound members the dashboard's Excel wrapper calls
 ' exist; a workbook keeps its cells in memory and SaveAs writes a real .xls or .xlsx with NPOI.
-Imports System.Collections.Generic
-Imports System.IO
-Imports System.Runtime.InteropServices
 Imports NPOI.SS.UserModel
 
 Namespace ExcelStandIn
@@ -25,22 +22,11 @@ Namespace ExcelStandIn
             Items.Add(book)
             Return book
         End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(index As Integer) As Workbook
-            Get
-                Return Items(index - 1)
-            End Get
-        End Property
     End Class
 
     Public Class Workbook
         Private ReadOnly _owner As Workbooks
         Public ReadOnly Property Worksheets As New Sheets
-        Public Property Saved As Boolean
 
         Friend Sub New(owner As Workbooks)
             _owner = owner
@@ -79,7 +65,6 @@ Namespace ExcelStandIn
             Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
                 book.Write(fs)
             End Using
-            Saved = True
         End Sub
 
         Public Sub Close(Optional saveChanges As Object = Nothing)
@@ -94,16 +79,10 @@ Namespace ExcelStandIn
             Items.Add(ws)
             Return ws
         End Function
-        Public ReadOnly Property Count As Integer
+        ''' <summary>A sheet by 1-based number.</summary>
+        Default Public ReadOnly Property Item(index As Integer) As Worksheet
             Get
-                Return Items.Count
-            End Get
-        End Property
-        ''' <summary>A sheet by 1-based number or by name.</summary>
-        Default Public ReadOnly Property Item(index As Object) As Worksheet
-            Get
-                If TypeOf index Is String Then Return Items.Find(Function(w) w.Name = CStr(index))
-                Return Items(CInt(index) - 1)
+                Return Items(index - 1)
             End Get
         End Property
     End Class
@@ -120,7 +99,10 @@ Namespace ExcelStandIn
             Get
                 Dim key = Tuple.Create(row, column)
                 Dim r As Range = Nothing
-                If Not Items.TryGetValue(key, r) Then r = New Range : Items(key) = r
+                If Not Items.TryGetValue(key, r) Then
+                    r = New Range
+                    Items(key) = r
+                End If
                 Return r
             End Get
         End Property

@@ -1,16 +1,10 @@
 ' Stand-in for Infragistics.Win.UltraWinExplorerBar: a navigation bar whose group headers are buttons; clicking one
 ' shows that group's container control and raises GroupClick.
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Namespace Infragistics.Win.UltraWinExplorerBar
 
     Public Enum GroupStyle
         [Default] = 0
-        ListView = 1
-        SmallImagesWithText = 2
-        LargeImages = 3
-        ControlContainer = 4
         OutlookNavigationPaneContent = 5
     End Enum
 
@@ -58,7 +52,8 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Sub New()
         End Sub
         Public Sub New(key As String)
-            Me.Key = key : _text = key
+            Me.Key = key
+            _text = key
         End Sub
         Public Property Key As String
         Public Property Text As String
@@ -124,7 +119,8 @@ Namespace Infragistics.Win.UltraWinExplorerBar
 
         Friend Sub RefreshLayout()
             For Each b In _buttons
-                Controls.Remove(b) : b.Dispose()
+                Controls.Remove(b)
+                b.Dispose()
             Next
             _buttons.Clear()
             If _selected Is Nothing OrElse Not _groups.Contains(_selected) Then _selected = _groups.FirstOrDefault()

@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinGrid.UltraGrid (the control): binds a list through its own property
 ' descriptors, builds the row model (sort, group-by, filters, summaries) and shows it in a DataGridView (virtual mode).
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Namespace Infragistics.Win.UltraWinGrid
 
@@ -31,8 +29,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _view As GridView
         Private _entries As New List(Of GridLine)
         Private _shownColumns As New List(Of UltraGridColumn)
+        Private _menuColumn As UltraGridColumn
         Private _refreshPending, _building, _initializing, _userAction As Boolean
-        Private _activeRow As UltraGridRow
 
         Public Event AfterSortChange As EventHandler(Of BandEventArgs)
         Public Event AfterColPosChanged As EventHandler(Of AfterColPosChangedEventArgs)
@@ -58,16 +56,9 @@ Namespace Infragistics.Win.UltraWinGrid
             AddHandler _view.CellDoubleClick, AddressOf View_CellDoubleClick
             AddHandler _view.SelectionChanged, AddressOf View_SelectionChanged
             AddHandler _view.CellMouseDown, AddressOf View_CellMouseDown
-            AddHandler _view.DoubleClick, Sub(s, e)
-                                              If Not OnHeader() Then OnDoubleClick(e)
-                                          End Sub
-            AddHandler _view.MouseClick, Sub(s, e)
-                                             If Not OnHeader() Then OnMouseClick(e)
-                                         End Sub
-            AddHandler _view.MouseDown, Sub(s, e)
-                                            _userAction = True
-                                            OnMouseDown(e)
-                                        End Sub
+            AddHandler _view.DoubleClick, AddressOf View_DoubleClick
+            AddHandler _view.MouseClick, AddressOf View_MouseClick
+            AddHandler _view.MouseDown, AddressOf View_MouseDown
             AddHandler _view.KeyDown, Sub(s, e) _userAction = True
             AddHandler _view.BindingContextChanged, Sub(s, e) _userAction = False
             AddHandler _view.LostFocus, Sub(s, e) OnLostFocus(e)
@@ -119,7 +110,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 bands.Clear()
                 bands.Add(New UltraGridBand(DisplayLayout, ""))
                 _selected.Rows.List.Clear()
-                _activeRow = Nothing
                 InvalidateRows()
                 Return
             End If
@@ -149,7 +139,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 band.DataRows.Add(New UltraGridRow(band, list(i)))
             Next
             _selected.Rows.List.Clear()
-            _activeRow = Nothing
             InvalidateRows()
         End Sub
 #End Region
@@ -162,15 +151,6 @@ Namespace Infragistics.Win.UltraWinGrid
         End Property
 
         Public ReadOnly Property Selected As New Selected
-
-        Public Property ActiveRow As UltraGridRow
-            Get
-                Return _activeRow
-            End Get
-            Set(value As UltraGridRow)
-                _activeRow = value
-            End Set
-        End Property
 
         Friend Overrides Function GetRows() As RowsCollection
             If _rows Is Nothing Then _rows = BuildRows()
@@ -449,6 +429,19 @@ Namespace Infragistics.Win.UltraWinGrid
             RaiseEvent DoubleClickCell(Me, New DoubleClickCellEventArgs(en.Row.Cells(_shownColumns(e.ColumnIndex))))
         End Sub
 
+        Private Sub View_DoubleClick(sender As Object, e As EventArgs)
+            If Not OnHeader() Then OnDoubleClick(e)
+        End Sub
+
+        Private Sub View_MouseClick(sender As Object, e As MouseEventArgs)
+            If Not OnHeader() Then OnMouseClick(e)
+        End Sub
+
+        Private Sub View_MouseDown(sender As Object, e As MouseEventArgs)
+            _userAction = True
+            OnMouseDown(e)
+        End Sub
+
         Private Sub View_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs)
             _userAction = True
             If e.Button <> MouseButtons.Right OrElse e.RowIndex < 0 Then Return
@@ -472,8 +465,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 Select(Function(en) en.Row).ToList()
             _selected.Rows.List.Clear()
             _selected.Rows.List.AddRange(rows)
-            Dim cur = If(_view.CurrentCell Is Nothing, Nothing, EntryAt(_view.CurrentCell.RowIndex))
-            _activeRow = If(cur IsNot Nothing AndAlso cur.Kind = GridLineKind.Data, cur.Row, Nothing)
             RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs(GetType(UltraGridRow)))
         End Sub
 
@@ -533,6 +524,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private Sub ShowColumnMenu(col As UltraGridColumn, at As Point)
             Dim menu As New ContextMenuStrip
             Dim band = col.Band
+            _menuColumn = col
             If DisplayLayout.Override.AllowRowFiltering <> DefaultableBoolean.False Then
                 Dim filterItem As New ToolStripMenuItem("Filter")
                 filterItem.DropDownItems.Add("(All)", Nothing, Sub() SetFilter(col, Nothing, False))
@@ -559,18 +551,22 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             If DisplayLayout.ViewStyleBand = ViewStyleBand.OutlookGroupBy Then
                 If col.IsGroupByColumn Then
-                    menu.Items.Add("Ungroup", Nothing, Sub()
-                                                           band.SortedColumns.Remove(col)
-                                                           RaiseEvent AfterSortChange(Me, New BandEventArgs(band))
-                                                       End Sub)
+                    menu.Items.Add("Ungroup", Nothing, AddressOf Ungroup_Click)
                 Else
-                    menu.Items.Add("Group By This Column", Nothing, Sub()
-                                                                        band.SortedColumns.Add(col, False, True)
-                                                                        RaiseEvent AfterSortChange(Me, New BandEventArgs(band))
-                                                                    End Sub)
+                    menu.Items.Add("Group By This Column", Nothing, AddressOf GroupBy_Click)
                 End If
             End If
             menu.Show(_view, at)
+        End Sub
+
+        Private Sub Ungroup_Click(sender As Object, e As EventArgs)
+            _menuColumn.Band.SortedColumns.Remove(_menuColumn)
+            RaiseEvent AfterSortChange(Me, New BandEventArgs(_menuColumn.Band))
+        End Sub
+
+        Private Sub GroupBy_Click(sender As Object, e As EventArgs)
+            _menuColumn.Band.SortedColumns.Add(_menuColumn, False, True)
+            RaiseEvent AfterSortChange(Me, New BandEventArgs(_menuColumn.Band))
         End Sub
 
         Private Sub SetFilter(col As UltraGridColumn, value As Object, add As Boolean)
@@ -589,7 +585,8 @@ Namespace Infragistics.Win.UltraWinGrid
                 Dim key = col.Key & t.ToString()
                 Dim n = 1
                 While band.Summaries.List.Any(Function(s) s.Key = key)
-                    n += 1 : key = col.Key & t.ToString() & n
+                    n += 1
+                    key = col.Key & t.ToString() & n
                 End While
                 band.Summaries.Add(key, t, col)
             End If
@@ -603,11 +600,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             _initializing = False
             RefreshLook()
-        End Sub
-
-        ''' <summary>Raises CellDataError (kept for the handlers that subscribe; the read-only grid has no editing errors).</summary>
-        Protected Overridable Sub OnCellDataError(e As CellDataErrorEventArgs)
-            RaiseEvent CellDataError(Me, e)
         End Sub
     End Class
 

@@ -1,7 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinGrid (object model): layout, bands, columns, sorting, group-by rows, column
 ' filters, summaries, rows and cells, computed from the bound list through the source's own property descriptors.
-Imports System.Drawing
-Imports System.Globalization
 
 Namespace Infragistics.Win.UltraWinGrid
 
@@ -10,16 +8,13 @@ Namespace Infragistics.Win.UltraWinGrid
         None = 0
         Ascending = 1
         Descending = 2
-        Disabled = 3
     End Enum
     Public Enum ViewStyleBand
         Vertical = 0
-        Horizontal = 1
         OutlookGroupBy = 2
     End Enum
     Public Enum ColumnStyle
         [Default] = 0
-        Edit = 1
         CheckBox = 2
         [Date] = 3
         DateTime = 4
@@ -39,9 +34,7 @@ Namespace Infragistics.Win.UltraWinGrid
     End Enum
     Public Enum PosChanged
         Moved = 0
-        Swapped = 1
         Sized = 2
-        HiddenStateChanged = 3
     End Enum
     Public Enum FilterLogicalOperator
         [And] = 0
@@ -58,7 +51,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Match = 7
         NotLike = 8
         DoesNotMatch = 9
-        Custom = 10
         StartsWith = 11
         DoesNotStartWith = 12
         EndsWith = 13
@@ -83,14 +75,11 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Enum AllowRowSummaries
         [Default] = 0
         [False] = 1
-        [True] = 2
         BasedOnDataType = 3
     End Enum
     Public Enum CellClickAction
         [Default] = 0
-        Edit = 1
         RowSelect = 2
-        CellSelect = 3
     End Enum
     Public Enum HeaderClickAction
         [Default] = 0
@@ -100,8 +89,6 @@ Namespace Infragistics.Win.UltraWinGrid
     End Enum
     Public Enum RowSizing
         [Default] = 0
-        Fixed = 1
-        Free = 2
         AutoFixed = 3
         AutoFree = 4
     End Enum
@@ -114,22 +101,17 @@ Namespace Infragistics.Win.UltraWinGrid
     <Flags>
     Public Enum SummaryDisplayAreas
         None = 0
-        Top = 1
-        TopFixed = 2
         Bottom = 4
         BottomFixed = 8
         GroupByRowsFooter = 16
-        InGroupByRows = 32
         HideDataRowFooters = 64
     End Enum
     Public Enum ScrollBounds
         ScrollToLastItem = 0
-        ScrollToFill = 1
     End Enum
     Public Enum ScrollStyle
         [Default] = 0
         Immediate = 1
-        Deferred = 2
     End Enum
 #End Region
 
@@ -343,11 +325,6 @@ Namespace Infragistics.Win.UltraWinGrid
             _filters = New ColumnFiltersCollection(Me)
         End Sub
         Public ReadOnly Property Key As String
-        Public ReadOnly Property Index As Integer
-            Get
-                Return 0
-            End Get
-        End Property
         Public ReadOnly Property Layout As UltraGridLayout
         Public ReadOnly Property Columns As ColumnsCollection
         Public ReadOnly Property SortedColumns As SortedColumnsCollection
@@ -640,7 +617,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _band As UltraGridBand
         Private _format As String
         Friend Sub New(band As UltraGridBand, key As String, type As SummaryType, column As UltraGridColumn)
-            _band = band : Me.Key = key : SummaryType = type : SourceColumn = column
+            _band = band
+            Me.Key = key
+            SummaryType = type
+            SourceColumn = column
             _format = type.ToString() & " = {0}"
         End Sub
         Public ReadOnly Property Key As String
@@ -680,7 +660,8 @@ Namespace Infragistics.Win.UltraWinGrid
                         ElseIf Not Decimal.TryParse(Convert.ToString(v, CultureInfo.CurrentCulture), NumberStyles.Any, CultureInfo.CurrentCulture, d) Then
                             Continue For
                         End If
-                        sum += d : n += 1
+                        sum += d
+                        n += 1
                     Next
                     If SummaryType = SummaryType.Sum Then Return sum
                     Return If(n = 0, 0D, sum / n)
@@ -693,7 +674,8 @@ Namespace Infragistics.Win.UltraWinGrid
             If a.GetType() Is b.GetType() AndAlso TypeOf a Is IComparable Then Return CType(a, IComparable).CompareTo(b)
             Dim da, db As Double
             If IsNumericValue(a) AndAlso IsNumericValue(b) Then
-                da = Convert.ToDouble(a) : db = Convert.ToDouble(b)
+                da = Convert.ToDouble(a)
+                db = Convert.ToDouble(b)
                 Return da.CompareTo(db)
             End If
             Return String.Compare(a.ToString(), b.ToString(), StringComparison.CurrentCultureIgnoreCase)
@@ -717,7 +699,8 @@ Namespace Infragistics.Win.UltraWinGrid
 
     Public Class SummaryValue
         Friend Sub New(settings As SummarySettings, value As Object)
-            SummarySettings = settings : Me.Value = value
+            SummarySettings = settings
+            Me.Value = value
         End Sub
         Public ReadOnly Property SummarySettings As SummarySettings
         Public ReadOnly Property Value As Object
@@ -753,11 +736,6 @@ Namespace Infragistics.Win.UltraWinGrid
                     _filters(column) = f
                 End If
                 Return f
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _band.Columns.Count
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -906,7 +884,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _band As UltraGridBand
         Private _summaries As SummaryValuesCollection
         Friend Sub New(band As UltraGridBand, parentRow As UltraGridGroupByRow)
-            _band = band : ParentRowValue = parentRow
+            _band = band
+            ParentRowValue = parentRow
         End Sub
         Friend ParentRowValue As UltraGridRow
         Public ReadOnly Property ParentRow As UltraGridRow
@@ -995,7 +974,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private _cells As CellsCollection
         Private _appearance As Appearance
         Friend Sub New(band As UltraGridBand, listObject As Object)
-            _band = band : _listObject = listObject
+            _band = band
+            _listObject = listObject
         End Sub
         Public ReadOnly Property Band As UltraGridBand
             Get
@@ -1045,7 +1025,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private _expanded As Boolean
         Friend Sub New(band As UltraGridBand, column As UltraGridColumn, text As String, rows As RowsCollection, path As String)
             MyBase.New(band, Nothing)
-            Me.Column = column : ValueAsDisplayText = text : Me.Rows = rows : Me.Path = path
+            Me.Column = column
+            ValueAsDisplayText = text
+            Me.Rows = rows
+            Me.Path = path
         End Sub
         Friend ReadOnly Path As String
         Public ReadOnly Property Column As UltraGridColumn
@@ -1113,7 +1096,8 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _row As UltraGridRow
         Private ReadOnly _column As UltraGridColumn
         Friend Sub New(row As UltraGridRow, column As UltraGridColumn)
-            _row = row : _column = column
+            _row = row
+            _column = column
         End Sub
         Public ReadOnly Property Row As UltraGridRow
             Get
@@ -1215,7 +1199,8 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class AfterColPosChangedEventArgs
         Inherits EventArgs
         Public Sub New(posChanged As PosChanged, columnHeaders As ColumnHeader())
-            Me.PosChanged = posChanged : Me.ColumnHeaders = columnHeaders
+            Me.PosChanged = posChanged
+            Me.ColumnHeaders = columnHeaders
         End Sub
         Public ReadOnly Property PosChanged As PosChanged
         Public ReadOnly Property ColumnHeaders As ColumnHeader()
@@ -1223,7 +1208,8 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class AfterRowFilterChangedEventArgs
         Inherits EventArgs
         Public Sub New(column As UltraGridColumn, newColumnFilter As ColumnFilter)
-            Me.Column = column : Me.NewColumnFilter = newColumnFilter
+            Me.Column = column
+            Me.NewColumnFilter = newColumnFilter
         End Sub
         Public ReadOnly Property Column As UltraGridColumn
         Public ReadOnly Property NewColumnFilter As ColumnFilter

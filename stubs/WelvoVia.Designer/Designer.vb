@@ -1,8 +1,5 @@
 ' Stands in for the maker's separate custom-tables product: its host object (custom table manager, relationships,
 ' personal settings), its custom tables and relationships read from the ACT! stand-in's database, and its add-in entry.
-Imports System.IO
-Imports System.Reflection
-Imports System.Xml
 Imports Act.Framework
 Imports Act.Framework.ComponentModel
 Imports Act.Framework.CustomEntities
@@ -53,11 +50,17 @@ Namespace WelvoVia.Designer
                 w.WriteAttributeString("Database", If(_fw Is Nothing, "", _fw.CurrentDatabase))
                 If _fw IsNot Nothing AndAlso _fw.CurrentUser IsNot Nothing Then w.WriteAttributeString("User", _fw.CurrentUser.UserLogOn)
                 For Each kv In Settings
-                    w.WriteStartElement("Setting") : w.WriteAttributeString("Name", kv.Key) : w.WriteAttributeString("Value", kv.Value) : w.WriteEndElement()
+                    w.WriteStartElement("Setting")
+                    w.WriteAttributeString("Name", kv.Key)
+                    w.WriteAttributeString("Value", kv.Value)
+                    w.WriteEndElement()
                 Next
                 If _ctm IsNot Nothing Then
                     For Each t In _ctm.CustomTables
-                        w.WriteStartElement("CustomTable") : w.WriteAttributeString("Name", t.Name) : w.WriteAttributeString("DisplayName", t.DisplayName) : w.WriteEndElement()
+                        w.WriteStartElement("CustomTable")
+                        w.WriteAttributeString("Name", t.Name)
+                        w.WriteAttributeString("DisplayName", t.DisplayName)
+                        w.WriteEndElement()
                     Next
                 End If
                 w.WriteEndElement()
@@ -182,7 +185,9 @@ Namespace WelvoVia.Designer
         Friend ReadOnly Parents As ParentEntity
 
         Friend Sub New(desc As CustomEntityDescriptor, manager As CustomSubEntityManager(Of CustomSubEntity), parents As ParentEntity)
-            _desc = desc : _manager = manager : Me.Parents = parents
+            _desc = desc
+            _manager = manager
+            Me.Parents = parents
             Screens.Add(New Screen(Me))
         End Sub
         Public ReadOnly Property Name As String

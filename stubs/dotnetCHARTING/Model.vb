@@ -1,8 +1,5 @@
 ' Stand-in for the dotnetCHARTING WinForms charting library: the chart's data model (series, elements, axes,
 ' legend) and the appearance settings its designer file assigns. Drawing is in Chart.vb.
-Imports System.Collections
-Imports System.Collections.ObjectModel
-Imports System.Drawing
 
 Namespace dotnetCHARTING.WinForms
     Public Enum ChartType
@@ -32,22 +29,16 @@ Namespace dotnetCHARTING.WinForms
     End Enum
     Public Enum ImageFormat
         Bmp = 0
-        Png = 1
     End Enum
     Public Enum BoxCorner
         Square = 0
         Cut = 1
-        Round = 2
     End Enum
     Public Enum LegendBoxPosition
         [Default] = 0
-        Top = 1
-        Bottom = 2
     End Enum
     Public Enum ShadingEffectMode
         None = 0
-        One = 1
-        Two = 2
         Three = 3
     End Enum
 
@@ -134,7 +125,9 @@ Namespace dotnetCHARTING.WinForms
         Public Property Color As Color
         Public Property Value As Double
         Public Sub New(label As String, color As Color, value As Object)
-            Me.Label.Text = label : Me.Color = color : Me.Value = CDbl(value)
+            Me.Label.Text = label
+            Me.Color = color
+            Me.Value = CDbl(value)
         End Sub
     End Class
     Public Class AxisMarkerCollection
@@ -198,10 +191,12 @@ Namespace dotnetCHARTING.WinForms
         Inherits Collection(Of Series)
         Friend Changed As Action
         Protected Overrides Sub InsertItem(index As Integer, item As Series)
-            MyBase.InsertItem(index, item) : If Changed IsNot Nothing Then Changed()
+            MyBase.InsertItem(index, item)
+            If Changed IsNot Nothing Then Changed()
         End Sub
         Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : If Changed IsNot Nothing Then Changed()
+            MyBase.ClearItems()
+            If Changed IsNot Nothing Then Changed()
         End Sub
         Public Overloads Sub Add(series As SeriesCollection)
             For Each s As Series In series
