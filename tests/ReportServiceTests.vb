@@ -242,7 +242,7 @@ Public Class ReportServiceTests
                 Return "Sales"
             End Get
         End Property
-        Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType
+        Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType, IField.FieldType
             Get
                 Return _Type
             End Get
