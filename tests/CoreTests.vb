@@ -398,6 +398,38 @@ Public Class PanelSetupTests
         End Using
     End Sub
 
+    Private Const ColoradoSql As String = "SELECT CONTACT, CITY FROM CONTACT WHERE STATE = 'CO'"
+
+    ' Gives the SQL editor that Settings... opens another query and presses its OK, as the user would.
+    Private Shared Sub EnterSql(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If f.Modal AndAlso f.Controls.Find("txtSQL", True).Length > 0 Then
+                f.Controls.Find("txtSQL", True)(0).Text = ColoradoSql
+                CType(f.Controls.Find("btnOK", True)(0), Button).PerformClick()
+            End If
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ManualQuerySettingsOpenTheSqlEditorAndTheNewSqlFillsThePanel()
+        Dim panel As New WelvoVia.ACTPanels12.ACTPanel
+        Dim query As New WelvoVia.ACTPanels12.CustomOLEDBInfo With {.SQL = "SELECT CONTACT FROM CONTACT"}
+        panel.Component = query
+        panel.DisplayStyle = New WelvoVia.ACTPanels12.CustomOLEDBListControl
+        Using dlg As New PanelSetup(panel)
+            dlg.Show()
+            AddHandler Application.Idle, AddressOf EnterSql
+            Try
+                CType(dlg.Controls.Find("btnComponentSettings", True)(0), Button).PerformClick()
+            Finally
+                RemoveHandler Application.Idle, AddressOf EnterSql
+            End Try
+        End Using
+        Assert.Equal(ColoradoSql, query.SQL)
+        ' Robert King, Laura Callahan and Chris Huffman live in Colorado.
+        Assert.Equal(3, query.Components.Count)
+    End Sub
+
     <Fact>
     Public Sub ListSettingsPageSetsGridLinesAndRowHeightAndShowsThemAgain()
         Dim list As New UltraList

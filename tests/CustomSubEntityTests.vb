@@ -64,19 +64,23 @@ Public Class CustomSubEntityTests
     End Sub
 
     <Fact>
-    Public Sub SettingsSwitchedToAnotherTableDropTheFirstTablesDateField()
+    Public Sub SettingsOfferTheDateFieldsOfEachTableChosenAndKeepTheChoice()
         Dim c As CustomSubEntityInfo = Fx.NewComponent(Of CustomSubEntityInfo)()
-        c.SubEntityName = "ServiceVisit"
         c.FilterByDate = True
         Using frm As Form = c.PropertiesForm
             Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
             Dim dateField As ComboBox = CType(GetType(CustomSubEntityPreferences).GetProperty("cboDateField", flags).GetValue(frm, Nothing), ComboBox)
-            dateField.SelectedItem = dateField.Items.Cast(Of ACTField)().First(Function(f) f.FieldDescriptor.DisplayName = "Visit Date")
-            CType(GetType(CustomSubEntityPreferences).GetProperty("cboTable", flags).GetValue(frm, Nothing), ComboBox).SelectedItem = "Equipment"
+            Dim table As ComboBox = CType(GetType(CustomSubEntityPreferences).GetProperty("cboTable", flags).GetValue(frm, Nothing), ComboBox)
+            Dim offered = Function() dateField.Items.Cast(Of ACTField)().Select(Function(f) f.FieldDescriptor.DisplayName).ToList()
+            table.SelectedItem = "ServiceVisit"
+            Assert.Contains("Visit Date", offered())
+            table.SelectedItem = "Equipment"
+            Assert.DoesNotContain("Visit Date", offered())
+            dateField.SelectedItem = dateField.Items.Cast(Of ACTField)().First(Function(f) f.FieldDescriptor.DisplayName = "Purchase Date")
             GetType(ACTPreferencesForm).GetMethod("btnOK_Click", flags).Invoke(frm, New Object() {Nothing, EventArgs.Empty})
         End Using
-        ' Equipment has no Visit Date: its range falls back to its own Create Date.
-        Assert.Equal("Create Date", c.DateField.FieldDescriptor.DisplayName)
+        Assert.Equal("Equipment", c.SubEntityName)
+        Assert.Equal("Purchase Date", c.DateField.FieldDescriptor.DisplayName)
     End Sub
 
     <Fact>

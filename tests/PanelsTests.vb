@@ -187,14 +187,6 @@ Public Class PanelsTests
     End Sub
 
     <Fact>
-    Public Sub ManualQueryListsTheRowsOfItsSql()
-        Dim c As CustomOLEDBInfo = Fx.NewComponent(Of CustomOLEDBInfo)()
-        c.SQL = "SELECT COMPANYID, COMPANY FROM COMPANY WHERE STATE = 'CO'"
-        Dim rows As ICollection = c.Components
-        Assert.Equal(1, rows.Count)
-    End Sub
-
-    <Fact>
     Public Sub OpportunityFiltersSelectByStatusStageUserAndDate()
         Dim c As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
         c.DateFromText = ""
@@ -347,6 +339,32 @@ Public Class PanelsTests
         For i As Integer = 0 To 1
             Assert.Equal(oldDates(i).AddDays(2), CType(after(i), Act.Framework.Opportunities.Opportunity).EstimatedCloseDate)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ColumnMovedOnTheListPageKeepsTheSortOnItsColumn()
+        Dim panel As New ACTPanel
+        panel.Component = Fx.NewComponent(Of ContactQueryInfo)()
+        Dim list As New ACTUltraListControl
+        panel.DisplayStyle = list
+        For Each name As String In {"Company", "Phone", "City"}
+            list.Columns.Add(New WelvoVia.ListColumn(ACTComponentController.GetField(ACTPanels12.Globals.ComponentTypes.Contact, ACTComponentController.FieldNameType.DisplayName, name), 80))
+        Next
+        panel.BeginRefreshData()
+        Dim band As Infragistics.Win.UltraWinGrid.UltraGridBand = list.List.DisplayLayout.Bands(0)
+        band.SortedColumns.Add(band.Columns.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridColumn)().First(Function(c) c.Header.Caption = "City"), False)
+        ' On the list page Phone moves below City, then the page is taken off as Panel Setup's OK does.
+        Dim page As Control = list.PropertiesControl
+        Dim fields As CheckedListBox = CType(page.Controls.Find("lstFields", True)(0), CheckedListBox)
+        fields.SelectedIndex = 1
+        CType(page.Controls.Find("btnDown", True)(0), Button).PerformClick()
+        Using host As New Panel
+            host.Controls.Add(page)
+            host.Controls.Remove(page)
+        End Using
+        panel.BeginRefreshData()
+        band = list.List.DisplayLayout.Bands(0)
+        Assert.Equal("City", band.SortedColumns.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridColumn)().Single().Header.Caption)
     End Sub
 
     <Fact>

@@ -6,9 +6,14 @@ Imports System.Threading
 ' edition and serial number by its own call (the setters the activation uses) and starts the server with licences.
 <Collection("WelvoVia.Globals")>
 Public Class ReportServiceTests
-    Implements IDisposable
+    Implements IClassFixture(Of PanelsFixture), IDisposable
 
+    Private ReadOnly Fx As PanelsFixture
     Private Server As StandInServer
+
+    Public Sub New(ByVal fixture As PanelsFixture)
+        Fx = fixture
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Register("None", "Unregistered")
@@ -53,8 +58,9 @@ Public Class ReportServiceTests
             Assert.Contains("<div id=""id" & Panel.ID & """ class=""panel"">", Html)
             Assert.Contains(Panel.Title, Html)
         Next
-        Assert.Contains("North", Html)                              ' a row of the list panel
-        Assert.Contains("Total Number of Records: 3", Html)
+        Dim Companies = CType(Grid.GetAllPanels(0).DisplayStyle, UltraList).List.Rows
+        Assert.Contains(Companies(0).Cells(0).Text, Html)           ' a row of the list panel
+        Assert.Contains("Total Number of Records: " & Companies.Count, Html)
         Dim Src = "ShowPicture.aspx?WebPageId=" & p.Id & "&amp;PictureID=1"
         Assert.Contains(Src, Html)                                  ' the chart panel's image
         Dim ImageUrl = New Uri(New Uri(Server.BaseUrl & "page/" & p.Id), WebUtility.HtmlDecode(Src))
@@ -141,18 +147,16 @@ Public Class ReportServiceTests
         Return Result
     End Function
 
-    ''' <summary>A dashboard of two panels over three sales records: a list and a graph.</summary>
-    Private Shared Function DemoDashboard() As DashboardGrid
+    ''' <summary>A dashboard of two demo panels: the companies as a list and the opportunities as a graph.</summary>
+    Private Function DemoDashboard() As DashboardGrid
         Dim Grid As New DashboardGrid()
         Dim Strip = Grid.AddStrip()
-        Dim ListPanel As New BasePanel(Guid.NewGuid.ToString) With {.Title = "Sales by Region"}
-        ListPanel.DisplayStyle = New UltraList()
-        ListPanel.Component = New SalesComponent()
-        Strip.Panel(0) = ListPanel
-        Dim GraphPanel As New BasePanel(Guid.NewGuid.ToString) With {.Title = "Sales Chart"}
-        GraphPanel.DisplayStyle = New GraphControl()
-        GraphPanel.Component = New SalesComponent()
-        Strip.Panel(1) = GraphPanel
+        Strip.Panel(0) = New WelvoVia.ACTPanels12.ACTPanel With {.Title = "Companies"}
+        Strip.Panel(0).Component = Fx.NewComponent(Of WelvoVia.ACTPanels12.CompanyInfo)()
+        Strip.Panel(0).DisplayStyle = New WelvoVia.ACTPanels12.ACTUltraListControl
+        Strip.Panel(1) = New WelvoVia.ACTPanels12.ACTPanel With {.Title = "Pipeline"}
+        Strip.Panel(1).Component = Fx.NewComponent(Of WelvoVia.ACTPanels12.OpportunityInfo)()
+        Strip.Panel(1).DisplayStyle = New WelvoVia.ACTPanels12.ACTGraphControl
         For Each Panel In Grid.GetAllPanels
             Panel.BeginRefreshData()
         Next
@@ -210,152 +214,6 @@ Public Class ReportServiceTests
                 IO.Directory.Delete(DataFolder, True)
             Catch
             End Try
-        End Sub
-    End Class
-
-    ' ---- a small data component for the demo dashboard: three sales records ------------------------------------
-
-    Public Class Sale
-        Public Property Region As String
-        Public Property Rep As String
-        Public Property Amount As Decimal
-    End Class
-
-    Public Class SaleField
-        Implements IField
-        Private ReadOnly _Name As String, _Type As IField.DataTypes
-        Public Sub New(ByVal Name As String, ByVal Type As IField.DataTypes)
-            _Name = Name : _Type = Type
-        End Sub
-        Public ReadOnly Property Name As String Implements IField.Name
-            Get
-                Return _Name
-            End Get
-        End Property
-        Public ReadOnly Property DisplayName As String Implements IField.DisplayName
-            Get
-                Return _Name
-            End Get
-        End Property
-        Public ReadOnly Property Table As String Implements IField.Table
-            Get
-                Return "Sales"
-            End Get
-        End Property
-        Public ReadOnly Property DataType As IField.DataTypes Implements IField.DataType, IField.FieldType
-            Get
-                Return _Type
-            End Get
-        End Property
-        Public ReadOnly Property IsDate As Boolean Implements IField.IsDate
-            Get
-                Return False
-            End Get
-        End Property
-        Public ReadOnly Property IsNumeric As Boolean Implements IField.IsNumeric
-            Get
-                Return _Type = IField.DataTypes.Currency
-            End Get
-        End Property
-        Public ReadOnly Property Value(ByVal Obj As Object) As Object Implements IField.Value
-            Get
-                Return GetType(Sale).GetProperty(_Name).GetValue(Obj)
-            End Get
-        End Property
-        Public ReadOnly Property PropertyType As Type Implements IField.PropertyType
-            Get
-                Return GetType(Sale).GetProperty(_Name).PropertyType
-            End Get
-        End Property
-        Public ReadOnly Property PrecisionLeft As Integer Implements IField.PrecisionLeft
-            Get
-                Return 10
-            End Get
-        End Property
-        Public ReadOnly Property PrecisionRight As Integer Implements IField.PrecisionRight
-            Get
-                Return If(IsNumeric, 2, 0)
-            End Get
-        End Property
-        Public Property DisplayCategory As String = "" Implements IField.DisplayCategory
-        Public Property Tag As Object Implements IField.Tag
-        Public Function Compare(ByVal Component As IDataComponent, ByVal First As Object, ByVal Second As Object) As Integer Implements IField.Compare
-            Return -2
-        End Function
-        Public Sub SetCompareDelegate(ByVal CompareMethod As IField.dCompare) Implements IField.SetCompareDelegate
-        End Sub
-        Public Sub Serialize(ByVal xw As XmlWriter) Implements IField.Serialize
-            xw.WriteElementString("Field", _Name)
-        End Sub
-        Public Function Deserialize(ByVal reader As XmlReader) As IField Implements IField.Deserialize
-            Return Me
-        End Function
-    End Class
-
-    Public Class SalesComponent
-        Implements IDataComponent
-        Private ReadOnly Region As New SaleField("Region", IField.DataTypes.String)
-        Private ReadOnly Rep As New SaleField("Rep", IField.DataTypes.String)
-        Private ReadOnly Amount As New SaleField("Amount", IField.DataTypes.Currency)
-        Public Property Components As ICollection = New ArrayList From {
-            New Sale With {.Region = "North", .Rep = "Chris", .Amount = 1200D},
-            New Sale With {.Region = "South", .Rep = "Allison", .Amount = 800D},
-            New Sale With {.Region = "North", .Rep = "Allison", .Amount = 450D}} Implements IDataComponent.Components
-        Public Property ParentPanel As BasePanel Implements IDataComponent.ParentPanel
-        Public ReadOnly Property Name As String = "Sales" Implements IDataComponent.Name
-        Public ReadOnly Property Description As String = "Sales records" Implements IDataComponent.Description
-        Public ReadOnly Property DisplayGroup As String = "Sales" Implements IDataComponent.DisplayGroup
-        Public ReadOnly Property PanelType As String = "Test Panel" Implements IDataComponent.PanelType
-        Public ReadOnly Property IsAllowed As Boolean = True Implements IDataComponent.IsAllowed
-        Public ReadOnly Property PropertiesForm As Form Implements IDataComponent.PropertiesForm
-        Public ReadOnly Property Fields As ICollection Implements IDataComponent.Fields
-            Get
-                Return New ArrayList From {Region, Rep, Amount}
-            End Get
-        End Property
-        Public ReadOnly Property DefaultFields As ICollection Implements IDataComponent.DefaultFields
-            Get
-                Return New ArrayList From {New ListColumn(Region), New ListColumn(Rep), New ListColumn(Amount)}
-            End Get
-        End Property
-        Public ReadOnly Property GraphShortFieldList As ICollection Implements IDataComponent.GraphShortFieldList
-            Get
-                Return Fields
-            End Get
-        End Property
-        Public ReadOnly Property DefaultGraphCategoryField As IField Implements IDataComponent.DefaultGraphCategoryField
-            Get
-                Return Region
-            End Get
-        End Property
-        Public ReadOnly Property DefaultGraphGroupField As IField Implements IDataComponent.DefaultGraphGroupField
-            Get
-                Return Rep
-            End Get
-        End Property
-        Public ReadOnly Property DefaultGraphValueField As IField Implements IDataComponent.DefaultGraphValueField
-            Get
-                Return Amount
-            End Get
-        End Property
-        Public ReadOnly Property DefaultListControl As Type = GetType(UltraList) Implements IDataComponent.DefaultListControl
-        Public ReadOnly Property KPIs As New List(Of KPI) Implements IDataComponent.KPIs
-        Default Public ReadOnly Property RightClickActions(ByVal SampleData As ICollection) As List(Of RightClickAction) Implements IDataComponent.RightClickActions
-            Get
-                Return New List(Of RightClickAction)
-            End Get
-        End Property
-        Public Sub DoubleClickAction(ByVal Component As Object) Implements IDataComponent.DoubleClickAction
-        End Sub
-        Public Function DeserializeField(ByVal reader As XmlReader) As IField Implements IDataComponent.DeserializeField
-            Return Nothing
-        End Function
-        Public Function Clone() As IDataComponent Implements IDataComponent.Clone
-            Return New SalesComponent()
-        End Function
-        Public Sub Serialize(ByRef xw As XmlWriter) Implements IDataComponent.Serialize
-        End Sub
-        Public Sub Deserialize(ByVal reader As XmlReader) Implements IDataComponent.Deserialize
         End Sub
     End Class
 
