@@ -352,13 +352,13 @@ Public Class PanelSetupTests
     Public Sub New(ByVal fixture As PanelsFixture)
     End Sub
 
-    Private Shared Sub Choose(ByVal Box As Control, ByVal Text As String)
+    Friend Shared Sub Choose(ByVal Box As Control, ByVal Text As String)
         Dim cbo As ComboBox = CType(Box, ComboBox)
         cbo.SelectedIndex = cbo.FindStringExact(Text)
     End Sub
 
     ' Closes with OK the settings form that Panel Setup shows for a data item, as the user would.
-    Private Shared Sub AcceptSettings(ByVal sender As Object, ByVal e As EventArgs)
+    Friend Shared Sub AcceptSettings(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
             If f.Modal Then f.DialogResult = DialogResult.OK
         Next

@@ -76,6 +76,7 @@ Public Class CustomSubEntityTests
             Assert.Contains("Visit Date", offered())
             table.SelectedItem = "Equipment"
             Assert.DoesNotContain("Visit Date", offered())
+            Assert.Equal("Create Date", CType(dateField.SelectedItem, ACTField).FieldDescriptor.DisplayName)
             dateField.SelectedItem = dateField.Items.Cast(Of ACTField)().First(Function(f) f.FieldDescriptor.DisplayName = "Purchase Date")
             GetType(ACTPreferencesForm).GetMethod("btnOK_Click", flags).Invoke(frm, New Object() {Nothing, EventArgs.Empty})
         End Using

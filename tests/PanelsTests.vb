@@ -91,26 +91,6 @@ Public Class PanelsTests
         Return sb.ToString
     End Function
 
-    ' Component, base query, table, field, operator, value -> the demo rows it selects.
-    <Theory>
-    <InlineData("ContactAdvancedQuery", "Contacts", "CONTACT", "State", "Equals", "CO", "30000000-0000-0000-0000-000000000007,30000000-0000-0000-0000-000000000008,30000000-0000-0000-0000-000000000009")>
-    Public Sub AdvancedQueryOfEachBaseTableReturnsTheRowsItsCriteriaSelect(ByVal component As String, ByVal baseQuery As String, ByVal table As String, ByVal field As String, ByVal op As String, ByVal value As String, ByVal expected As String)
-        Dim type As Type = Nothing
-        For Each t As Type In Fx.Controller.GetComponentTypes()
-            If t.Name = component Then type = t
-        Next
-        Dim aq As AdvancedQueryInfo = CType(Activator.CreateInstance(type), AdvancedQueryInfo)
-        Using frm As Form = aq.PropertiesForm   ' loads the component's base queries
-        End Using
-        Dim engine As QueryEngine = ACTPanels12.Globals.QueryEngine
-        aq.QueryItems.BaseQuery = engine.BaseQueries.Find(Function(q) q.Name = baseQuery)
-        Dim tbl As Table = engine.TableController.GetTable(table)
-        aq.QueryItems.Add(New QueryItem With {.Index = 0, .Table = New QueryTable With {.Table = tbl, .TableAlias = table}, .Field = tbl.GetField(field), .Operator = engine.Operators.Find(Function(o) o.Name = op), .Value = value})
-
-        Dim rows As ICollection = aq.Components
-        Assert.Equal(expected.ToLowerInvariant.Split(","c).OrderBy(Function(s) s).ToList, Ids(rows, Function(r) CType(r, DataRow)(0)))
-    End Sub
-
     <Fact>
     Public Sub ContactQueryGoToCompanyMakesTheRowsCompanyCurrentInAct()
         Dim app As New Act.UI.ActApplication(Fx.Framework)

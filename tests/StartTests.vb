@@ -97,6 +97,28 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub ContactDetailsShowsItsContactAgainWhenPanelSetupIsCancelled()
+        Assert.NotNull(NavGroup())
+        Dim Setup As New PanelSetup(New BlankPanel)
+        AddHandler Application.Idle, AddressOf PanelSetupTests.AcceptSettings
+        Try
+            PanelSetupTests.Choose(Setup.Controls.Find("cboPanelType", True)(0), "ACT Panel")
+            PanelSetupTests.Choose(Setup.Controls.Find("cboComponent", True)(0), "Contact - Contact Details")
+            PanelSetupTests.Choose(Setup.Controls.Find("cboStyle", True)(0), "Contact Details (Contact Details)")
+            Dim Panel As BasePanel = Setup.ResultPanel
+            Panel.BeginRefreshData()
+            Setup = New PanelSetup(Panel)
+            Setup.Show()
+            PanelSetupTests.Choose(Setup.Controls.Find("cboComponent", True)(0), "Contact - Contact Query")
+            Setup.Close()
+            ' The Contact Details style is back with ACT!'s contact view (its field grid) in it.
+            Assert.Single(Panel.DisplayStyle.Controls.Find("Fields", True))
+        Finally
+            RemoveHandler Application.Idle, AddressOf PanelSetupTests.AcceptSettings
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ClosingTheWindowOffersToSaveThenLogoffRemovesMenuAndGroup()
         Dim Bar = CType(App.Controls.Find("ultraExplorerBar1", True)(0), UltraExplorerBar)
         Assert.NotNull(NavGroup())

@@ -17,9 +17,7 @@ Public Class CustomSubEntityPreferences
         MyBase.SetComponent(Component)
         ' The range can be ticked on at any time, so its boxes and defaults are always there.
         pnlDates.Visible = True
-        For Each f As ACTField In cboDateField.Items
-            If cse.DateField IsNot Nothing AndAlso f.Name = cse.DateField.Name Then cboDateField.SelectedItem = f
-        Next
+        SelectDateField(cse.DateField)
         If cse.Field IsNot Nothing Then
             For Each f As Object In cboField.Items
                 If TypeOf f Is ACTField AndAlso CType(f, ACTField).Name = cse.Field.Name Then cboField.SelectedItem = f
@@ -44,6 +42,14 @@ Public Class CustomSubEntityPreferences
                 If TypeOf f Is ACTField Then cboField.Items.Add(f)
             Next
         End If
+        SelectDateField(chosen.DateField)
+    End Sub
+
+    ''' <summary>Shows the date field the list filters on (the table's Create Date until another is chosen).</summary>
+    Private Sub SelectDateField(ByVal DateField As ACTField)
+        For Each f As ACTField In cboDateField.Items
+            If DateField IsNot Nothing AndAlso f.Name = DateField.Name Then cboDateField.SelectedItem = f
+        Next
     End Sub
 
     Protected Overrides Sub Apply()

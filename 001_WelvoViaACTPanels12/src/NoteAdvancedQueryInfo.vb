@@ -226,7 +226,7 @@ Public Class NoteAdvancedQueryInfo
 
                 ActionList.Add(New RightClickAction("Go To Opportunity", My.Resources.ACTOpportunity, AddressOf Me.GoToOpportunity))
 
-                ActionList.Add(New RightClickAction("Go To Group", Nothing, Nothing))
+                ActionList.Add(New RightClickAction("-", Nothing, Nothing))
 
                 ActionList.Add(New RightClickAction("Delete Note", My.Resources.Delete, AddressOf mnuDeleteNote_Click))
 

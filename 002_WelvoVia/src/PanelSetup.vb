@@ -267,10 +267,13 @@ Public Class PanelSetup
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         ClearStyleProperties()
         If Me.DialogResult <> DialogResult.OK Then
+            Dim StyleReplaced As Boolean = _OriginalPanel.DisplayStyle IsNot _OldStyle
             _Panel = _OriginalPanel
             _OriginalPanel.Component = _OldComponent
             _OriginalPanel.DisplayStyle = _OldStyle
             _OriginalPanel.Title = _OldTitle
+            ' A style that was replaced was closed (Contact Details gave back ACT!'s view): it shows its records again.
+            If StyleReplaced Then _OriginalPanel.BeginRefreshData(False)
         End If
         MyBase.OnFormClosing(e)
     End Sub

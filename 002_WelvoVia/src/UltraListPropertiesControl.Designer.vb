@@ -47,7 +47,6 @@ Partial Class UltraListPropertiesControl
         '
         Me.lstFields.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                     Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.lstFields.CheckOnClick = True
         Me.lstFields.Location = New System.Drawing.Point(8, 24)
         Me.lstFields.Name = "lstFields"
         Me.lstFields.Size = New System.Drawing.Size(300, 280)

@@ -130,15 +130,6 @@ Namespace Infragistics.Win.UltraWinGrid.ExcelExport
             Dim bold = wb.CreateCellStyle()
             bold.SetFont(boldFont)
             Dim formats As New Dictionary(Of String, NPOI.SS.UserModel.ICellStyle)
-            Dim fmt = wb.CreateDataFormat()
-            Dim styleFor = Function(format As String) As NPOI.SS.UserModel.ICellStyle
-                               If Not formats.ContainsKey(format) Then
-                                   Dim s = wb.CreateCellStyle()
-                                   s.DataFormat = fmt.GetFormat(format)
-                                   formats(format) = s
-                               End If
-                               Return formats(format)
-                           End Function
             If grid.DisplayLayout.Bands.Count > 0 Then
                 Dim cols = grid.DisplayLayout.Bands(0).Columns.List.Where(Function(c) Not c.Hidden).ToList()
                 Dim lines As New List(Of GridLine)
@@ -177,13 +168,13 @@ Namespace Infragistics.Win.UltraWinGrid.ExcelExport
                                 Dim c = row.CreateCell(i)
                                 If TypeOf v Is Date Then
                                     c.SetCellValue(CDate(v))
-                                    c.CellStyle = styleFor(If(CDate(v).TimeOfDay = TimeSpan.Zero, "yyyy-mm-dd", "yyyy-mm-dd hh:mm"))
+                                    c.CellStyle = StyleFor(wb, formats, If(CDate(v).TimeOfDay = TimeSpan.Zero, "yyyy-mm-dd", "yyyy-mm-dd hh:mm"))
                                 ElseIf TypeOf v Is Boolean Then
                                     c.SetCellValue(CBool(v))
                                 ElseIf SummarySettings.IsNumericValue(v) Then
                                     c.SetCellValue(Convert.ToDouble(v))
                                     Dim f = cols(i).Format
-                                    If Not String.IsNullOrEmpty(f) AndAlso f.All(Function(ch) "#,0.".IndexOf(ch) >= 0) Then c.CellStyle = styleFor(f)
+                                    If Not String.IsNullOrEmpty(f) AndAlso f.All(Function(ch) "#,0.".IndexOf(ch) >= 0) Then c.CellStyle = StyleFor(wb, formats, f)
                                 Else
                                     c.SetCellValue(cell.Text)
                                 End If
@@ -195,6 +186,16 @@ Namespace Infragistics.Win.UltraWinGrid.ExcelExport
                 wb.Write(fs)
             End Using
         End Sub
+
+        ''' <summary>The workbook's cell style of that number format, made once and kept in formats.</summary>
+        Private Shared Function StyleFor(wb As NPOI.SS.UserModel.IWorkbook, formats As Dictionary(Of String, NPOI.SS.UserModel.ICellStyle), format As String) As NPOI.SS.UserModel.ICellStyle
+            If Not formats.ContainsKey(format) Then
+                Dim s = wb.CreateCellStyle()
+                s.DataFormat = wb.CreateDataFormat().GetFormat(format)
+                formats(format) = s
+            End If
+            Return formats(format)
+        End Function
     End Class
 
 End Namespace

@@ -528,11 +528,7 @@ Namespace Act.Framework.Users
         End Property
         Public Function CanI(user As User, feature As Features.Feature) As Boolean
             If user Is Nothing OrElse user.Status <> UserStatus.Active Then Return False
-            Select Case feature
-                Case Features.Feature.DataExchange_ExportToExcel_ListViewsOnly
-                    Return Not String.Equals(_name, "Restricted", StringComparison.OrdinalIgnoreCase)
-            End Select
-            Return String.Equals(_name, "Administrator", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(_name, "Manager", StringComparison.OrdinalIgnoreCase)
+            Return feature = Features.Feature.DataExchange_ExportToExcel_ListViewsOnly AndAlso Not String.Equals(_name, "Restricted", StringComparison.OrdinalIgnoreCase)
         End Function
     End Class
 
@@ -550,7 +546,6 @@ End Namespace
 Namespace Act.Framework.Features
     Public Enum Feature
         DataExchange_ExportToExcel_ListViewsOnly = 1
-        Administration = 2
     End Enum
     Public Class FeatureManager
         Public Const DataExchange_ExportToExcel_ListViewsOnly As Feature = Feature.DataExchange_ExportToExcel_ListViewsOnly

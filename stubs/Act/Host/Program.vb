@@ -2,15 +2,24 @@
 '   mono ActHost.exe [db=<file>] [user=<name>] [password=<pw>] [Key=Value ...] [<command id>]
 ' Logs the user on to the demo database, creates the main window, loads every public non-abstract Act.UI.IPlugin class
 ' found in the *.dll files of its own folder, calls OnLoad, raises AfterLogon, shows the window and, when an argument
-' names a registered command, runs it once. Closing the window raises BeforeLogoff, then OnUnLoad.
+' names a registered command, runs it once the add-ins' navigation-bar groups are in. Closing the window raises
+' BeforeLogoff, then OnUnLoad.
 Imports Act.Framework
 Imports Act.UI
+Imports Infragistics.Win.UltraWinExplorerBar
 
 Namespace ActHost
     Public Module Program
         ''' <summary>The first user of the demo database (stubs/Act/Framework/ActDemo.sql), used when no user= is given.</summary>
         Private Const DemoUser As String = "Chris Huffman"
         Private startCommand As String
+        ''' <summary>How long the start command waits for an add-in's navigation-bar group (the dashboard's comes 1 s after log-on).</summary>
+        Private Const GroupWaitMs As Integer = 15000
+        Private ReadOnly startTimer As New Timer With {.Interval = 250}
+        Private mainWindow As ActApplication
+        Private navigationBar As UltraExplorerBar
+        Private hostGroups As Integer
+        Private waitedMs As Integer
 
         <STAThread>
         Public Function Main(args As String()) As Integer
@@ -61,7 +70,10 @@ Namespace ActHost
             app.OnAfterLogon()
 
             If startCommand IsNot Nothing Then
-                AddHandler app.Shown, AddressOf RunStartCommand
+                mainWindow = app
+                navigationBar = CType(app.Controls.Find("ultraExplorerBar1", True)(0), UltraExplorerBar)
+                hostGroups = navigationBar.Groups.Count
+                AddHandler app.Shown, AddressOf WaitForNavigationGroups
             End If
             Application.Run(app)
 
@@ -81,9 +93,18 @@ Namespace ActHost
             MessageBox.Show(e.Exception.Message, "ACT!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Sub
 
-        ''' <summary>Runs the command named on the command line once the window is shown.</summary>
+        ''' <summary>The navigation bar is filled in after log-on and add-ins add their groups to it then (by polling), so the start command waits for them.</summary>
+        Private Sub WaitForNavigationGroups(sender As Object, e As EventArgs)
+            AddHandler startTimer.Tick, AddressOf RunStartCommand
+            startTimer.Start()
+        End Sub
+
+        ''' <summary>Runs the command named on the command line once an add-in's group is in the navigation bar, or when none came in GroupWaitMs.</summary>
         Private Sub RunStartCommand(sender As Object, e As EventArgs)
-            If Not CType(sender, ActApplication).ExecuteCommand(startCommand) Then Console.Error.WriteLine("ActHost: no registered command " & startCommand)
+            waitedMs += startTimer.Interval
+            If navigationBar.Groups.Count = hostGroups AndAlso waitedMs < GroupWaitMs Then Return
+            startTimer.Stop()
+            If Not mainWindow.ExecuteCommand(startCommand) Then Console.Error.WriteLine("ActHost: no registered command " & startCommand)
         End Sub
 
         ''' <summary>The public non-abstract classes of the file that implement IPlugin (none if it is no .NET assembly).</summary>
