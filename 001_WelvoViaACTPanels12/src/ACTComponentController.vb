@@ -271,7 +271,11 @@ Public Class ACTComponentController
                     Select Case SubType
 
                         Case Globals.ComponentTypes.Contact
-                            Component = DirectCast(Component, Histories.History).ContactList(0)
+                            If (DirectCast(Component, Histories.History).ContactList IsNot Nothing AndAlso DirectCast(Component, Histories.History).ContactList.Count > 0) Then
+                                Component = DirectCast(Component, Histories.History).ContactList(0)
+                            Else
+                                Component = Nothing
+                            End If
 
                         Case Globals.ComponentTypes.Company
                             If (DirectCast(Component, Act.Framework.Histories.History).CompanyList IsNot Nothing AndAlso DirectCast(Component, Act.Framework.Histories.History).CompanyList.Count > 0) Then
@@ -293,7 +297,11 @@ Public Class ACTComponentController
 
                     Select Case SubType
                         Case Globals.ComponentTypes.Contact
-                            Component = DirectCast(Component, Notes.Note).ContactList(0)
+                            If (DirectCast(Component, Notes.Note).ContactList IsNot Nothing AndAlso DirectCast(Component, Notes.Note).ContactList.Count > 0) Then
+                                Component = DirectCast(Component, Notes.Note).ContactList(0)
+                            Else
+                                Component = Nothing
+                            End If
 
                         Case Globals.ComponentTypes.Company
                             If (DirectCast(Component, Act.Framework.Notes.Note).CompanyList IsNot Nothing AndAlso DirectCast(Component, Act.Framework.Notes.Note).CompanyList.Count > 0) Then
@@ -368,7 +376,7 @@ Public Class ACTComponentController
                             If Opps.Count > 0 Then
                                 Opp = Opps(0)
                                 Dim Contact As Contacts.Contact = GetSubComponent(ACTField, Opp, Globals.ComponentTypes.Opportunity, Globals.ComponentTypes.Contact, TableName, FieldDescriptor)
-                                If Contact IsNot Nothing Then Component = Contact Else Contact = Nothing
+                                If Contact IsNot Nothing Then Component = Contact Else Component = Nothing
                             Else
                                 Opp = Nothing
                                 Component = Nothing
@@ -1522,7 +1530,7 @@ Public Class ACTComponentController
                                 ElseIf Name = "RecvAttemptDate" AndAlso SyncInfo(Index).Contains("RECV ATTEMPT DATE") = True Then
                                     Try
                                         ReceiveAttemptDateIndex = Line.IndexOf("RECV ATTEMPT DATE")
-                                        ReceiveAttemptDate = ""
+                                        ReceiveAttemptDate = Trim(Line.Substring(ReceiveAttemptDateIndex + 19, 20))
                                         _SyncRemoteInfoCache.Add(CacheKey, ReceiveAttemptDate)
                                     Catch
                                     End Try
@@ -1585,6 +1593,7 @@ Public Class ACTComponentController
                     SyncPreviewReport = "NoSP"
                     Return "NoSP"
                 End If
+                Throw
             End Try
 
             SyncPreviewReport = ""
@@ -1867,7 +1876,7 @@ Public Class ACTComponentController
     ''' <summary>
     ''' Margin is (price - cost) / price × 100, rounded to 2 places with "%" appended. For example,
     ''' price 200 and cost 150 give "25%". With no matching products, totalPrice is 0 and the
-    ''' Decimal division throws DivideByZeroException.
+    ''' margin is "".
     ''' </summary>
     Public Shared Function GetIconIdentityMarginFields() As ArrayList
 
@@ -1897,6 +1906,7 @@ Public Class ACTComponentController
             End If
         Next
 
+        If totalPrice = 0 Then Return ""
         Result = Math.Round(((totalPrice - totalCostPrice) / totalPrice) * 100, 2) & "%"
         Return Result
 
@@ -1919,6 +1929,7 @@ Public Class ACTComponentController
             End If
         Next
 
+        If totalPrice = 0 Then Return ""
         Result = Math.Round(((totalPrice - totalCostPrice) / totalPrice) * 100, 2) & "%"
         Return Result
     End Function
@@ -1940,6 +1951,7 @@ Public Class ACTComponentController
             End If
         Next
 
+        If totalPrice = 0 Then Return ""
         Result = Math.Round(((totalPrice - totalCostPrice) / totalPrice) * 100, 2) & "%"
         Return Result
     End Function
