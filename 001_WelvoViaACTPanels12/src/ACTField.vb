@@ -168,10 +168,10 @@ Public Class ACTField
                                     ' The RichTextBox is used only to turn the RTF into plain
                                     ' text. If the conversion throws, the catch below leaves v
                                     ' as the raw string.
-                                    Dim r As New RichTextBox
-                                    r.Rtf = v.ToString
-                                    v = r.Text
-                                    r.Dispose()
+                                    Using r As New RichTextBox
+                                        r.Rtf = v.ToString
+                                        v = r.Text
+                                    End Using
                                 End If
                             Catch
                             End Try
@@ -201,7 +201,7 @@ Public Class ACTField
                     End Try
                 End If
             Else
-                Return GetNullValue(FieldDescriptor)
+                Return Nothing
             End If
 
             Return GetNullValue(FieldDescriptor)
@@ -574,8 +574,11 @@ Public Class ACTField
                 Return FieldDescriptor.PropertyType
             Else
                 Select Case DataType
-                    Case IField.DataTypes.DateOnly, IField.DataTypes.DateTime, IField.DataTypes.TimeOnly, IField.DataTypes.Logic
+                    Case IField.DataTypes.DateOnly, IField.DataTypes.DateTime, IField.DataTypes.TimeOnly
                         Return GetType(System.DateTime)
+
+                    Case IField.DataTypes.Logic
+                        Return GetType(System.Boolean)
 
                     Case IField.DataTypes.BigNumber
                         Return GetType(System.Decimal)
