@@ -381,6 +381,7 @@ Public Class AdvancedQueryInfo
                         If lc.Field Is Nothing Then Continue For
                         If Fld.ToUpper.Contains(String.Format("{0}", lc.Field.Name.ToUpper)) Then
                             NewSQL &= Fld.Replace("ASD", "AS") & ", "
+                            Exit For
                         End If
                     Next
                 Else
@@ -529,6 +530,7 @@ Public Class AdvancedQueryInfo
                             For Each row As DataRow In dt.Rows
                                 oal.Add(row)
                             Next
+                            onRetrieveDataComplete(Me, New EventArgs())
                             Return (oal)
                         End If
                     End If
