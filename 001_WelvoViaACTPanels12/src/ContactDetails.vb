@@ -76,8 +76,8 @@ Public Class ContactDetails
             Try
                 Me.LoadContactDetailsControl(False)
                 ACTViews.GetContactDetailsView(False).RefreshView()
-            Catch
-                'do nothing
+            Catch ex As Exception
+                Logging.WriteToLog("There was an error refreshing the contact details view.", Logging.DiagnosticLevel.Standard, ex)
             End Try
         End If
     End Sub
@@ -148,7 +148,7 @@ Public Class ContactDetails
 					Me.Controls.Add(CType(ACTViews.GetContactDetailsView(False), Control))
                 End If
             Catch ex As Exception
-
+                Logging.WriteToLog("There was an error loading the contact details view.", Logging.DiagnosticLevel.Standard, ex)
             End Try
 
         Catch ex As Exception
@@ -201,6 +201,10 @@ Public Class ContactDetails
             ' Each step is tried on its own, so the header buttons are removed even when the save
             ' fails.
             ACTViews.GetContactDetailsView(False).Save()
+        Catch ex As Exception
+            Logging.WriteToLog("There was an error saving the contact details view.", Logging.DiagnosticLevel.Standard, ex)
+        End Try
+        Try
             Me.Controls.Remove(CType(ACTViews.GetContactDetailsView(False), Control))
         Catch ex As Exception
         End Try
@@ -213,6 +217,7 @@ Public Class ContactDetails
     End Sub
 
     Private Sub picSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picSave.Click
+        If ACTViews.GetContactDetailsView(False) Is Nothing Then Return
         ACTViews.GetContactDetailsView(False).Save()
     End Sub
 End Class
