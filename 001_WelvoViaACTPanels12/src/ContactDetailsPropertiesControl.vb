@@ -51,7 +51,7 @@ Public Class ContactDetailsPropertiesControl
         ' A parent of Nothing means the page has been taken off its host, and only then is the
         ' chosen layout applied.
         If Me.Parent Is Nothing AndAlso Not ParentControl Is Nothing Then
-            If ParentControl.LayoutName <> lstLayouts.Text Then ParentControl.LayoutName = lstLayouts.Text
+            If lstLayouts.SelectedIndex >= 0 AndAlso ParentControl.LayoutName <> lstLayouts.Text Then ParentControl.LayoutName = lstLayouts.Text
 
         End If
     End Sub
