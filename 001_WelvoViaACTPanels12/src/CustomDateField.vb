@@ -112,14 +112,15 @@ Public Class CustomDateField
     End Sub
 
     ''' <summary>
-    ''' DBNull is turned into "" before the late-bound comparison. If the comparison throws, the
-    ''' error is logged and the function falls through to its default return of 0, so the two values
-    ''' count as equal.
+    ''' A DBNull value sorts before any other value, and two DBNull values count as equal. Other
+    ''' values use a late-bound comparison. If the comparison throws, the error is logged and the
+    ''' function falls through to its default return of 0, so the two values count as equal.
     ''' </summary>
     Public Function Compare(ByVal Component As IDataComponent, ByVal First As Object, ByVal Second As Object) As Integer Implements IField.Compare
         Try
-            If (First Is DBNull.Value) Then First = ""
-            If (Second Is DBNull.Value) Then Second = ""
+            If (First Is DBNull.Value) AndAlso (Second Is DBNull.Value) Then Return 0
+            If (First Is DBNull.Value) Then Return -1
+            If (Second Is DBNull.Value) Then Return 1
 
             If First > Second Then
                 Return 1
@@ -140,9 +141,9 @@ Public Class CustomDateField
     End Property
 
     ''' <summary>
-    ''' Obj must be a DataRow. A DBNull cell or the text "Blank" gives Nothing, and any other cell
-    ''' is parsed with Date.Parse. A missing column gives the string "(Field Not Found)", so callers
-    ''' can receive a String, a Date or Nothing.
+    ''' Obj must be a DataRow. A DBNull cell or the text "Blank" gives Nothing, a Date cell is
+    ''' returned as it is, and any other cell is parsed with Date.Parse. A missing column gives the
+    ''' string "(Field Not Found)", so callers can receive a String, a Date or Nothing.
     ''' </summary>
     ReadOnly Property Value(ByVal Obj As Object) As Object Implements IField.Value
         Get
@@ -151,6 +152,7 @@ Public Class CustomDateField
                 Dim vValue As Object
                 Try
                     vValue = Data.Item(DisplayName)
+                    If TypeOf vValue Is Date Then Return vValue
                     If vValue Is DBNull.Value OrElse vValue = "Blank" Then Return Nothing
                     Return Date.Parse(vValue)
                 Catch ex As ArgumentException
