@@ -59,6 +59,9 @@ Public Class CustomOLEDBInfo
 
     Public Overrides ReadOnly Property fdRecordManager() As WelvoVia.IField
         Get
+            If Fields Is Nothing Then
+                Return Nothing
+            End If
             For Each field As OLEDBField In CType(Fields, ArrayList)
                 ' Matches by substring, so the first field whose name merely contains
                 ' RECORD_MANAGER is returned.
@@ -125,10 +128,8 @@ Public Class CustomOLEDBInfo
                     dt = Globals.QueryEngine.ExecuteSQL(SQL)
                 Catch ex As Act.WelvoVia.QueryFramework.FailedToParseSQLException
                     ErrorController.HandleError(ex, "This dashboard cannot be shown because it contains fields that do not exist.  It may have been created using another database.", False)
-                    onRetrieveDataComplete(Me, New EventArgs)
                 Catch ex As Exception
                     ErrorController.HandleError(ex, "There was an error executing the SQL statement.", False)
-                    onRetrieveDataComplete(Me, New EventArgs)
                 End Try
                 ' A failed query leaves dt as Nothing, so the caller gets Nothing. A query
                 ' with no rows gives an empty list instead.
