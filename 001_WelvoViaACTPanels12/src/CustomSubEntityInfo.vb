@@ -494,7 +494,7 @@ Public Class CustomSubEntityInfo
                                                 Dim ValueDateTime As DateTime
                                                 If DateTime.TryParse(Value, ValueDateTime) Then
                                                     'Need to compare month and date without year
-                                                    ValueDateTime = New Date(CDate(val).Year, ValueDateTime.Month, ValueDateTime.Day)
+                                                    ValueDateTime = ValueDateTime.AddYears(CDate(val).Year - ValueDateTime.Year)
 
                                                     If ValueDateTime.ToShortDateString = CDate(val).ToShortDateString Then
                                                         filteredSubEntities.Add(sub_entity)
@@ -525,7 +525,7 @@ Public Class CustomSubEntityInfo
                                                     ' The same year replacement applies here. A record
                                                     ' on 1 March compared with an entered 10 March
                                                     ' counts as less, whatever years were typed.
-                                                    ValueDateTime = New Date(CDate(val).Year, ValueDateTime.Month, ValueDateTime.Day)
+                                                    ValueDateTime = ValueDateTime.AddYears(CDate(val).Year - ValueDateTime.Year)
 
                                                     'If val is earlier than ValueDateTime
                                                     If DateTime.Compare(ValueDateTime, CDate(val)) > 0 Then
@@ -549,7 +549,7 @@ Public Class CustomSubEntityInfo
                                             Case 13
                                                 Dim ValueDateTime As DateTime
                                                 If DateTime.TryParse(Value, ValueDateTime) Then
-                                                    ValueDateTime = New Date(CDate(val).Year, ValueDateTime.Month, ValueDateTime.Day)
+                                                    ValueDateTime = ValueDateTime.AddYears(CDate(val).Year - ValueDateTime.Year)
 
                                                     'If val is after ValueDateTime
                                                     If DateTime.Compare(ValueDateTime, CDate(val)) < 0 Then
@@ -565,14 +565,19 @@ Public Class CustomSubEntityInfo
                 Catch ex As SqlClient.SqlException
                     Globals.ShowTimeoutError(ex, "CustomSubEntityInfo - No Group")
                 Catch ex As Exception
-                    If Not IsKnownError(ex) Then
+                    If Not IsKnownError(ex) OrElse _RetryingComponents Then
                         Logging.WriteToLog("", Logging.DiagnosticLevel.Error, ex)
                     Else
                         Threading.Thread.Sleep(1000)
                         ' A known error pauses one second and then reads this property again,
-                        ' which reruns the whole query. The retry repeats for as long as the same
-                        ' error keeps coming back.
-                        Return Components
+                        ' which reruns the whole query. A failure during that retry is logged
+                        ' instead of retried again.
+                        _RetryingComponents = True
+                        Try
+                            Return Components
+                        Finally
+                            _RetryingComponents = False
+                        End Try
                     End If
                 End Try
             End If
@@ -638,9 +643,9 @@ Public Class CustomSubEntityInfo
         Get
             Dim list As New List(Of RightClickAction)
 
-            ' Delete is always offered. The navigation actions need the UI to be present and the
-            ' matching parent-entity flag.
-            list.Add(New RightClickAction("Delete " & Me.SubEntityDescriptor.DisplayName, AddressOf DeleteCustomSubEntity))
+            ' Delete is offered when the sub-entity exists. The navigation actions need the UI to
+            ' be present and the matching parent-entity flag.
+            If Not Me.SubEntityDescriptor Is Nothing Then list.Add(New RightClickAction("Delete " & Me.SubEntityDescriptor.DisplayName, AddressOf DeleteCustomSubEntity))
 
             If Not Globals.ACTUI Is Nothing Then
                 If AllowedLinkToContact Then
@@ -729,6 +734,8 @@ Public Class CustomSubEntityInfo
                     End If
                 End If
             Next
+
+            If selectedContactIDs.Count = 0 Then Exit Sub
 
             '' get the contact list
             Dim list As Contacts.ContactList = Globals.ACTApp.Contacts.GetContactsByID(Nothing, selectedContactIDs.ToArray(GetType(Guid)))
@@ -851,6 +858,7 @@ Public Class CustomSubEntityInfo
     Private _Criteria() As Criteria
     Private _XML As String = ""
     Private _AllowFilterByDate As Boolean
+    Private _RetryingComponents As Boolean
 
 #End Region
 
