@@ -133,6 +133,8 @@ Public Class GroupAdvancedQueryInfo
 			End If
 		Next
 
+		If alSelectedIDs.Count = 0 Then Return
+
 		' Groups are looked up again by the distinct IDs, and only the first of them is shown.
 		Globals.ACTUI.UIGroupManager.ShowGroup(Globals.ACTApp.Groups.GetGroupsByID(Nothing, alSelectedIDs.ToArray(GetType(Guid)))(0))
 		Globals.ACTUI.UIGroupManager.ShowListView()
@@ -167,6 +169,7 @@ Public Class GroupAdvancedQueryInfo
 				Globals.ACTUI.UIContactManager.ShowDetailView()
 			End If
 		Catch ex As Exception
+			MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Go To Contacts")
 		End Try
 	End Sub
 
