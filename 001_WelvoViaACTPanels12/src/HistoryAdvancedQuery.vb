@@ -81,7 +81,7 @@ Public Class HistoryAdvancedQuery
     Globals.QueryEngine.BaseQueries.Add(New BaseQuery() With {.Name = "Histories", .Description = "", .ReturnEntity = BaseTable,
                                                               .ReturnSQL = String.Format("SELECT ""{0}"".{0}ID, ""{0}"".* FROM ""{0}"" WHERE ""{0}"".{0}ID IN (", BaseTable) & " {0})", .QuerySQL = sQuery})
 
-    sQuery = "SELECT HISTORY.HISTORYID FROM {0} INNER JOIN {0}_HISTORY ON {0}.{0}ID = {0}_HISTORY.{0}ID INNER JOIN HISTORY ON {0}_HISTORY.HISTORYID = HISTORY.HISTORYID"
+    sQuery = "SELECT HISTORY.HISTORYID FROM ""{0}"" INNER JOIN {0}_HISTORY ON ""{0}"".{0}ID = {0}_HISTORY.{0}ID INNER JOIN HISTORY ON {0}_HISTORY.HISTORYID = HISTORY.HISTORYID"
     Globals.QueryEngine.BaseQueries.Add(New BaseQuery() With {.Name = "Histories Linked To Contacts", .Description = "", .ReturnEntity = BaseTable,
                                                               .ReturnSQL = String.Format(sReturn, BaseTable, "CONTACT") & " {0})", .QuerySQL = String.Format(sQuery, "CONTACT")})
     Globals.QueryEngine.BaseQueries.Add(New BaseQuery() With {.Name = "Histories Linked To Companies", .Description = "", .ReturnEntity = BaseTable,
@@ -253,6 +253,7 @@ Public Class HistoryAdvancedQuery
     If MsgBox("Are you sure you want to delete this history?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirm") = MsgBoxResult.Yes Then
       Dim ids As List(Of Guid) = GetIDs(e.SelectedObjects)
       Dim results As Act.Shared.Collections.IData() = GetHistory(ids.ToArray)
+      If results Is Nothing Then Exit Sub
       ' Histories are deleted one at a time. If one delete throws, the ones before it stay
       ' deleted.
       For a As Integer = 0 To results.Length - 1
@@ -267,6 +268,7 @@ Public Class HistoryAdvancedQuery
     Dim contactIDs As New List(Of Guid)
 
     Dim results As Act.Shared.Collections.IData() = GetHistory(ids.ToArray)
+    If results Is Nothing Then Exit Sub
     For a As Integer = 0 To results.Length - 1
       Dim hf As Act.Framework.Histories.History = CType(results(a), Act.Framework.Histories.History)
       If Not hf.ContactList Is Nothing AndAlso hf.ContactList.Count > 0 Then
@@ -300,6 +302,7 @@ Public Class HistoryAdvancedQuery
     Dim companyIDs As New List(Of Guid)
 
     Dim results As Act.Shared.Collections.IData() = GetHistory(ids.ToArray)
+    If results Is Nothing Then Exit Sub
     For a As Integer = 0 To results.Length - 1
       Dim hf As Act.Framework.Histories.History = CType(results(a), Act.Framework.Histories.History)
       If Not hf.CompanyList Is Nothing AndAlso hf.CompanyList.Count > 0 Then
@@ -328,6 +331,7 @@ Public Class HistoryAdvancedQuery
     Dim groupIDs As New List(Of Guid)
 
     Dim results As Act.Shared.Collections.IData() = GetHistory(ids.ToArray)
+    If results Is Nothing Then Exit Sub
     For a As Integer = 0 To results.Length - 1
       Dim hf As Act.Framework.Histories.History = CType(results(a), Act.Framework.Histories.History)
       If Not hf.GroupList Is Nothing AndAlso hf.GroupList.Count > 0 Then
@@ -356,6 +360,7 @@ Public Class HistoryAdvancedQuery
     Dim opportunityIDs As New List(Of Guid)
 
     Dim results As Act.Shared.Collections.IData() = GetHistory(ids.ToArray)
+    If results Is Nothing Then Exit Sub
     For a As Integer = 0 To results.Length - 1
       Dim hf As Act.Framework.Histories.History = CType(results(a), Act.Framework.Histories.History)
       If Not hf.OpportunityList Is Nothing AndAlso hf.OpportunityList.Count > 0 Then

@@ -74,7 +74,7 @@ Public Class NoteAdvancedQueryInfo
 
         ' {0} is the linked table. "GROUP" gives GROUP and GROUP_NOTE joined to NOTE, returning
         ' the IDs of notes linked to a group.
-        SQLQuery = "SELECT NOTE.NOTEID FROM {0} INNER JOIN {0}_NOTE ON {0}.{0}ID = {0}_NOTE.{0}ID INNER JOIN NOTE ON {0}_NOTE.NOTEID = NOTE.NOTEID"
+        SQLQuery = "SELECT NOTE.NOTEID FROM ""{0}"" INNER JOIN {0}_NOTE ON ""{0}"".{0}ID = {0}_NOTE.{0}ID INNER JOIN NOTE ON {0}_NOTE.NOTEID = NOTE.NOTEID"
 
         'Add Notes --> Contacts
         Globals.QueryEngine.BaseQueries.Add(New BaseQuery With {.Name = "Notes Linked To Contacts", .Description = "", .ReturnEntity = Me.BaseTable, .ReturnSQL = String.Format(SQLReturn, Me.BaseTable, "CONTACT") + " {0})", .QuerySQL = String.Format(SQLQuery, "CONTACT")})
