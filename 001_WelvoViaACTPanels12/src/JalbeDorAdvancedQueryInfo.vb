@@ -76,9 +76,9 @@ Public Class JalbeDorAdvancedQueryInfo
 		' Platinum badges and anyone with a renewal, application, Membership Dues or Company
 		' Replacement payment strictly between StartDate and EndDate. Both bounds are
 		' exclusive: with a range of 1 Jan to 31 Dec, a payment dated 31 Dec does not exclude
-		' the contact. The dates go into the SQL as text from Date.ToString in the current
-		' culture.
-		Dim sqlCreateYear As String = String.Format("SELECT CONTACT.CONTACTID, CONTACT.* FROM CONTACT WHERE CONTACT.UEStatus = 'Active' AND DATEPART(m, CONTACT.[Join Date]) = {0} AND NOT CONTACT.[Badge Color] = 'Gold' AND NOT CONTACT.[Badge Color] = 'Platinum' AND NOT CONTACT.CONTACTID IN (SELECT CONTACT.CONTACTID FROM CONTACT INNER JOIN CONTACT_TRANSACTIONS ON CONTACT.CONTACTID = CONTACT_TRANSACTIONS.CONTACTID INNER JOIN Transactions ON CONTACT_TRANSACTIONS.TransactionsID = Transactions.TransactionsID WHERE Transactions.[Date Paid] > '{1}' AND Transactions.[Date Paid] < '{2}' AND (Transactions.Type LIKE '%renewal%' OR Transactions.Type = 'Membership Dues' OR Transactions.Type = 'Company Replacement' OR Transactions.Type LIKE '%application%'))", JoinDateMonth, StartDate.ToString, EndDate.ToString, Date.Now.Year)
+		' the contact. The dates go into the SQL as text in the invariant yyyyMMdd HH:mm:ss
+		' form.
+		Dim sqlCreateYear As String = String.Format("SELECT CONTACT.CONTACTID, CONTACT.* FROM CONTACT WHERE CONTACT.UEStatus = 'Active' AND DATEPART(m, CONTACT.[Join Date]) = {0} AND NOT ISNULL(CONTACT.[Badge Color], '') = 'Gold' AND NOT ISNULL(CONTACT.[Badge Color], '') = 'Platinum' AND NOT CONTACT.CONTACTID IN (SELECT CONTACT.CONTACTID FROM CONTACT INNER JOIN CONTACT_TRANSACTIONS ON CONTACT.CONTACTID = CONTACT_TRANSACTIONS.CONTACTID INNER JOIN Transactions ON CONTACT_TRANSACTIONS.TransactionsID = Transactions.TransactionsID WHERE Transactions.[Date Paid] > '{1}' AND Transactions.[Date Paid] < '{2}' AND (Transactions.Type LIKE '%renewal%' OR Transactions.Type = 'Membership Dues' OR Transactions.Type = 'Company Replacement' OR Transactions.Type LIKE '%application%'))", JoinDateMonth, StartDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), EndDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), Date.Now.Year)
 
 		Globals.QueryEngine.BaseQueries.Add(New ACT.WelvoVia.QueryFramework.BaseQuery With {.Name = "Membership Renewals", .Description = "", .ReturnEntity = Me.BaseTable, .ReturnSQL = "", .QuerySQL = sqlCreateYear})
 	End Sub

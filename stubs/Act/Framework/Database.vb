@@ -117,14 +117,14 @@ Namespace Act.Framework.Database
             dt.AcceptChanges()
         End Sub
 
-        Private Shared ReadOnly DateFormats As String() = {"M/d/yyyy", "M/d/yyyy h:mm:ss tt", "M/d/yyyy H:mm:ss", "M/d/yyyy h:mm tt", "M/d/yyyy H:mm", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-dd HH:mm:ss.fff"}
+        Private Shared ReadOnly DateFormats As String() = {"M/d/yyyy", "M/d/yyyy h:mm:ss tt", "M/d/yyyy H:mm:ss", "M/d/yyyy h:mm tt", "M/d/yyyy H:mm", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-dd HH:mm:ss.fff", "yyyyMMdd HH:mm:ss"}
         Private Shared ReadOnly DateParts As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
             {"d", "%d"}, {"dd", "%d"}, {"day", "%d"}, {"m", "%m"}, {"mm", "%m"}, {"month", "%m"}, {"yy", "%Y"}, {"yyyy", "%Y"}, {"year", "%Y"},
             {"hh", "%H"}, {"hour", "%H"}, {"mi", "%M"}, {"n", "%M"}, {"minute", "%M"}, {"s", "%S"}, {"ss", "%S"}, {"second", "%S"},
             {"dy", "%j"}, {"dayofyear", "%j"}, {"wk", "%W"}, {"ww", "%W"}, {"week", "%W"}}
 
         ''' <summary>Turns the T-SQL forms the project sends into SQLite: [brackets], DATEPART, GETUTCDATE() +/- days, ISNULL,
-        ''' N'' literals, dbo., the " ASD " function-column marker, unquoted GROUP as a table name, and M/d/yyyy date literals.</summary>
+        ''' N'' literals, dbo., the " ASD " function-column marker, unquoted GROUP as a table name, and M/d/yyyy or yyyyMMdd date literals.</summary>
         Public Shared Function TranslateSql(sql As String) As String
             Dim lits As New List(Of String)
             Dim sb As New StringBuilder()
@@ -173,7 +173,7 @@ Namespace Act.Framework.Database
             If lit.Length < 3 Then Return lit
             Dim inner = lit.Substring(1, lit.Length - 2).Trim()
             Dim d As DateTime
-            If inner.Length >= 8 AndAlso Char.IsDigit(inner(0)) AndAlso (inner.Contains("/") OrElse inner.Contains("T")) AndAlso
+            If inner.Length >= 8 AndAlso Char.IsDigit(inner(0)) AndAlso (inner.Contains("/") OrElse inner.Contains("T") OrElse inner.Contains(":")) AndAlso
                DateTime.TryParseExact(inner, DateFormats, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, d) Then
                 Return "'" & d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
             End If
