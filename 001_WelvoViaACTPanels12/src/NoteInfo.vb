@@ -180,9 +180,9 @@ Public Class NoteInfo
                 End If
 
             Catch ex As OutOfMemoryException
-                ' After an out-of-memory error only a log entry is written. Execution falls
-                ' through, so Nothing is returned.
-                Logging.WriteToLog("There was too much data for ACT! to return.  Please refine your filters to show less data", Logging.DiagnosticLevel.CriticalError, ex)
+                ' After an out-of-memory error a log entry is written and the user is told.
+                ' Execution falls through, so Nothing is returned.
+                Logging.WriteToLog("There was too much data for ACT! to return.  Please refine your filters to show less data", Logging.DiagnosticLevel.CriticalError, ex, True)
             End Try
 
             onRetrieveDataComplete(Me, New System.EventArgs)
