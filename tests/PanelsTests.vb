@@ -383,5 +383,13 @@ Public Class PanelsTests
         Assert.Equal(Serialize(c), Serialize(back.Component))
         Assert.Equal(New String() {"Close"}, CType(back.Component, OpportunityInfo).Stages)
         Assert.Equal(saved, names(CType(back.DisplayStyle, WelvoVia.UltraList)))
+
+        ' A process chosen without stages is written as an empty Process element, and it reads back.
+        c.Stages = New String() {}
+        Dim reread As OpportunityInfo = Fx.NewComponent(Of OpportunityInfo)()
+        Using reader As XmlReader = XmlReader.Create(New StringReader(Serialize(c)))
+            Assert.True(Threading.Tasks.Task.Run(Sub() reread.Deserialize(reader)).Wait(10000))
+        End Using
+        Assert.Equal("Standard Sales", reread.Process)
     End Sub
 End Class

@@ -551,11 +551,11 @@ Public Class OpportunityInfo
 				Try
 					opportunitiesByContact = ACTApp.Opportunities.GetOpportunities(Nothing, FilterCriteria)
                 Catch ex As InvalidOperationException
-                    ' A "Collection was modified" error runs this getter again from the top. Any
+                    ' A "Collection was modified" error runs the query once more. Any
                     ' other InvalidOperationException, and any SqlException, leaves the result
                     ' Nothing.
                     If ex.Message.Contains("Collection was modified") Then
-                        Return Components
+                        opportunitiesByContact = ACTApp.Opportunities.GetOpportunities(Nothing, FilterCriteria)
                     End If
                 Catch ex As System.Data.SqlClient.SqlException
 					ShowTimeoutError(ex, "OpportunityInfo - No Group")
@@ -620,11 +620,13 @@ Public Class OpportunityInfo
                     Stages = New ArrayList
                     ' Collects Stage names until the Process end tag. A Process with no Stages
                     ' element gives an empty stage array.
-                    Do
-                        reader.Read()
-                        InnerElementName = reader.LocalName
-                        If InnerElementName = "Stage" Then Stages.Add(reader.Item("Name"))
-                    Loop While Not (reader.NodeType = XmlNodeType.EndElement AndAlso reader.LocalName = "Process")
+                    If Not reader.IsEmptyElement Then
+                        Do
+                            reader.Read()
+                            InnerElementName = reader.LocalName
+                            If InnerElementName = "Stage" Then Stages.Add(reader.Item("Name"))
+                        Loop While Not (reader.NodeType = XmlNodeType.EndElement AndAlso reader.LocalName = "Process")
+                    End If
                     Me.Stages = CType(Stages.ToArray(GetType(String)), String())
                 End If
             End If
