@@ -79,7 +79,7 @@ Public Class ProductAdvancedQuery
                                                                 .QueryEntities = New String() {"PRODUCT_SERVICE", "OPPORTUNITY", "COMPANY"}})
 
         ' GROUP is quoted in the join because it is a reserved SQL word.
-        NewQuerySQL = String.Format("SELECT OPPORTUNITY.OPPORTUNITYID, PRODUCT_SERVICE.*, OPPORTUNITY.*, GROUP.* FROM PRODUCT_SERVICE INNER JOIN OPPORTUNITY_PRODUCTSERVICE ON PRODUCT_SERVICE.PRODUCTSERVICEID = OPPORTUNITY_PRODUCTSERVICE.PRODUCTSERVICEID INNER JOIN OPPORTUNITY ON OPPORTUNITY_PRODUCTSERVICE.OPPORTUNITYID = OPPORTUNITY.OPPORTUNITYID LEFT OUTER JOIN GROUP_OPPORTUNITY ON OPPORTUNITY.OPPORTUNITYID = GROUP_OPPORTUNITY.OPPORTUNITYID INNER JOIN ""GROUP"" ON ""GROUP"".GROUPID = GROUP_OPPORTUNITY.GROUPID", Me.BaseTable)
+        NewQuerySQL = String.Format("SELECT OPPORTUNITY.OPPORTUNITYID, PRODUCT_SERVICE.*, OPPORTUNITY.*, ""GROUP"".* FROM PRODUCT_SERVICE INNER JOIN OPPORTUNITY_PRODUCTSERVICE ON PRODUCT_SERVICE.PRODUCTSERVICEID = OPPORTUNITY_PRODUCTSERVICE.PRODUCTSERVICEID INNER JOIN OPPORTUNITY ON OPPORTUNITY_PRODUCTSERVICE.OPPORTUNITYID = OPPORTUNITY.OPPORTUNITYID LEFT OUTER JOIN GROUP_OPPORTUNITY ON OPPORTUNITY.OPPORTUNITYID = GROUP_OPPORTUNITY.OPPORTUNITYID INNER JOIN ""GROUP"" ON ""GROUP"".GROUPID = GROUP_OPPORTUNITY.GROUPID", Me.BaseTable)
         NewQueryDescription = String.Format("Returns a list of {0}.  The {0} will be automatically filtered to show only {0} that are linked to opportunities which have a group associated with it that meets the criteria that you specify below.  If more than one group is linked to an opportunity, the opportunity and product info will be listed more than once.", BaseTableDisplayName)
         Globals.QueryEngine.BaseQueries.Add(New BaseQuery With {.Name = BaseTableDisplayName & " linked to Groups",
                                                                 .Description = NewQueryDescription,
@@ -110,16 +110,17 @@ Public Class ProductAdvancedQuery
     Public Overrides ReadOnly Property GraphShortFieldList() As System.Collections.ICollection
         Get
             Dim ShortFieldList As New ArrayList
-            ' Field display names are resolved against the product base table. These are the
-            ' fields offered for graphing.
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Actual Close Date"))
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Competitor"))
+            ' Field display names are resolved against the opportunity table, except Create Date and
+            ' Record Manager, which the product base table holds. These are the fields offered for
+            ' graphing.
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Actual Close Date"))
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Competitor"))
             ShortFieldList.Add(Me.GetField(Me.BaseTable, "Create Date"))
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Estimated Close Date"))
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Estimated Close Date"))
             ShortFieldList.Add(Me.GetField(Me.BaseTable, "Record Manager"))
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Process"))
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Stage"))
-            ShortFieldList.Add(Me.GetField(Me.BaseTable, "Status"))
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Process"))
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Stage"))
+            ShortFieldList.Add(Me.GetField("OPPORTUNITY", "Status"))
             Return ShortFieldList
         End Get
     End Property
@@ -129,11 +130,11 @@ Public Class ProductAdvancedQuery
             Dim sf As New ArrayList
             ' Every default column starts 100 wide. The CONTACT columns rely on the contact
             ' table being part of the chosen query.
-            sf.Add(New ListColumn(Me.GetField(Me.BaseTable, "Estimated Close Date"), 100))
+            sf.Add(New ListColumn(Me.GetField("OPPORTUNITY", "Estimated Close Date"), 100))
             sf.Add(New ListColumn(Me.GetField("CONTACT", "Company"), 100))
             sf.Add(New ListColumn(Me.GetField("CONTACT", "Contact"), 100))
-            sf.Add(New ListColumn(Me.GetField(Me.BaseTable, "Stage"), 100))
-            sf.Add(New ListColumn(Me.GetField(Me.BaseTable, "Total"), 100))
+            sf.Add(New ListColumn(Me.GetField("OPPORTUNITY", "Stage"), 100))
+            sf.Add(New ListColumn(Me.GetField("OPPORTUNITY", "Total"), 100))
             sf.Add(New ListColumn(Me.GetField("CONTACT", "ID/Status"), 100))
             sf.Add(New ListColumn(Me.GetField(Me.BaseTable, "Record Manager"), 100))
             Return sf
@@ -182,7 +183,8 @@ Public Class ProductAdvancedQuery
                 For Each st As Act.Framework.Opportunities.Stage In p.Stages
                     If st.Name.ToUpper = First.ToString().ToUpper Then
                         FirstStageNum = st.Number
-                    ElseIf st.Name.ToUpper = Second.ToString().ToUpper Then
+                    End If
+                    If st.Name.ToUpper = Second.ToString().ToUpper Then
                         SecondStageNum = st.Number
                     End If
                     ' Stops scanning once both numbers are found. The outer loop repeats the
