@@ -350,7 +350,7 @@ Public Class UltraACTAQKPI
                     ' _SortOrder keeps -1 until a value is restored, so anything other than
                     ' Descending sorts ascending.
                     gridColumn.Band.SortedColumns.Add(gridColumn.Key, _SortOrder = SortIndicator.Descending, False)
-                    gridColumn.SortComparer = New PropertyComparer(CType(gridColumn.PropertyDescriptor, Field), CType(_SortOrder = SortIndicator.Descending, System.ComponentModel.ListSortDirection))
+                    gridColumn.SortComparer = New PropertyComparer(CType(gridColumn.PropertyDescriptor, Field), If(_SortOrder = SortIndicator.Descending, System.ComponentModel.ListSortDirection.Descending, System.ComponentModel.ListSortDirection.Ascending))
                 End If
             Next
             SetGridColumns()
@@ -405,10 +405,10 @@ Public Class UltraACTAQKPI
             ' column.
             If NumKPIFields = 1 Then
                 nField2Value = FunctionType
-                nField2AxisValue = CDec(GetValue(row, 1))
+                nField2AxisValue = If(row.IsNull(1), 0D, CDec(GetValue(row, 1)))
             Else
                 nField2Value = GetValue(row, 1)
-                nField2AxisValue = CDec(GetValue(row, 2))
+                nField2AxisValue = If(row.IsNull(2), 0D, CDec(GetValue(row, 2)))
             End If
 
             ' DataColumnCollection.Contains ignores case, so Field2 values that differ only in

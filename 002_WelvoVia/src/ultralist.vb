@@ -979,7 +979,7 @@ Public Class UltraList
                 ' The saved sort is applied only to the column whose index matches _SortColumn,
                 ' descending when _SortOrder is Descending.
                 col.Band.SortedColumns.Add(col.Key, _SortOrder = UltraWinGrid.SortIndicator.Descending, False)
-                col.SortComparer = New PropertyComparer(damnfield, CType(_SortOrder = UltraWinGrid.SortIndicator.Descending, System.ComponentModel.ListSortDirection))
+                col.SortComparer = New PropertyComparer(damnfield, If(_SortOrder = UltraWinGrid.SortIndicator.Descending, System.ComponentModel.ListSortDirection.Descending, System.ComponentModel.ListSortDirection.Ascending))
             End If
         Next col
 
