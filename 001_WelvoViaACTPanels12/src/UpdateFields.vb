@@ -243,9 +243,11 @@ Public Class UpdateFields
                     If grpCharacter.Visible Then
                         'Character field
                         If GetObjectType() = Globals.ComponentTypes.Opportunity AndAlso GetSelectedField.DisplayName = "Status" Then
-                            ' With nothing selected, SelectedIndex is -1 and that value is
+                            ' With nothing selected, SelectedIndex is -1 and no value is
                             ' written.
-                            CType(Obj, Act.Framework.Opportunities.Opportunity).Status = txtCharText.SelectedIndex
+                            If txtCharText.SelectedIndex >= 0 Then
+                                CType(Obj, Act.Framework.Opportunities.Opportunity).Status = txtCharText.SelectedIndex
+                            End If
                         ElseIf GetObjectType() = Globals.ComponentTypes.Opportunity AndAlso (GetSelectedField.Name = "Stage" OrElse GetSelectedField.Name = "VWT_OPPORTUNITY_STAGE_PROCESS.STAGE") Then
                             ' This branch updates the opportunity at once, and it is updated again
                             ' after the group checks.
@@ -272,8 +274,10 @@ Public Class UpdateFields
                                 val = CStr(GetSelectedField.GetValue(Obj))
                                 ' Removes every occurrence, matching case exactly. For example,
                                 ' removing "a" from "Banana" leaves "Bnn".
-                                val = val.Replace(txtCharText.Text, "")
-                                GetSelectedField.SetValue(Obj, val)
+                                If Not String.IsNullOrEmpty(val) AndAlso txtCharText.Text <> "" Then
+                                    val = val.Replace(txtCharText.Text, "")
+                                    GetSelectedField.SetValue(Obj, val)
+                                End If
                             End If
                         End If
                     ElseIf grpDate.Visible Then
@@ -349,8 +353,10 @@ Public Class UpdateFields
                                 If strFieldName = "Record Manager" Then
                                     ' Assigned by user ID, then saved here and again after the
                                     ' group checks.
-                                    CType(Obj, Act.Framework.Histories.History).ManageUserID = CType(lstUsers.SelectedItem, Act.Framework.Users.User).ID()
-                                    CType(Obj, Act.Framework.Histories.History).Update()
+                                    If Not lstUsers.SelectedItem Is Nothing Then
+                                        CType(Obj, Act.Framework.Histories.History).ManageUserID = CType(lstUsers.SelectedItem, Act.Framework.Users.User).ID()
+                                        CType(Obj, Act.Framework.Histories.History).Update()
+                                    End If
                                 End If
                         End Select
                     End If
