@@ -31,11 +31,13 @@ Public Class BindingListView(Of T)
         ' The flag is set while FillList runs, so re-adding items for a filter or a restore does
         ' not add them to the full copy a second time.
         If filtering = False Then _
-            m_lstOrginal.Insert(index, item)
+            m_lstOrginal.Insert(If(m_bIsFiltered OrElse m_bIsSorted, m_lstOrginal.Count, index), item)
     End Sub
 
     Protected Overrides Sub RemoveItem(ByVal index As Integer)
+        Dim removed As T = Items(index)
         MyBase.RemoveItem(index)
+        If filtering = False Then m_lstOrginal.Remove(removed)
     End Sub
 
     Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As T)
@@ -130,6 +132,7 @@ Public Class BindingListView(Of T)
     Public Sub RemoveFilter() Implements System.ComponentModel.IBindingListView.RemoveFilter
         m_bIsFiltered = False
         FillList(m_lstOrginal)
+        If m_bIsSorted Then ApplySortCore(m_SortProperty, m_SortDirection)
     End Sub
 
     Public ReadOnly Property SortDescriptions() As System.ComponentModel.ListSortDescriptionCollection Implements System.ComponentModel.IBindingListView.SortDescriptions
@@ -174,6 +177,7 @@ Public Class BindingListView(Of T)
     Private Sub DoFilter()
         ' The filter runs over the currently visible items, not the full copy, so a second filter
         ' narrows the result of the first.
+        m_bIsFiltered = True
         FillList(DirectCast(Items, List(Of T)).FindAll(AddressOf FindFilter))
 
     End Sub
