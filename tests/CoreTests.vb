@@ -276,6 +276,13 @@ Public Class CoreTests
         Assert.Equal(FileName, d2.FileName)
         Assert.False(d2.HasChanges())
         d2.FindForm.Close()
+
+        ' A file that does not load leaves no file name, so the next Save asks for one.
+        Globals.Args("StartupDash") = Path.Combine(Temp, "Broken.tld")
+        File.WriteAllText(Globals.Args("StartupDash"), File.ReadAllText(FileName).Substring(0, 200))
+        Dim d3 As Dashboard = ShowDashboard()
+        Assert.Equal("", d3.FileName)
+        d3.FindForm.Close()
     End Sub
 
     <Fact>

@@ -75,10 +75,13 @@ Public Class Dashboard
                 Logging.WriteToLog("", Logging.DiagnosticLevel.ErrorLog, ex)
 
 
-                AlertsWriteToLog("WelvoVia Dash encountered an error.  Full details are stored in " & Globals.AppDataFolder & ".  The error is " & ex.ToString, EventLogEntryType.Error)
+                Try
+                    AlertsWriteToLog("WelvoVia Dash encountered an error.  Full details are stored in " & Globals.AppDataFolder & ".  The error is " & ex.ToString, EventLogEntryType.Error)
+                Finally
 
 
-                Application.Exit()
+                    Application.Exit()
+                End Try
             End Try
 
         Catch ex As Exception
@@ -300,7 +303,9 @@ Public Class Dashboard
                 FileGNB.Height = 19
                 ' The width is the measured text width plus 12 for padding and rounded corners.
                 ' Text measuring 40 pixels gives a 52-pixel button.
-                FileGNB.Width = CInt(Me.CreateGraphics.MeasureString(Path.GetFileNameWithoutExtension(File), New Font("Microsoft Sans Serif", 7.5, FontStyle.Regular, GraphicsUnit.Point, Byte.MinValue)).Width + 12)
+                Using g As Graphics = Me.CreateGraphics, MeasureFont As New Font("Microsoft Sans Serif", 7.5, FontStyle.Regular, GraphicsUnit.Point, Byte.MinValue)
+                    FileGNB.Width = CInt(g.MeasureString(Path.GetFileNameWithoutExtension(File), MeasureFont).Width + 12)
+                End Using
 
                 FileGNB.StayActiveAfterClick = False
                 FileGNB.Margin = New System.Windows.Forms.Padding(2)
@@ -1002,7 +1007,7 @@ Public Class Dashboard
     Private Sub btnAlerts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAlerts.Click
 
         If Globals.IsAlertsInstalled Then
-            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\DalviVel\\WelvoViaAlerts\\", True)
+            Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\DalviVel\\WelvoViaAlerts\\", False)
             If RegistryKey IsNot Nothing Then
                 Dim Path As String = RegistryKey.GetValue("InstallPath")
                 If IO.Directory.Exists(Path) Then
@@ -1015,6 +1020,7 @@ Public Class Dashboard
                 Else
                     MsgBox("The WelvoVia Alerts installation appears to be corrupted.  Please uninstall and reinstall WelvoVia Alerts.", MsgBoxStyle.Critical)
                 End If
+                RegistryKey.Close()
             Else
                 MsgBox("The Alerts application cannot be located.  Make sure that WelvoVia Alerts is correctly installed and try again", MsgBoxStyle.Critical)
             End If
@@ -1081,8 +1087,12 @@ Public Class Dashboard
                         x.Close()
 
                         Deserialize(FileContents)
-                        LastOpenedDash = OpenFileDialog.FileName
-                        Filename = OpenFileDialog.FileName
+                        If OriginalXML = FileContents Then
+                            LastOpenedDash = OpenFileDialog.FileName
+                            Filename = OpenFileDialog.FileName
+                        Else
+                            _FileName = ""
+                        End If
                     Else
                         'MSG: File: Does not exist
                     End If
@@ -1095,9 +1105,15 @@ Public Class Dashboard
                 x.Close()
 
                 Deserialize(FileContents)
-                LastOpenedDash = Filename
+                If OriginalXML = FileContents Then
+                    LastOpenedDash = Filename
+                Else
+                    Filename = ""
+                    _FileName = ""
+                End If
             Else
                 'MSG: File: Does not exist
+                Exit Sub
             End If
         End If
 
@@ -1145,12 +1161,13 @@ Public Class Dashboard
                     Try
                         Filename = SaveFileDialog.FileName
                         Dim SaveString As String = Serialize()
+                        Using x As New System.IO.StreamWriter(SaveFileDialog.FileName)
+                            x.Write(SaveString)
+                            x.Flush()
+                            x.Close()
+                        End Using
                         ' The baseline for HasChanges is set to exactly the text being written.
                         OriginalXML = SaveString 'We have saved it, so reset the system.
-                        Dim x As New System.IO.StreamWriter(SaveFileDialog.FileName)
-                        x.Write(SaveString)
-                        x.Flush()
-                        x.Close()
                     Catch ex As Exception
                         WelvoVia.ErrorController.HandleError(ex, "Could not save file")
                     End Try
@@ -1158,12 +1175,13 @@ Public Class Dashboard
             End Select
         Else
             Dim SaveString As String = Serialize()
-            OriginalXML = SaveString 'We have saved it, so reset the system.
             ' Errors on this path are not caught here; they reach the caller.
-            Dim x As New System.IO.StreamWriter(Filename)
-            x.Write(SaveString)
-            x.Flush()
-            x.Close()
+            Using x As New System.IO.StreamWriter(Filename)
+                x.Write(SaveString)
+                x.Flush()
+                x.Close()
+            End Using
+            OriginalXML = SaveString 'We have saved it, so reset the system.
         End If
         ' LoadSaveList highlights the previous FileName, so the highlight is redone after
         ' _FileName is updated. Setting LastOpenedDash also rewrites the global settings file.
@@ -1244,7 +1262,7 @@ Public Class Dashboard
                 Else
                     If Globals.Args("OutputToExcel") Then
                         Try
-                            Logging.WriteToLog("Printing to Excel: " & Globals.Args.ContainsKey("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
+                            Logging.WriteToLog("Printing to Excel: " & Globals.Args("OutputFile"), Logging.DiagnosticLevel.InfoLog, Nothing)
                             System.Windows.Forms.Application.DoEvents()
 
                             Me.PrintProvider = New ExcelPrintProvider(Me.DashboardGrid)
