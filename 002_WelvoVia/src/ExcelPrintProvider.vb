@@ -122,6 +122,8 @@ Public Class ExcelPrintProvider : Inherits WelvoVia.PrintProvider
 					GC.Collect()
 					GC.WaitForPendingFinalizers()
 
+					Return True
+
 				Catch ex As System.Exception
 					Logging.WriteToLog("There was an error printing to Excel.", Logging.DiagnosticLevel.ErrorLog, ex)
 				End Try
@@ -129,6 +131,8 @@ Public Class ExcelPrintProvider : Inherits WelvoVia.PrintProvider
 			End If
 
 		End If
+
+		Return False
 
 	End Function
 
