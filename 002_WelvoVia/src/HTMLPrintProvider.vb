@@ -111,6 +111,9 @@ Public Class HTMLPrintProvider
                     Dim OutputStream As New StreamWriter(Filename)
                     OutputStream.Write(Output.HTML)
                     OutputStream.Close()
+                    For Each item In Output.Images
+                        item.Dispose()
+                    Next
                 Else
 
 
@@ -127,6 +130,7 @@ Public Class HTMLPrintProvider
                     Dim WebImage As New WebImage
                     Dim Stream As New MemoryStream()
                     item.Save(Stream, ImageFormat.Png)
+                    item.Dispose()
 
                     ' Save leaves the stream at its end; without rewinding, Read would return no
                     ' bytes.
@@ -180,6 +184,7 @@ Public Class HTMLPrintProvider
                     Case ReturnStatus.Success
                         ' Me. is needed because the local Guid named Id hides the property.
                         Me.Id = Report.Id
+                        Return True
                     End Select
 
 
