@@ -46,6 +46,7 @@ Public Class InfragisticsPDFPrintProvider
             End If
 
             OnComplete(Me, New System.EventArgs)
+            Return True
 
         End If
     End Function
