@@ -40,7 +40,9 @@ Public Class InfragisticsPrintManager
         _pages = _report.Generate()
         _index = 0
         
-        ' Each call adds another pair of handlers to the same PrintDocument.
+        ' Each call detaches the pair added by an earlier call, then adds it to the same PrintDocument.
+        RemoveHandler _pd.QueryPageSettings, AddressOf QueryPageSettings
+        RemoveHandler _pd.PrintPage, AddressOf PrintPage
         AddHandler _pd.QueryPageSettings, New QueryPageSettingsEventHandler(AddressOf QueryPageSettings)
         AddHandler _pd.PrintPage, New PrintPageEventHandler(AddressOf PrintPage)
         ' The paper list comes from whatever printer the document holds at this moment. Callers
@@ -190,6 +192,7 @@ Public Class InfragisticsPrintManager
             ev.HasMorePages = True
         Else
             ev.HasMorePages = False
+            _index = 0
         End If
     End Sub
 
@@ -326,11 +329,12 @@ Public Class InfragisticsPrintManager
                         ElseIf ThisPanel.DisplayStyle.Name = "UltraACTAQKPI" Then
                             _excelExporter.Export(DirectCast(ThisPanel.DisplayStyle, UltraAQKPI).List, reportSection)
                         End If
-                        Cursor.Current = Windows.Forms.Cursors.Default
                     Catch ex As Exception
                         ' A failed export is only logged, and the panel still gets its header and
                         ' footer.
                         Logging.WriteToLog("There was a problem printing the list (" & ThisPanel.Name & ").", Logging.DiagnosticLevel.ErrorLog, ex)
+                    Finally
+                        Cursor.Current = Windows.Forms.Cursors.Default
                     End Try
                     ' Handlers are detached and the exporter disposed for every grid panel,
                     ' whether or not the export succeeded.
