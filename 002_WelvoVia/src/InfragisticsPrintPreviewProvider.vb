@@ -28,6 +28,7 @@ Public Class InfragisticsPrintPreviewProvider
             dpm.PrintDocument.DefaultPageSettings.Landscape = PrintOptions.IsLandscape
             ppd.Document = dpm.PrintDocument
             ppd.ShowDialog()
+            ppd.Dispose()
 
             OnComplete(Me, New System.EventArgs)
 
