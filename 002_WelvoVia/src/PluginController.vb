@@ -161,11 +161,18 @@ Public Class PluginController
                     Logging.WriteToLog("Found a Panels dll file " & files(i), Logging.DiagnosticLevel.InfoLog)
                     ass = Assembly.LoadFrom(files(i))
                     Dim types As Type() = Nothing
-                    ' If GetTypes throws a ReflectionTypeLoadException, types stays Nothing and
-                    ' the whole assembly is skipped.
+                    ' If GetTypes throws a ReflectionTypeLoadException, the loader errors are
+                    ' logged and the types that did load are still scanned.
                     Try
                         types = ass.GetTypes()
                     Catch ex As ReflectionTypeLoadException
+                        Logging.WriteToLog("Some types could not be loaded from " & files(i), Logging.DiagnosticLevel.ErrorLog, ex)
+                        If ex.LoaderExceptions IsNot Nothing Then
+                            For Each LE As Exception In ex.LoaderExceptions
+                                If LE IsNot Nothing Then Logging.WriteToLog("Some types could not be loaded from " & files(i), Logging.DiagnosticLevel.ErrorLog, LE)
+                            Next
+                        End If
+                        types = ex.Types
                         If ex.LoaderExceptions IsNot Nothing AndAlso ex.LoaderExceptions(0).Message.Contains("Could not load file or assembly 'Act.Framework") Then
                         End If
                     End Try
@@ -178,7 +185,7 @@ Public Class PluginController
                             ' Each type has its own Try, so one type that fails to load or
                             ' evaluate does not stop the rest of the assembly.
                             Try
-                                If type.IsPublic AndAlso (type.Attributes And TypeAttributes.Abstract) <> TypeAttributes.Abstract Then
+                                If type IsNot Nothing AndAlso type.IsPublic AndAlso (type.Attributes And TypeAttributes.Abstract) <> TypeAttributes.Abstract Then
                                     ' BasePanel subclasses at any depth are panels; every other
                                     ' type is checked only for the plugin interfaces.
                                     If IsOfTypeBaseControl(type) Then
@@ -199,6 +206,9 @@ Public Class PluginController
                                                             ' registered under a name keeps it.
                                                             PanelTypes.Add(type.InvokeMember("PanelName", BindingFlags.GetProperty, Nothing, Nothing, Nothing), type)
                                                         End If
+                                                    Else
+                                                        Logging.WriteToLog("Found valid panel - " & type.InvokeMember("PanelName", BindingFlags.GetProperty, Nothing, Nothing, Nothing), Logging.DiagnosticLevel.InfoLog)
+                                                        PanelTypes.Add(type.InvokeMember("PanelName", BindingFlags.GetProperty, Nothing, Nothing, Nothing), type)
                                                     End If
                                                 End If
                                             Else
