@@ -148,6 +148,8 @@ Public Class PDFPrintProvider
             MyBase.PrintDoc_PrintPage(sender, e)
             Try 'Add bitmap to pdf document
                 pageBitmap.Save(Path.GetTempPath & "\dashprint" & CurrentPage & ".bmp", Imaging.ImageFormat.Jpeg)
+                pageGraphics.Dispose()
+                pageBitmap.Dispose()
                 Application.DoEvents()
 
                 PDF.PDFPAGE_Size = PDFCreatorPilot3Lib.TxPDFPageSize.txPDFPSLetter
@@ -210,6 +212,8 @@ Public Class PrintPreviewPrintProvider
                 End If
             Catch ex As Exception
                 MsgBox(ex.ToString)
+            Finally
+                pDialog.Dispose()
             End Try
         End If
     End Function
