@@ -108,6 +108,7 @@ Partial Public Class PrintSetup
 
         LoadPrintOrder()
 
+        UpdatePanelTypeOptionsBoxes()
 
         ttOpenPDF.SetToolTip(Me.chkOpenPDF, "If this is checked, then the file will automatically open after it is created.")
     End Sub
@@ -255,13 +256,13 @@ Partial Public Class PrintSetup
     Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         If Me.optExcel.Checked = True Then
-            ' Assigning a new provider changes what PrintProvider returns, so the items below are
-            ' added to this new provider.
-            Me.DashboardGrid.ParentDashboard.PrintProvider = New CSVPrintProvider(Me.DashboardGrid)
             Dim savediag As New SaveFileDialog
             savediag.DefaultExt = "csv"
             savediag.Filter = "*.csv|*.csv"
             If savediag.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                ' Assigning a new provider changes what PrintProvider returns, so the items below are
+                ' added to this new provider.
+                Me.DashboardGrid.ParentDashboard.PrintProvider = New CSVPrintProvider(Me.DashboardGrid)
                 CType(Me.DashboardGrid.ParentDashboard.PrintProvider, CSVPrintProvider).Filename = savediag.FileName
             Else
                 Return
@@ -453,9 +454,10 @@ Partial Public Class PrintSetup
     End Sub
 
     Private Sub btnHTMLSelectOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHTMLSelectOptions.Click
-        Dim Dlg As New WelvoVia.HTMLPrintOptions(Me.PrintProvider.PrintOptions)
+        Using Dlg As New WelvoVia.HTMLPrintOptions(Me.PrintProvider.PrintOptions)
 
-        Dlg.ShowDialog(Me)
+            Dlg.ShowDialog(Me)
+        End Using
     End Sub
 
 End Class
