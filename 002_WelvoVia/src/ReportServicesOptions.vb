@@ -109,6 +109,10 @@ Public Class ReportServicesOptions
 
 
     Private Sub RU_GetCategoriesByAccountIdAsync(ByVal sender As Object, ByVal e As ReportService.GetCategoriesByAccountIdCompletedEventArgs)
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
+            SetStatus("Unable to get categories")
+            Exit Sub
+        End If
         Dim s = e.Result
         cboCategory.DataSource = s
 
@@ -139,6 +143,7 @@ Public Class ReportServicesOptions
             Exit Sub
         End If
 
+        RemoveHandler PrintProvider.StatusUpdate, AddressOf Me.PrintProvider_StatusUpdate
         AddHandler PrintProvider.StatusUpdate, AddressOf Me.PrintProvider_StatusUpdate
         PrintProvider.AccountId = AccountId
         PrintProvider.UserId = UserId
