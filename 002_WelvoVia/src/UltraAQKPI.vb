@@ -161,14 +161,14 @@ Public Class UltraAQKPI
                     ' Only currency patterns 0 to 3 are handled (symbol before or after, with or
                     ' without a space). For any other pattern the column keeps no explicit format.
                     If numberFormat.CurrencyPositivePattern = 0 Then
-                        column.Format = numberFormat.CurrencySymbol & "#,###.".PadRight(6 + columnField.PrecisionRight, "0"c)
+                        column.Format = numberFormat.CurrencySymbol & "#,##0.".PadRight(6 + columnField.PrecisionRight, "0"c)
                     ElseIf numberFormat.CurrencyPositivePattern = 1 Then
                         ' "#,##0." is 6 characters, so padding to 6 + PrecisionRight adds one zero
                         ' per decimal place. For example, 2 decimals gives "#,##0.00" followed by
                         ' the symbol.
                         column.Format = "#,##0.".PadRight(6 + columnField.PrecisionRight, "0"c) & numberFormat.CurrencySymbol
                     ElseIf numberFormat.CurrencyPositivePattern = 2 Then
-                        column.Format = numberFormat.CurrencySymbol & " #,##0.".PadRight(6 + columnField.PrecisionRight, "0"c)
+                        column.Format = numberFormat.CurrencySymbol & " #,##0.".PadRight(7 + columnField.PrecisionRight, "0"c)
                     ElseIf numberFormat.CurrencyPositivePattern = 3 Then
                         column.Format = "#,##0.".PadRight(6 + columnField.PrecisionRight, "0"c) & " " & numberFormat.CurrencySymbol
                     End If

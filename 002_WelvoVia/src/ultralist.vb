@@ -899,11 +899,11 @@ Public Class UltraList
                     ' space-symbol after. With PrecisionRight 2, pattern 1 gives "#,##0.00"
                     ' followed by the symbol. Any other pattern leaves Format unset.
                     If nfi.CurrencyPositivePattern = 0 Then
-                        col.Format = nfi.CurrencySymbol & "#,###.".PadRight(6 + damnfield.PrecisionRight, CChar("0"))
+                        col.Format = nfi.CurrencySymbol & "#,##0.".PadRight(6 + damnfield.PrecisionRight, CChar("0"))
                     ElseIf nfi.CurrencyPositivePattern = 1 Then
                         col.Format = "#,##0.".PadRight(6 + damnfield.PrecisionRight, CChar("0")) & nfi.CurrencySymbol
                     ElseIf nfi.CurrencyPositivePattern = 2 Then
-                        col.Format = nfi.CurrencySymbol & " #,##0.".PadRight(6 + damnfield.PrecisionRight, CChar("0"))
+                        col.Format = nfi.CurrencySymbol & " #,##0.".PadRight(7 + damnfield.PrecisionRight, CChar("0"))
                     ElseIf nfi.CurrencyPositivePattern = 3 Then
                         col.Format = "#,##0.".PadRight(6 + damnfield.PrecisionRight, CChar("0")) & " " & nfi.CurrencySymbol
                     End If
