@@ -381,15 +381,20 @@ Public Class QueryEngine
 
     End Function
 
+    Private Shared _QueryItemsOnlySerializer As XmlSerializer
+
     Private Function DeserializeQueryItemsOnly(ByVal XML As String) As QueryItemsList
         Dim StartQI As Integer = XML.IndexOf("<ArrayOfQueryItem ")
         If StartQI <> -1 Then
             Dim QIXML As String = XML.Substring(StartQI)
-            Dim Serializer As XmlSerializer = _
-                New XmlSerializer(GetType(QueryItemsList), _
-                                  New Type() {GetType(QueryItem), _
-                                              GetType(Table), _
-                                              GetType(Field)})
+            If _QueryItemsOnlySerializer Is Nothing Then
+                _QueryItemsOnlySerializer = _
+                    New XmlSerializer(GetType(QueryItemsList), _
+                                      New Type() {GetType(QueryItem), _
+                                                  GetType(Table), _
+                                                  GetType(Field)})
+            End If
+            Dim Serializer As XmlSerializer = _QueryItemsOnlySerializer
             Dim TR As StringReader = New StringReader(QIXML)
             Dim _QueryItems As QueryItemsList = _
                 DirectCast(Serializer.Deserialize(TR), QueryItemsList)
