@@ -41,6 +41,8 @@ Public Class QueryTools
                 '...no where exists in the SQL statement, so remove the FROM
                 locStart = SQL.LastIndexOf(" FROM ") + 5
                 SQL = SQL.Substring(locStart)
+                If SQL.Contains(" GROUP BY ") Then SQL = SQL.Substring(0, SQL.IndexOf(" GROUP BY "))
+                If SQL.Contains(" ORDER BY ") Then SQL = SQL.Substring(0, SQL.IndexOf(" ORDER BY "))
             End If
 
             SQL = Trim(SQL)
@@ -60,7 +62,7 @@ Public Class QueryTools
                         SQL = ""
                     End If
                     'clear out the remaining JOIN instructions
-                    sub1 = sub1.Replace(" LEFT ", " ").Replace(" RIGHT ", " ")
+                    sub1 = (sub1 & " ").Replace(" LEFT ", " ").Replace(" RIGHT ", " ")
                     sub1 = sub1.Replace(" OUTER", " ").Replace(" INNER", " ")
                     sub1 = Trim(sub1)
                     ' Everything from " ON " onward is the join condition, so only the table name
@@ -148,7 +150,7 @@ Public Class QueryTools
                 Next
             Next
         Catch ex As Exception
-
+            FailedValidation = True
         End Try
         Return Not FailedValidation
     End Function
@@ -384,9 +386,9 @@ Public Class QueryTools
     Public Shared Function AddSelectField(ByVal SQL As String, ByVal Field As String) As String
         Dim pos As String
 
-        pos = Trim(SQL.Substring(SQL.IndexOf("FROM")))
+        pos = CStr(SQL.IndexOf("FROM"))
 
-        Return String.Format("SELECT {0}, {1} {2}", SQL.Substring(0, CInt(pos)), Field, SQL.Substring(CInt(pos)))
+        Return String.Format("{0}, {1} {2}", Trim(SQL.Substring(0, CInt(pos))), Field, SQL.Substring(CInt(pos)))
     End Function
 
     Public Shared Function AddQueryItemFieldsToSelect(ByVal SQL As String, ByVal QueryItems As QueryItemsList) As String
