@@ -54,7 +54,7 @@ Public Sub New(ByVal ActFwk As Act.Framework.ActFramework)
         Me._OLEDB.ActFwk = ActFwk 'provides a connection to the ACT database
 
         'Tables (Entities)
-        Dim tblTables As DataTable = Me.OLEDB.GetData("SELECT ACT_TABLES.*, ACT_PRIMARY_KEYS.* FROM ACT_TABLES LEFT JOIN ACT_PRIMARY_KEYS ON ACT_TABLES.Provider_ViewName = ACT_PRIMARY_KEYS.Table_Name WHERE Ordinal Is Null Or Ordinal = 1 AND ACT_TABLES.IsDisplayed = 'True'")
+        Dim tblTables As DataTable = Me.OLEDB.GetData("SELECT ACT_TABLES.*, ACT_PRIMARY_KEYS.* FROM ACT_TABLES LEFT JOIN ACT_PRIMARY_KEYS ON ACT_TABLES.Provider_ViewName = ACT_PRIMARY_KEYS.Table_Name WHERE (Ordinal Is Null Or Ordinal = 1) AND ACT_TABLES.IsDisplayed = 'True'")
         Try
             ' A null result throws below, but an empty result just leaves Tables empty.
             If tblTables Is Nothing = False Then
