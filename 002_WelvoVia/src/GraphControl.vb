@@ -580,7 +580,6 @@ Ugly:
     Protected Overridable Sub InnerInnerDeserialize(ByVal reader As System.Xml.XmlReader)
 
     End Sub
-    'JBA-97
     Public Sub RefreshChart()
         Me.Chart1.RefreshChart()
     End Sub
