@@ -1,5 +1,5 @@
 ' Stands in for the report-upload SOAP server (web service "ReportUploaderSoap", namespace http://tempuri.org/) that
-' 002's ReportService.ReportUploader proxy calls. An HttpListener on 127.0.0.1 answers the proxy's SOAP 1.1 operations
+' WelvoVia's ReportService.ReportUploader proxy calls. An HttpListener on 127.0.0.1 answers the proxy's SOAP 1.1 operations
 ' (POST <any path>.asmx, e.g. /ReportService.asmx), keeps accounts, users and uploaded pages with their images on disk,
 ' and serves an uploaded page at GET /page/<id> (its images at .../ShowPicture.aspx?WebPageId=<id>&PictureID=<n>,
 ' the address the uploaded HTML names relative to the page).
