@@ -156,18 +156,20 @@ Public Class ACTDriver
 
         End If
 
+        RemoveHandler tmrNavBarButton.Tick, AddressOf AddNavBarItem
         RemoveMenuItem("View/TLRDashboard")
         RemoveToolbarItem("View/TLRDashboard")
         Try
             ' Find(...)(0) throws when the bar is absent, and the empty Catch lets logoff finish
             ' anyway.
             Dim uExpBar As UltraExplorerBar = DirectCast(Globals.ACTUI.Controls.Find("ultraExplorerBar1", True)(0), Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)
+            RemoveHandler uExpBar.GroupClick, AddressOf GroupClick
             ' The group is detached from its container before the container control is removed
             ' from the bar.
             barGroup.Container = Nothing
             uExpBar.Controls.Remove(CC)
             uExpBar.Groups.Remove(barGroup)
-            barGroup = Nothing
+            barGroup = New UltraExplorerBarGroup
             CC = Nothing
         Catch
         End Try

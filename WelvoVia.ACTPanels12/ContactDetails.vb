@@ -170,11 +170,12 @@ Public Class ContactDetails
 		If Not Contact Is Nothing AndAlso Not ACTViews.GetContactDetailsView(False) Is Nothing Then
 
             Try
-				' Pending edits are saved before another contact replaces them. A failed save does
-				' not stop the new contact from being shown.
+				' Pending edits are saved before another contact replaces them. When the save fails,
+				' the current contact stays shown with its edits.
 				ACTViews.GetContactDetailsView(False).Save()
-			Catch
-				'do nothing
+			Catch ex As Exception
+				Logging.WriteToLog("There was an error saving the contact details view.", Logging.DiagnosticLevel.Standard, ex, True)
+				Return
             End Try
 
 			Try

@@ -85,7 +85,7 @@ Public Class GraphPreferencesControl
             chkShowValues.Checked = ParentGraphControl.ShowValues
             chkUse3D.Checked = ParentGraphControl.Use3D
             ' The short list is used only when the component actually has entries in it.
-            chkUseShortFieldList.Checked = ParentGraphControl.Component.GraphShortFieldList.Count > 0 _
+            chkUseShortFieldList.Checked = ParentGraphControl.Component.GraphShortFieldList IsNot Nothing AndAlso ParentGraphControl.Component.GraphShortFieldList.Count > 0 _
                     And ParentGraphControl.UseShortFieldList
 
             'Set legend position

@@ -364,7 +364,7 @@ Public Class UltraList
             ' therefore saves no GroupBy elements.
             Dim colBy As UltraGridColumn
             For Each colBy In grdData.DisplayLayout.Bands(0).SortedColumns
-                If colBy.IsGroupByColumn Then
+                If colBy.IsGroupByColumn AndAlso TypeOf colBy.PropertyDescriptor Is Field Then
                     xw.WriteStartElement("GroupBy")
                     xw.WriteAttributeString("Sort", CType(colBy.SortIndicator, Integer))
 
@@ -560,7 +560,7 @@ Public Class UltraList
         If e.PosChanged = PosChanged.Sized Then
             If Not Columns Is Nothing Then
                 For Each prevcolumn As ListColumn In Columns
-                    If prevcolumn.Field Is CType(e.ColumnHeaders(0).Column.PropertyDescriptor, Field).MyField Then
+                    If TypeOf e.ColumnHeaders(0).Column.PropertyDescriptor Is Field AndAlso prevcolumn.Field Is CType(e.ColumnHeaders(0).Column.PropertyDescriptor, Field).MyField Then
                         prevcolumn.Width = e.ColumnHeaders(0).Column.Width
                     End If
                 Next
@@ -590,7 +590,7 @@ Public Class UltraList
                 ' The menu is rebuilt on every right-click, from the actions the component returns
                 ' for the current selection.
                 ContextMenu1.Items.Clear()
-                Dim rcal As List(Of RightClickAction) = ParentPanel.Component.RightClickActions(SelectedItems)
+                Dim rcal As List(Of RightClickAction) = If(ParentPanel.Component Is Nothing, Nothing, ParentPanel.Component.RightClickActions(SelectedItems))
                 If ParentPanel.Component IsNot Nothing AndAlso rcal IsNot Nothing Then
                     ' Create menu items for each matching right-click action
                     For Each rc In rcal
@@ -872,7 +872,9 @@ Public Class UltraList
         Dim col As UltraGridColumn
         Dim damnfield As Field
         For Each col In grdData.DisplayLayout.Bands(0).Columns
-            ' Every bound column's descriptor must be a Field for this cast to succeed.
+            ' A column whose descriptor is not a Field (a data-table column) keeps the grid's own
+            ' setup.
+            If Not TypeOf col.PropertyDescriptor Is Field Then Continue For
             damnfield = CType(col.PropertyDescriptor, Field)
 
 
@@ -992,9 +994,9 @@ Public Class UltraList
 
             Dim src As Infragistics.Win.UltraWinGrid.UltraGridColumn
             For Each src In grdData.DisplayLayout.Bands(0).Columns
-                Dim groupField As Field = CType(src.PropertyDescriptor, Field)
+                Dim groupField As Field = TryCast(src.PropertyDescriptor, Field)
                 ' Groups are matched by DisplayName, not by field reference.
-                If destCol.Field.DisplayName = groupField.DisplayName Then
+                If groupField IsNot Nothing AndAlso destCol.Field.DisplayName = groupField.DisplayName Then
                     ' The column is added as a group-by column first, then given its saved sort
                     ' indicator.
                     src.Band.SortedColumns.Add(src.Key, False, True)
@@ -1277,7 +1279,7 @@ Public Class UltraList
                         Case "Maximum"
                             cShortSummary = "Max"
                     End Select
-                    If col.SummaryType.ToString <> "Count" Then
+                    If col.SummaryType.ToString <> "Count" AndAlso damnfield IsNot Nothing Then
                         Dim fstring As String = "".PadLeft(damnfield.PrecisionRight, CChar("0"))
                         Dim nfi As Globalization.NumberFormatInfo = Globalization.NumberFormatInfo.CurrentInfo
                         If e.Column.Style = ColumnStyle.Double Then

@@ -435,6 +435,13 @@ Public Class PanelSetupTests
         Assert.Equal(ColoradoSql, query.SQL)
         ' Robert King, Laura Callahan and Chris Huffman live in Colorado.
         Assert.Equal(3, query.Components.Count)
+
+        ' A sum chosen in the column menu of a number the query counts.
+        query.SQL = "SELECT CITY, COUNT(*) AS N FROM CONTACT GROUP BY CITY"
+        panel.DisplayStyle.RefreshDisplay(query.Components)
+        Dim Grid = CType(panel.DisplayStyle.Controls.Find("grdData", True)(0), Infragistics.Win.UltraWinGrid.UltraGrid)
+        GetType(Infragistics.Win.UltraWinGrid.UltraGrid).GetMethod("ToggleSummary", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Grid, {Grid.DisplayLayout.Bands(0).Columns("N"), Infragistics.Win.UltraWinGrid.SummaryType.Sum})
+        Assert.Equal(12D, CDec(Grid.Rows.SummaryValues(0).Value))
     End Sub
 
     <Fact>

@@ -113,6 +113,16 @@ Public Class StartTests
             Setup.Close()
             ' The Contact Details style is back with ACT!'s contact view (its field grid) in it.
             Assert.Single(Panel.DisplayStyle.Controls.Find("Fields", True))
+
+            ' Another contact waits while the shown one's edits fail to save (text in a date field).
+            Dim Contacts = Framework.Contacts.GetContactsByID(Nothing, Nothing)
+            Dim Details = CType(Panel.DisplayStyle, WelvoVia.ACTPanels12.ContactDetails)
+            Details.SetContact(Contacts(0))
+            Dim Grid = CType(Panel.DisplayStyle.Controls.Find("Fields", True)(0), DataGridView)
+            Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Join Date").Cells(1).Value = "someday"
+            Details.SetContact(Contacts(1))
+            Assert.Same(Contacts(0), CType(Panel.DisplayStyle.Controls.Find("ContactDetailView", True)(0), Act.UI.ContactDetailView).Contact)
+            Assert.Equal("someday", Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Join Date").Cells(1).Value)
         Finally
             RemoveHandler Application.Idle, AddressOf PanelSetupTests.AcceptSettings
         End Try
@@ -122,6 +132,12 @@ Public Class StartTests
     Public Sub ClosingTheWindowOffersToSaveThenLogoffRemovesMenuAndGroup()
         Dim Bar = CType(App.Controls.Find("ultraExplorerBar1", True)(0), UltraExplorerBar)
         Assert.NotNull(NavGroup())
+        ' Logged off, another group can be clicked; logged on again, the group is back once.
+        App.OnBeforeLogoff()
+        Bar.Controls.OfType(Of Button).Single(Function(b) b.Text = "Contacts").PerformClick()
+        App.OnAfterLogon()
+        Assert.NotNull(NavGroup())
+        Assert.Single(Bar.Groups, Function(g) g.Key = "WelvoVia Dash")
         Dim Dash = ShowDashboardView()
         Dim File As String = Path.Combine(Temp, "Pipeline.tld")
         Dash.Title = "Pipeline"
