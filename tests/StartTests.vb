@@ -119,10 +119,12 @@ Public Class StartTests
             Dim Details = CType(Panel.DisplayStyle, WelvoVia.ACTPanels12.ContactDetails)
             Details.SetContact(Contacts(0))
             Dim Grid = CType(Panel.DisplayStyle.Controls.Find("Fields", True)(0), DataGridView)
-            Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Join Date").Cells(1).Value = "someday"
+            Dim JoinDate = Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Join Date")
+            JoinDate.Cells(1).Value = "someday"
             Details.SetContact(Contacts(1))
             Assert.Same(Contacts(0), CType(Panel.DisplayStyle.Controls.Find("ContactDetailView", True)(0), Act.UI.ContactDetailView).Contact)
-            Assert.Equal("someday", Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Join Date").Cells(1).Value)
+            Assert.Equal("someday", JoinDate.Cells(1).Value)
+            Assert.Contains(JoinDate, Grid.Rows.Cast(Of DataGridViewRow))
         Finally
             RemoveHandler Application.Idle, AddressOf PanelSetupTests.AcceptSettings
         End Try
