@@ -121,9 +121,12 @@ Public Class ReportServiceTests
         Result.Provider.UserName = UserName
         Result.Provider.Company = "Demo Company"
         Dim OldContext = SynchronizationContext.Current
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim Context As New DialogContext
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        SynchronizationContext.SetSynchronizationContext(Context)
         Try
             Using Dialog As New ReportServicesOptions()
+                Context.Target = Dialog
                 Dialog.PrintProvider = Result.Provider
                 Dialog.Show()                                       ' runs its Load: the provisioning
                 Dim Status = Function() CType(GetType(ReportServicesOptions).GetProperty("lblStatus", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Dialog), Label).Text
@@ -142,10 +145,25 @@ Public Class ReportServiceTests
                 Dialog.Close()
             End Using
         Finally
+            WindowsFormsSynchronizationContext.AutoInstall = True
             SynchronizationContext.SetSynchronizationContext(OldContext)
         End Try
         Return Result
     End Function
+
+    ''' <summary>
+    ''' Hands the proxy's completed calls to the dialog's own thread, as the program's window thread gets them. Mono's
+    ''' WindowsFormsSynchronizationContext posts through one control made on whichever thread first used it, which
+    ''' need not be the thread this test runs on.
+    ''' </summary>
+    Private Class DialogContext
+        Inherits SynchronizationContext
+        Public Target As Control
+
+        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
+            Target.BeginInvoke(d, state)
+        End Sub
+    End Class
 
     ''' <summary>A dashboard of two demo panels: the companies as a list and the opportunities as a graph.</summary>
     Private Function DemoDashboard() As DashboardGrid
